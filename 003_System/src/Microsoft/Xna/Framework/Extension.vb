@@ -1,0 +1,98 @@
+Imports System.Runtime.CompilerServices
+Imports Microsoft.Xna.Framework
+Imports Microsoft.Xna.Framework.Graphics
+
+Namespace Microsoft.Xna.Framework
+
+    Public Module Extension
+        <Runtime.CompilerServices.Extension>
+        Public Function ToPoint(source As Vector2) As Point
+            Dim ret As New Point(source.X + 0.5, source.Y + 0.5)
+            Return ret
+        End Function
+
+        <Runtime.CompilerServices.Extension>
+        Public Function ToVector2(source As Point) As Vector2
+            Dim ret As New Vector2(source.X, source.Y)
+            Return ret
+        End Function
+
+        ''' <summary>
+        ''' Create a texture2D object filled with a single color
+        ''' </summary>
+        <Runtime.CompilerServices.Extension>
+        Public Function GetPureColorTexture(c As Color, width As Integer, height As Integer, g As GraphicsDevice) As Texture2D
+
+
+
+            Dim ret As New Texture2D(g, width, height)
+            ' The array starts with one element and is resized to one slot per pixel. GetData then
+            ' fills it before every slot is overwritten.
+            Dim ca(0) As Color
+            Array.Resize(ca, (ret.Width * ret.Height))
+            ret.GetData(ca)
+            For i = 0 To ca.Length - 1
+                ca(i) = c
+            Next
+            ret.SetData(ca)
+
+            Return ret
+        End Function
+
+
+        <Runtime.CompilerServices.Extension>
+        Public Function GenerateRetangleTexture(rect As Rectangle, g As GraphicsDevice, Optional width As Integer = 1, Optional c As Nullable(Of Color) = Nothing) As Texture2D
+            ' A missing color defaults to black. The texture takes only the size of rect, not its
+            ' position.
+            If c Is Nothing Then c = Color.Black
+            Dim ret As New Texture2D(g, rect.Width, rect.Height)
+            Dim ca(0) As Color
+            Array.Resize(ca, (ret.Width * ret.Height))
+            ret.GetData(ca)
+
+            For i = 0 To rect.Width - 1
+                For j = 0 To rect.Height - 1
+                    If i = 0 Or j = 0 Then
+                        ca(i * rect.Height + j) = c
+                    Else
+                        ca(i * rect.Height + j) = Color.Transparent
+                    End If
+                Next
+            Next
+            ret.SetData(ca)
+            Return ret
+        End Function
+
+        ''' <summary>
+        ''' Unlike the other members of this module, this is not an extension and is called with
+        ''' both rectangles as arguments.
+        ''' </summary>
+        Public Function GetIntersectionDepth(rectA As Rectangle, rectB As Rectangle) As Vector2
+            ' Calculate half sizes.
+            Dim halfWidthA As Single = rectA.Width / 2.0F
+            Dim halfHeightA As Single = rectA.Height / 2.0F
+            Dim halfWidthB As Single = rectB.Width / 2.0F
+            Dim halfHeightB As Single = rectB.Height / 2.0F
+
+            ' Calculate centers.
+            Dim centerA As New Vector2(rectA.Left + halfWidthA, rectA.Top + halfHeightA)
+            Dim centerB As New Vector2(rectB.Left + halfWidthB, rectB.Top + halfHeightB)
+
+            ' Calculate current and minimum-non-intersecting distances between centers.
+            Dim distanceX As Single = centerA.X - centerB.X
+            Dim distanceY As Single = centerA.Y - centerB.Y
+            Dim minDistanceX As Single = halfWidthA + halfWidthB
+            Dim minDistanceY As Single = halfHeightA + halfHeightB
+
+            ' If we are not intersecting at all, return (0, 0).
+            If Math.Abs(distanceX) >= minDistanceX OrElse Math.Abs(distanceY) >= minDistanceY Then Return Vector2.Zero
+
+            ' Calculate and return intersection depths.
+            Dim depthX As Single = If(distanceX > 0, minDistanceX - distanceX, -minDistanceX - distanceX)
+            Dim depthY As Single = If(distanceY > 0, minDistanceY - distanceY, -minDistanceY - distanceY)
+            Return New Vector2(depthX, depthY)
+        End Function
+
+    End Module
+
+End Namespace

@@ -1,0 +1,6 @@
+Public Class ClassEmail
+
+    Public Sub New()
+    End Sub
+
+End Class

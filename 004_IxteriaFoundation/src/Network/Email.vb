@@ -1,0 +1,58 @@
+Imports System.Net.Mail
+
+Namespace Network
+Public Class Email
+    Public Property SmtpUserName As String = ""
+    Public Property SmtpPassword As String = ""
+    Public Property SmtpAddress As String = ""
+    Public Property From As MailAddress
+    Public Property [To] As MailAddress
+    Public Property CC As MailAddressCollection = New MailAddressCollection
+    Public Property Subject As String = ""
+    Public Property Body As String = ""
+    Public Property Attachments As New List(Of Attachment)
+
+    ''' <summary>
+    ''' Every failure, including a rejected address or an SMTP error, returns False and the
+    ''' exception is dropped.
+    ''' </summary>
+    Public Function Send(Optional pri As MailPriority = MailPriority.High) As Boolean
+        Try
+            If From Is Nothing Then
+                ' With no sender set, SmtpUserName must parse as an e-mail address or Send returns
+                ' False.
+                From = New System.Net.Mail.MailAddress(SmtpUserName, SmtpUserName.GetLeft("@"))
+            End If
+            With New System.Net.Mail.SmtpClient(SmtpAddress)
+                .UseDefaultCredentials = False
+                .Credentials = New System.Net.NetworkCredential(SmtpUserName, SmtpPassword)
+                .DeliveryMethod = System.Net.Mail.SmtpDeliveryMethod.Network
+                ' A missing recipient returns False without contacting the server.
+                If Not (From Is Nothing Or [To] Is Nothing) Then
+                    Dim m As New System.Net.Mail.MailMessage(From, [To])
+                    With m
+                        .BodyEncoding = System.Text.Encoding.UTF8
+                        .IsBodyHtml = False
+                        .Body = Body
+                        .Subject = Subject
+                        .Priority = pri
+                        For Each a As Attachment In Attachments
+                            ' The same Attachment objects are added to the message, not copies.
+                            .Attachments.Add(a)
+                        Next
+                        For Each a As MailAddress In CC
+                            .CC.Add(a)
+                        Next
+                    End With
+                    .Send(m)
+                    Return True
+                Else
+                    Return False
+                End If
+            End With
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
+End Class
+End Namespace

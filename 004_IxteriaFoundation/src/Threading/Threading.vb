@@ -1,0 +1,186 @@
+Imports System.Runtime.CompilerServices
+
+Imports System.Threading.Tasks
+Imports Ixteria.Common.Helper
+Imports Ixteria.Foundation.Messaging
+Imports System.Collections.Concurrent
+
+Namespace Threading
+    Public Delegate Sub SendOrPostCallback(state As Object)
+    Public Delegate Sub TimerCallback(state As Object)
+    Public NotInheritable Class Thread
+        Implements IMessageQueue
+
+        Public Property ThreadID As Integer
+
+        Public Property Task As Task
+
+        Private m_parameter As Object
+
+        Private m_threadMessageQueue As New ConcurrentQueue(Of Message)
+
+        Private ReadOnly Property MessageQueue As ConcurrentQueue(Of Message) Implements IMessageQueue.MessageQueue
+            Get
+                Return m_threadMessageQueue
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property CurrentThread As Thread
+            Get
+                Return FromThread(GetCurrentThreadId)
+            End Get
+        End Property
+
+        Public ReadOnly Property IsCompleted As Boolean
+            Get
+                Return Task.IsCompleted
+            End Get
+        End Property
+
+        Public Sub New(start As Action)
+            m_parameter = Nothing
+            Task = New Task(start)
+            ThreadID = Task.Id
+            ThreadPool.ThreadPool.TryAdd(ThreadID, Me)
+        End Sub
+
+        Public Sub New(start As Action(Of Object), state As Object)
+            m_parameter = Nothing
+            m_parameter = state
+            Task = New Task(start, m_parameter)
+            ThreadID = Task.Id
+            ThreadPool.ThreadPool.TryAdd(ThreadID, Me)
+        End Sub
+
+        Public Sub New(tid As Integer)
+            m_parameter = Nothing
+            ThreadID = tid
+            If ThreadPool.ThreadPool.ContainsKey(tid) Then
+                Dim t = ThreadPool.FromThread(tid)
+                With Me
+                    .m_parameter = t.m_parameter
+                    .Task = t.Task
+                End With
+            Else
+                ThreadPool.ThreadPool.TryAdd(ThreadID, Me)
+            End If
+        End Sub
+
+        Public Sub Start()
+            Task.Start()
+        End Sub
+
+        Public Sub Start(state As Object)
+            Task.Start(DirectCast(state, System.Threading.Tasks.TaskScheduler))
+        End Sub
+
+        Public Shared Function FromThread(tid As Integer) As Thread
+            If ThreadPool.ThreadPool.ContainsKey(tid) Then Return ThreadPool.ThreadPool(tid)
+            Return New Thread(tid)
+        End Function
+
+    End Class
+
+    Partial Public NotInheritable Class ThreadPool
+        Friend Shared Property ThreadPool As ConcurrentDictionary(Of Integer, Thread)
+
+        Shared Sub New()
+            ThreadPool = New ConcurrentDictionary(Of Integer, Thread)()
+        End Sub
+
+        Public Shared Function FromThread(tid As Integer) As Thread
+            If ThreadPool.ContainsKey(tid) Then Return ThreadPool(tid)
+            If (tid = GetCurrentThreadId) Then Return New Thread(tid)
+            Throw New ArgumentNullException("Invalid thread id.")
+        End Function
+
+        Public Shared Function PostMessage(tid As Integer, ByVal m As Message) As Boolean
+            Try
+                Dim v As Func(Of Integer, Message, Boolean) = AddressOf SendMessage
+                v.BeginInvoke(tid, m, Sub(ar) Call DirectCast(ar.AsyncState, Func(Of Integer, Message, Boolean)).EndInvoke(ar), v)
+                Return True
+            Catch ex As Exception
+                Return False
+            End Try
+        End Function
+
+        Public Shared Function SendMessage(m As Message) As Boolean
+            Dim rv As Boolean = True
+            For Each i As KeyValuePair(Of Integer, Thread) In ThreadPool
+                rv = rv And SendMessage(i.Value.ThreadID, m)
+            Next
+            Return rv
+        End Function
+
+        <BinaryType("SYSTEM")>
+        Public Shared Function SendMessage(tid As Integer, ByVal m As Message) As Boolean
+            Dim th As Thread, rv As Boolean = False
+            Try
+                th = FromThread(tid)
+            Catch ex As Exception
+                Return False
+            End Try
+            For Each i As MessageFilter In GetFilters(Function(item)
+                                                          Dim l As Boolean = False
+                                                          If CheckFlag(FilterFlag, MessageFilterFlag.KeyMessage) Then
+                                                              l = l Or (item.MessageType >= 256 And item.MessageType <= 264)
+                                                          End If
+                                                          If CheckFlag(FilterFlag, MessageFilterFlag.MouseMessage) Then
+                                                              l = l Or (item.MessageType >= 512 And item.MessageType <= 521)
+                                                          End If
+                                                          If CheckFlag(FilterFlag, MessageFilterFlag.TimerMessage) Then
+                                                              l = l Or (MessageType.WM_TIMER = item.MessageType)
+                                                          End If
+                                                          Return l
+                                                      End Function)
+                While Not DirectCast(th, IMessageQueue).MessageQueue.IsEmpty()
+                    Dim mm As Message
+                    DirectCast(th, IMessageQueue).MessageQueue.TryDequeue(mm)
+                    rv = i.WndProc(mm)
+                End While
+            Next
+
+            Return rv
+        End Function
+
+    End Class
+
+    Public Class Timer
+        Inherits MarshalByRefObject
+        Implements IDisposable
+        Private m_callBack As TimerCallback
+
+        Private m_task As Task
+
+        Private m_state As Object
+
+        Private m_dueTime As TimeSpan
+
+        Private m_period As TimeSpan
+
+        Public Sub New(callback As TimerCallback, state As Object, dueTime As TimeSpan, period As TimeSpan)
+            m_task = New Task(Sub()
+
+                              End Sub)
+        End Sub
+
+        Private disposedValue As Boolean  ' To detect redundant calls
+
+        ' IDisposable
+        Protected Overridable Sub Dispose(disposing As Boolean)
+            If Not Me.disposedValue Then
+            End If
+            Me.disposedValue = True
+        End Sub
+
+#Region "IDisposable Support"
+        ' This code added by Visual Basic to correctly implement the disposable pattern.
+        Public Sub Dispose() Implements IDisposable.Dispose
+            ' Do not change this code.  Put cleanup code in Dispose(disposing As Boolean) above.
+            Dispose(True)
+            GC.SuppressFinalize(Me)
+        End Sub
+#End Region
+
+    End Class
+End Namespace

@@ -1,0 +1,56 @@
+Imports Microsoft.Xna.Framework
+Imports System.ComponentModel
+Imports System.Reflection
+
+Namespace Metadata
+Public Class ColorConverter
+    Inherits TypeConverter
+
+    Public Sub New(ByVal g As Game)
+        MyBase.New(g)
+    End Sub
+
+    Public Overrides Function ConvertFromInvariantString(ByVal text As String) As Object
+        Dim bType = GetType(Color)
+        Dim pros = bType.GetProperties
+        'Color.DarkBlue
+        For Each item As PropertyInfo In pros
+            If item.Name.ToLower = text.ToLower Then
+                Return item.GetValue(New Color, Nothing)
+            End If
+        Next
+        '如果没有旧变量名匹配，则直接匹配RGB颜色
+        'Color(255,100,35,255)
+        'RGBA
+        Dim color4 As Vector4
+        Try
+            Dim v4Convertor As New Vector4Converter(Me.Game)
+            color4 = v4Convertor.ConvertFromString(text)
+            Return Color.FromNonPremultiplied(color4)
+        Catch ex As Exception
+            Return Color.Transparent
+        End Try
+    End Function
+
+    Public Overrides Function ConvertFromString(ByVal text As String) As Object
+        Return Me.ConvertFromInvariantString(text)
+    End Function
+
+    Public Overrides Function ConvertToInvariantString(ByVal value As Object) As String
+        Dim bType = GetType(Color)
+        Dim pros = bType.GetProperties
+        'Color.DarkBlue
+        For Each item As PropertyInfo In pros
+            Dim v = item.GetValue(New Color, Nothing)
+            If Object.Equals(v, value) Then
+                Return item.Name
+            End If
+        Next
+        Return ""
+    End Function
+
+    Public Overrides Function ConvertToString(ByVal value As Object) As String
+        Return Me.ConvertToInvariantString(value)
+    End Function
+End Class
+End Namespace
