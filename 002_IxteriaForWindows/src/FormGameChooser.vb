@@ -86,7 +86,7 @@ Public Class FormGameChooser
                                     Me.BeginInvoke(
                                         Sub()
                                             PB_Progress.Visible = False
-                                            StartGame(name)
+                                            StartGame(game.Name)
                                         End Sub
                                         )
                                     stm.Close()
@@ -119,11 +119,12 @@ Public Class FormGameChooser
     Private Sub DeleteToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles DeleteToolStripMenuItem.Click
         Dim l As ListBox = CMS.SourceControl
         GameName = l.SelectedItem.ToString
+        Dim root = g_gameList.First(Function(game) game.Name = GameName).GameContentRoot
         Dim folders = g_filestorage.GetDirectories()
         ' The confirmation appears only when a folder with this name exists.
-        If folders.Contains(GameName) AndAlso MessageBox.Show("Are you sure to delete this game?", "Warning", MessageBoxButtons.OKCancel, MessageBoxIcon.Warning) = System.Windows.Forms.DialogResult.OK Then
-            g_filestorage.DeleteDirectory(GameName, True)
-            g_filestorage.DeleteFile(GameName + ".zip")
+        If folders.Contains(root) AndAlso MessageBox.Show("Are you sure to delete this game?", "Warning", MessageBoxButtons.OKCancel, MessageBoxIcon.Warning) = System.Windows.Forms.DialogResult.OK Then
+            g_filestorage.DeleteDirectory(root, True)
+            g_filestorage.DeleteFile(root + ".zip")
         End If
     End Sub
 

@@ -76,7 +76,7 @@ Partial Public Class GameRender
     Public Property Textures As Dictionary(Of String, Texture2DObject) = New Dictionary(Of String, Texture2DObject) Implements IGameParameterService.Textures
     Public Property Audios As Dictionary(Of String, AudioObject) = New Dictionary(Of String, AudioObject) Implements IGameParameterService.Audios
     Public Property Effects As Dictionary(Of String, EffectBase) = New Dictionary(Of String, EffectBase) Implements IGameParameterService.Effects
-    Public Property Pages As Dictionary(Of String, Page) = New Dictionary(Of String, Page) Implements IGameParameterService.Pages
+    Public Property Pages As Dictionary(Of String, Page) = New Dictionary(Of String, Page)
 
     Public Property LastScreenShot As RenderTarget2D Implements IGameParameterService.LastScreenShot
 
@@ -84,7 +84,7 @@ Partial Public Class GameRender
     ''' Despite the name, the value is the frame duration in 100 ns ticks, not a rate: 166667 gives
     ''' about 60 updates per second, and a larger value means fewer frames.
     ''' </summary>
-    Public Property Fps As Long
+    Public Property Fps As Long Implements IGameParameterService.Fps
         Get
             Return TargetElapsedTime.Ticks
         End Get
@@ -168,8 +168,8 @@ Partial Public Class GameRender
             Return m_graphics
         End Get
     End Property
-    Public Property RootFrame As Frame Implements IEventsMappingService.RootFrame, IGameParameterService.RootFrame
-    Public Property InputManager As InputManager Implements IEventsMappingService.InputManager, IGameParameterService.InputManager
+    Public Property RootFrame As Frame
+    Public Property InputManager As InputManager
     Public Property MessageHandlers As Dictionary(Of String, MessageType) = New Dictionary(Of String, MessageType) Implements IEventsMappingService.MessageHandlers
 
 #End Region
@@ -426,7 +426,7 @@ Partial Public Class GameRender
     Sub GlobalSave()
 
         Using m As MemoryStream = m_Serializer.Serialize(Of Dictionary(Of String, Object))(GlobalStatus)
-            Using s As Stream = m_contentManager.PhysicalStorage.OpenFile(SaveDataFileName, Ixteria.Foundation.IO.FileMode.OpenOrCreate, FileAccess.ReadWrite)
+            Using s As Stream = m_contentManager.PhysicalStorage.OpenFile(SaveDataFileName, Ixteria.Foundation.IO.FileMode.Create, FileAccess.ReadWrite)
                 Dim buffer() As Byte = m.ToArray
                 s.Write(buffer, 0, buffer.Length)
                 s.Flush()
@@ -482,7 +482,7 @@ Partial Public Class GameRender
     ''' Input messages go to the topmost filter that accepts them; other messages go to the target
     ''' named by HWnd.
     ''' </summary>
-    Public Function DispachMessage(ByRef m As Message) As Boolean Implements IMessageFilter.DispachMessage
+    Public Function DispachMessage(ByRef m As Message) As Boolean Implements IMessageFilter.DispachMessage, ISafeNativeMethods.DispachMessage
         Dim result As Boolean = True
         If m.IsInputMessage Then
             ' Overwrites the registered name that TranslateMessage may have put in Result.
@@ -533,38 +533,38 @@ Partial Public Class GameRender
 
     End Function
 
-    Public Function GetMessage(ByRef m As Message, tid As Integer) As Boolean Implements IMessageFilter.GetMessage
+    Public Function GetMessage(ByRef m As Message, tid As Integer) As Boolean Implements ISafeNativeMethods.GetMessage
         Return ThreadPool.GetMessage(m, tid)
     End Function
 
     Public Function PeekMessage(ByRef m As Message, tid As Integer, _
-                                removeMessage As Boolean) As Boolean Implements IMessageFilter.PeekMessage
+                                removeMessage As Boolean) As Boolean Implements ISafeNativeMethods.PeekMessage
         Return ThreadPool.PeekMessage(m, tid, removeMessage)
     End Function
 
     Public Function PostMessage(tid As Integer, m As Message) As Boolean _
-                                                                Implements IMessageFilter.PostMessage
+                                                                Implements ISafeNativeMethods.PostMessage
         Return ThreadPool.PostMessage(tid, m)
     End Function
 
     Public Function SendMessage(tid As Integer, m As Message) As Boolean _
-                                                                Implements IMessageFilter.SendMessage
+                                                                Implements ISafeNativeMethods.SendMessage
         Return ThreadPool.SendMessage(tid, m)
     End Function
 
-    Public Function GetQueueStatus(flag As UInt32) As UInt32
+    Public Function GetQueueStatus(flag As UInt32) As UInt32 Implements ISafeNativeMethods.GetQueueStatus
         Return ThreadPool.GetQueueStatus(flag)
     End Function
 
     Public Function GetMessage(ByRef m As Message, tid As Integer, from As MessageType,
                                [to] As MessageType) As Boolean _
-                                                   Implements IMessageFilter.GetMessage
+                                                   Implements ISafeNativeMethods.GetMessage
         Return ThreadPool.GetMessage(m, tid, from, [to])
     End Function
 
     Public Function PeekMessage(ByRef m As Message, tid As Integer, from As MessageType,
                                 [to] As MessageType, removeMessage As Boolean) As Boolean _
-                                                                            Implements IMessageFilter.PeekMessage
+                                                                            Implements ISafeNativeMethods.PeekMessage
         Return ThreadPool.PeekMessage(m, tid, from, [to], removeMessage)
     End Function
 
@@ -572,12 +572,12 @@ Partial Public Class GameRender
     ''' Posts to the calling thread's own queue.
     ''' </summary>
     Public Function PostMessage(m As Message) As Boolean _
-                                                                Implements IMessageFilter.PostMessage
+                                                                Implements ISafeNativeMethods.PostMessage
         Return PostMessage(Thread.CurrentThread.ThreadID, m)
     End Function
 
     Public Function SendMessage(m As Message) As Boolean _
-                                                                Implements IMessageFilter.SendMessage
+                                                                Implements ISafeNativeMethods.SendMessage
         Return SendMessage(Thread.CurrentThread.ThreadID, m)
     End Function
 
@@ -590,7 +590,7 @@ Partial Public Class GameRender
     End Function
 
     Public Function TranslateMessage(ByRef m As Message) As Boolean _
-                                                                Implements IMessageFilter.TranslateMessage
+                                                                Implements IMessageFilter.TranslateMessage, ISafeNativeMethods.TranslateMessage
         ' Reverse lookup: a registered message value gets its registered name stored in Result. If
         ' several names share a value, the first in enumeration order is used.
         If MessageHandlers.ContainsValue(m.Message) Then

@@ -55,13 +55,11 @@ Partial Public Class GameRender
     ''' <summary>
     ''' Each entry pairs a timer with its creation time; ticks are measured from that time.
     ''' </summary>
-    Property Timers As List(Of Tuple(Of Date, Win32Timer)) = New List(Of Tuple(Of Date, Win32Timer))
-    Public Property Hwnds As List(Of IMessageFilter) = New List(Of IMessageFilter)
-    Sub KillTimer(hwnd As Integer, nIDEvent As Integer)
-        Dim removeList = (From item In Timers
-                          Where item.Item2.Hwnd = hwnd Select item).ToList
+    Property Timers As List(Of Tuple(Of Date, Win32Timer)) = New List(Of Tuple(Of Date, Win32Timer)) Implements ISafeNativeMethods.Timers
+    Public Property Hwnds As List(Of IMessageFilter) = New List(Of IMessageFilter) Implements ISafeNativeMethods.Hwnds
+    Sub KillTimer(hwnd As Integer, nIDEvent As Integer) Implements ISafeNativeMethods.KillTimer
         SyncLock Timers
-            removeList.RemoveIf(Function(item) item.Item2.Hwnd = hwnd And item.Item2.Interval = nIDEvent)
+            Timers.RemoveAll(Function(item) item.Item2.Hwnd = hwnd And item.Item2.EventID = nIDEvent)
         End SyncLock
     End Sub
     ''' <summary>
@@ -110,7 +108,7 @@ Partial Public Class GameRender
     ''' No duplicate check: a filter registered twice is dispatched to twice. Order matters because
     ''' input dispatch skips the first two entries.
     ''' </summary>
-    Public Function RegisterWindowClass(hwnd As IMessageFilter) As Boolean
+    Public Function RegisterWindowClass(hwnd As IMessageFilter) As Boolean Implements ISafeNativeMethods.RegisterWindowClass
         SyncLock Hwnds
             Hwnds.Add(hwnd)
             Return True
@@ -119,7 +117,7 @@ Partial Public Class GameRender
     ''' <summary>
     ''' Also removes direct children and ContentControl content, but not deeper descendants.
     ''' </summary>
-    Public Function UnRegisterWindowClass(hwnd As IMessageFilter) As Boolean
+    Public Function UnRegisterWindowClass(hwnd As IMessageFilter) As Boolean Implements ISafeNativeMethods.UnRegisterWindowClass
         SyncLock Hwnds
             Hwnds.Remove(hwnd)
 
@@ -143,7 +141,7 @@ Partial Public Class GameRender
     ''' <summary>
     ''' A name already registered makes Add throw, so False is returned and the old value kept.
     ''' </summary>
-    Public Function RegisterWindowMessage(name As String, value As Integer) As Boolean
+    Public Function RegisterWindowMessage(name As String, value As Integer) As Boolean Implements ISafeNativeMethods.RegisterWindowMessage
         Try
             SyncLock MessageHandlers
                 MessageHandlers.Add(name, value)

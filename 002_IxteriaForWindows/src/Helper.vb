@@ -26,7 +26,7 @@ Module Helper
         nameList = g_fileStorage.GetFiles()
         For Each pkgname In nameList
             Try
-                If gameList.Contains(Function(item) item.Name.ToLower = pkgname) Then Continue For
+                If gameList.Contains(Function(item) item.GameContentRoot.ToLower = IO.Path.GetFileNameWithoutExtension(pkgname).ToLower) Then Continue For
                 gameList.Add(New IxteriaGamePackage(pkgname, g_fileStorage))
             Catch ex As Exception
                 Debuger.TraceListener.WriteLine(String.Format("{0}: {1}" & vbCrLf, Now.ToString, ex.Message, ex.StackTrace.ToString))

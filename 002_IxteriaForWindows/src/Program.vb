@@ -9,6 +9,7 @@ Module Program
             Debuger = New DebugAssistant.LibDebug()
             ' Downloaded games sit in a DownloadedGames folder beside the program.
             g_fileStorage = New FileSystemGameDirectory(Path.Combine(My.Application.Info.DirectoryPath, "DownloadedGames"))
+            g_fileStorage.CreateDirectory(String.Empty)
             Dim dir As New DirectoryInfo(My.Application.Info.DirectoryPath)
             For Each fi In dir.GetFiles("*.zip")
                 ' Each zip beside the program unpacks into a sibling folder named after it, e.g.

@@ -1,6 +1,6 @@
 Imports System.Configuration
 Imports DebugAssistant
-Imports System.Network.Communication.Email
+Imports Ixteria.Foundation.Network
 
 Namespace My
     Partial Friend Class MyApplication
@@ -28,7 +28,7 @@ Namespace My
                 End With
             End If
 
-            Program.Main(New String() {})
+            Program.Main(e.CommandLine.ToArray())
 
         End Sub
 
