@@ -76,6 +76,18 @@ Public Module ModuleHelper
         End Try
     End Function
     ''' <summary>
+    ''' Handles WM_SETICON (&amp;H80) for the WinForms window behind hWnd: the icon lParam becomes its
+    ''' icon. Other messages and other windows are left alone. Returns the previous icon's handle.
+    ''' </summary>
+    Private Function SendMessage(hWnd As IntPtr, msg As Integer, wParam As Integer, lParam As IntPtr) As IntPtr
+        Dim form As Form = TryCast(Control.FromHandle(hWnd), Form)
+        If msg <> &H80 OrElse form Is Nothing Then Return IntPtr.Zero
+        Dim previous As Icon = form.Icon
+        form.Icon = Icon.FromHandle(lParam)
+        Return If(previous Is Nothing, IntPtr.Zero, previous.Handle)
+    End Function
+
+    ''' <summary>
     ''' Get commandlines.
     ''' </summary>
     ''' <param name="args">Replace argument to vb command arguments.</param>

@@ -5,13 +5,13 @@ Imports Microsoft.Xna.Framework.Graphics
 Namespace Microsoft.Xna.Framework
 
     Public Module Extension
-        <Runtime.CompilerServices.Extension>
+        <Extension>
         Public Function ToPoint(source As Vector2) As Point
             Dim ret As New Point(source.X + 0.5, source.Y + 0.5)
             Return ret
         End Function
 
-        <Runtime.CompilerServices.Extension>
+        <Extension>
         Public Function ToVector2(source As Point) As Vector2
             Dim ret As New Vector2(source.X, source.Y)
             Return ret
@@ -20,7 +20,7 @@ Namespace Microsoft.Xna.Framework
         ''' <summary>
         ''' Create a texture2D object filled with a single color
         ''' </summary>
-        <Runtime.CompilerServices.Extension>
+        <Extension>
         Public Function GetPureColorTexture(c As Color, width As Integer, height As Integer, g As GraphicsDevice) As Texture2D
 
 
@@ -40,7 +40,7 @@ Namespace Microsoft.Xna.Framework
         End Function
 
 
-        <Runtime.CompilerServices.Extension>
+        <Extension>
         Public Function GenerateRetangleTexture(rect As Rectangle, g As GraphicsDevice, Optional width As Integer = 1, Optional c As Nullable(Of Color) = Nothing) As Texture2D
             ' A missing color defaults to black. The texture takes only the size of rect, not its
             ' position.
@@ -91,6 +91,19 @@ Namespace Microsoft.Xna.Framework
             Dim depthX As Single = If(distanceX > 0, minDistanceX - distanceX, -minDistanceX - distanceX)
             Dim depthY As Single = If(distanceY > 0, minDistanceY - distanceY, -minDistanceY - distanceY)
             Return New Vector2(depthX, depthY)
+        End Function
+
+        ''' <summary>
+        ''' Sets the preferred back-buffer size to desired and applies it. actual receives the size
+        ''' applied; the result tells whether it is the desired one.
+        ''' </summary>
+        <Extension>
+        Public Function TryChangeResolution(g As GraphicsDeviceManager, desired As Vector2, ByRef actual As Vector2) As Boolean
+            g.PreferredBackBufferWidth = CInt(desired.X)
+            g.PreferredBackBufferHeight = CInt(desired.Y)
+            g.ApplyChanges()
+            actual = New Vector2(g.PreferredBackBufferWidth, g.PreferredBackBufferHeight)
+            Return actual.Equals(desired)
         End Function
 
     End Module

@@ -7,7 +7,7 @@ Namespace Microsoft.Xna.Framework.Graphics
         ''' Use to convert a image which is non-premultiply alpha to premutiply alpha, 
         ''' otherwise sprintbatch.draw will not work
         ''' </summary>
-        <Runtime.CompilerServices.Extension>
+        <Extension>
         Public Sub PreMultiplyAlphas(ret As Texture2D)
             Dim pixels((ret.Width * ret.Height) - 1) As Graphics.PackedVector.Byte4
             Dim newColor As Integer
@@ -44,7 +44,7 @@ Namespace Microsoft.Xna.Framework.Graphics
             ret.SetData(Of Graphics.PackedVector.Byte4)(pixels)
         End Sub
 
-        <Runtime.CompilerServices.Extension>
+        <Extension>
         Function GetSize(ByVal [Me] As Texture2D) As Vector2
             ' A Nothing texture reports a size of zero instead of throwing.
             If [Me] Is Nothing Then
