@@ -40,6 +40,12 @@ Namespace System.Speech
 
         Public Property Result As Byte()
 
+        ''' <summary>
+        ''' SpeechSynthesizer.Rate (-10..10) for each PromptRate, in the enum's order: NotSet, ExtraFast,
+        ''' Fast, Medium, Slow, ExtraSlow.
+        ''' </summary>
+        Private Shared ReadOnly Rates As Integer() = {0, 10, 5, 0, -5, -10}
+
         Public Sub New()
             tts = New SpeechSynthesizer
 
@@ -118,7 +124,7 @@ Namespace System.Speech
                     ' file for device output. After this, SpeakToFile needs FileName set again.
                     Me.FileName = ""
                     tts.SelectVoice(voice)
-                    tts.Rate = rate
+                    tts.Rate = Rates(rate)
                     tts.SetOutputToDefaultAudioDevice()
                     tts.Speak(txt)
                     ' Queued async prompts are cancelled and the output is detached once the
@@ -146,7 +152,7 @@ Namespace System.Speech
                     ' rate and output were set before.
                     Try
                         tts.SelectVoice(voice)
-                        tts.Rate = rate
+                        tts.Rate = Rates(rate)
                         tts.SetOutputToDefaultAudioDevice()
 
                     Catch ex As Exception
@@ -191,13 +197,15 @@ Namespace System.Speech
                 Dim enm = Linq.Enumerable.Where(m_InstalledVoices, Function(iv) iv.VoiceInfo.Name = voice)
                 If enm.Count > 0 Then
                     tts.SelectVoice(voice)
-                    tts.Rate = rate
+                    tts.Rate = Rates(rate)
                     ' FileName must be set, either by the constructor or the property; the wave is
                     ' written in fmt.
                     tts.SetOutputToWaveFile(FileName, fmt)
                     tts.Speak(txt)
                     tts.SpeakAsyncCancelAll()
                     tts.SetOutputToNull()
+                    Result = File.ReadAllBytes(FileName)
+                    File.Delete(FileName)
                     Return True
                 Else
                     Return False
@@ -214,7 +222,7 @@ Namespace System.Speech
                 Dim enm = Linq.Enumerable.Where(m_InstalledVoices, Function(iv) iv.VoiceInfo.Name = voice)
                 If enm.Count > 0 Then
                     tts.SelectVoice(voice)
-                    tts.Rate = rate
+                    tts.Rate = Rates(rate)
                     tts.SetOutputToWaveFile(FileName, fmt)
                     ' When this finishes, the completion handler loads the file into Result and
                     ' deletes it.
@@ -274,9 +282,9 @@ Namespace System.Speech
         End Function
 
         ''' <summary>
-        ''' The wave file is read only here, and only after an async call that had a FileName.
-        ''' SetOutputToNull releases the file first so it can be opened. The file is deleted after
-        ''' the copy, so Result holds the only copy of the audio.
+        ''' After an async call that had a FileName, the wave file is read here (SpeakToFile reads
+        ''' its own). SetOutputToNull releases the file first so it can be opened. The file is
+        ''' deleted after the copy, so Result holds the only copy of the audio.
         ''' </summary>
         Private Sub tts_SpeakCompleted(sender As Object, e As SpeakCompletedEventArgs) Handles tts.SpeakCompleted
 
