@@ -45,7 +45,7 @@ Namespace Microsoft.Xna.Framework.Audio
                                (bitsPerSample <> 8 AndAlso bitsPerSample <> 16) OrElse sampleRate <= 0 OrElse blockAlign <= 0 Then
                                 Throw New ArgumentException(invalid)
                             End If
-                            Return New SoundEffect(TimeSpan.FromTicks(CLng(chunkSize \ blockAlign * TimeSpan.TicksPerSecond / sampleRate)))
+                            Return New SoundEffect(TimeSpan.FromTicks(CLng((chunkSize \ blockAlign) * TimeSpan.TicksPerSecond / sampleRate)))
                         Else
                             reader.ReadBytes(chunkSize + (chunkSize And 1))
                         End If
