@@ -13,5 +13,10 @@ Namespace Animation
         ''' </summary>
         Sub OnAnimationBegin(ByVal sender As Object, ByVal e As System.EventArgs(Of AnimationBase))
         Sub OnAnimationEnd(ByVal sender As Object, ByVal e As System.EventArgs(Of AnimationBase))
+
+        ''' <summary>
+        ''' The animations running on this object; BeginAnimation adds itself here.
+        ''' </summary>
+        Property Animations As List(Of AnimationBase)
     End Interface
 End Namespace

@@ -58,6 +58,7 @@ Namespace Controls
 #Region "函数"
         Public Overrides Sub Draw(SpriteBatch As SpriteBatch)
             If Visible AndAlso Content IsNot Nothing Then
+                UpdateClip()
                 If Effect IsNot Nothing Then
                     SpriteBatch.Begin(SpriteSortMode.Deferred, BlendState.AlphaBlend, Nothing, Nothing, Nothing, Effect.Effect)
                 Else
@@ -83,11 +84,27 @@ Namespace Controls
         End Sub
 #End Region
 #Region "属性"
-        Public Overridable ReadOnly Property Progress As Single
+        ''' <summary>
+        ''' The shown part of the line, from 0 (hidden) to 1 (whole).
+        ''' </summary>
+        Public Overridable Property Progress As Single
             Get
                 Return _Progress
             End Get
+            Set(value As Single)
+                _Progress = value
+                UpdateClip()
+            End Set
         End Property
+        ''' <summary>
+        ''' TextClip is the left Progress part of the rendered text, and DrawClip the same width at
+        ''' the line's absolute position.
+        ''' </summary>
+        Protected Overridable Sub UpdateClip()
+            Dim w As Integer = CInt(_Size.X * Math.Max(0.0F, Math.Min(1.0F, _Progress)))
+            TextClip = New Rectangle(0, 0, w, CInt(_Size.Y))
+            DrawClip = New Rectangle(AbsoluteBounds.X, AbsoluteBounds.Y, w, CInt(_Size.Y))
+        End Sub
         ''' <summary>
         ''' 文本框的大小
         ''' </summary>
@@ -201,11 +218,26 @@ Namespace Controls
         End Function
 #End Region
 #Region "属性"
-        Public Overrides ReadOnly Property Progress As Single
+        Public Overrides Property Progress As Single
             Get
                 Return MyBase.Progress
             End Get
+            Set(value As Single)
+                MyBase.Progress = value
+            End Set
         End Property
+        ''' <summary>
+        ''' Reveals whole characters only: until the line is complete the clip ends where the next
+        ''' character starts.
+        ''' </summary>
+        Protected Overrides Sub UpdateClip()
+            MyBase.UpdateClip()
+            If _Progress < 1 AndAlso _TextsLeft IsNot Nothing AndAlso _TextsLeft.Length > 1 Then
+                Dim w As Integer = CInt(GetDrawX() * _Size.X)
+                TextClip.Width = w
+                DrawClip.Width = w
+            End If
+        End Sub
         ''' <summary>
         ''' 文本内容
         ''' </summary>

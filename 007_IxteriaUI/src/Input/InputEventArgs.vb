@@ -48,6 +48,14 @@ Namespace Input
 
 #End Region
 
+        ''' <summary>
+        ''' Location is the pointer position held by the state.
+        ''' </summary>
+        Sub New(msg As MessageType, state As MouseState, Optional cpi As IChangedPropertyInf(Of Object) = Nothing)
+            MyBase.New(New Point(state.X, state.Y), msg, cpi)
+            Me.MouseState = state
+        End Sub
+
     End Class
 
     Public Class KeyboradInputEventArgs : Inherits InputEventArgs
@@ -59,6 +67,14 @@ Namespace Input
 
 #End Region
 
+        ''' <summary>
+        ''' Keys have no position, so Location is the pointer position at the time of the event.
+        ''' </summary>
+        Sub New(msg As MessageType, state As KeyboardState, Optional cpi As IChangedPropertyInf(Of Object) = Nothing)
+            MyBase.New(New Point(Mouse.GetState().X, Mouse.GetState().Y), msg, cpi)
+            Me.KeyboardState = state
+        End Sub
+
     End Class
 
     Public Class TocuhPadInputEventArgs : Inherits InputEventArgs
@@ -69,6 +85,10 @@ Namespace Input
         Public Property Gesture As GestureSample
 
 #End Region
+
+        Sub New(p As Point, msg As MessageType, Optional cpi As IChangedPropertyInf(Of Object) = Nothing)
+            MyBase.New(p, msg, cpi)
+        End Sub
 
     End Class
 End Namespace

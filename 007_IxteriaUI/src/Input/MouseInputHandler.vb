@@ -9,6 +9,10 @@ Namespace Input
 Public Class MouseInputHandler
     Inherits InputHandler
 
+    Public Sub New(ByVal g As Game)
+        MyBase.New(g)
+    End Sub
+
     Private m_state As MouseState
     Private m_left As ButtonState
     <Ixteria.Foundation.Messaging.MessageMapping({"Click", "MouseDown", "MouseUp"}, {MessageType.MouseLeftDown, MessageType.MouseLeftDown, MessageType.MouseLeftUp})>

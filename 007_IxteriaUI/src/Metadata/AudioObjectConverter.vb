@@ -26,7 +26,7 @@ Public Class AudioObjectConverter
     End Function
 
     Public Overrides Function CreateInstance(ByVal propertyValues As System.Collections.IDictionary) As Object
-        Return New AudioObject(propertyValues.Values(0).ToString, propertyValues.Values(1).ToString)
+        Return New AudioObject(propertyValues.Values.Cast(Of Object)().ElementAtOrDefault(0).ToString, propertyValues.Values.Cast(Of Object)().ElementAtOrDefault(1).ToString)
     End Function
 
     Public Overrides Function GetCreateInstanceSupported() As Boolean

@@ -44,7 +44,7 @@ Public Class PointConverter
     End Function
 
     Public Overrides Function CreateInstance(ByVal propertyValues As System.Collections.IDictionary) As Object
-        Return New Point(Integer.Parse(propertyValues.Values(0).ToString), Integer.Parse(propertyValues.Values(1).ToString))
+        Return New Point(Integer.Parse(propertyValues.Values.Cast(Of Object)().ElementAtOrDefault(0).ToString), Integer.Parse(propertyValues.Values.Cast(Of Object)().ElementAtOrDefault(1).ToString))
     End Function
 
     Public Overrides Function GetCreateInstanceSupported() As Boolean

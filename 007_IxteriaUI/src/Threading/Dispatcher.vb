@@ -51,7 +51,7 @@ Namespace Threading
 
         Private ReadOnly Property HasUnhandledExceptionHandler() As Boolean
             Get
-                Return HasHandler(Me, "UnhandledExceptionHandler")
+                Return HasHandler(Me, "UnhandledExceptionEvent")
             End Get
         End Property
 
@@ -135,6 +135,9 @@ Namespace Threading
             ThreadID = GetCurrentThreadId()
             Thread = Nothing
             InitializeNativeLayer(g)
+            ' Registered as its thread's dispatcher, so Run, CurrentDispatcher and FromThread
+            ' (which routes the timer messages) find this one.
+            Dispachers.TryAdd(ThreadID, Me)
         End Sub
         ''' <summary>
         ''' Binds to the pool thread for tid rather than the calling thread.
@@ -210,7 +213,8 @@ Namespace Threading
                                     ByVal method As [Delegate],
                                     ByVal ParamArray prams() As Object) As DispatcherOperation
             ' The operation is ordered by priority in _queue. The message only notifies the owning
-            ' thread.
+            ' thread. A bare Nothing for prams is one Nothing argument.
+            If prams Is Nothing Then prams = New Object() {Nothing}
             Dim op As DispatcherOperation = New DispatcherOperation(Me, method, priority, prams, prams.Length)
 
             _queue.Enqueue(priority, op)
@@ -256,12 +260,16 @@ Namespace Threading
             Me.UpdateWin32Timer()
         End Sub
 
+        ''' <summary>
+        ''' Fires every timer that is due, then sets the native timer for the next due time.
+        ''' </summary>
         Friend Sub PromoteTimers(ByVal currentTimeInTicks As Integer)
-            For Each timer As DispatcherTimer In Me._timers
-                If (timer._dueTimeInTicks - Me._dueTimeInTicks < 0) Then
-                    Me._dueTimeInTicks = timer._dueTimeInTicks
+            For Each timer As DispatcherTimer In Me._timers.ToList()
+                If (timer._dueTimeInTicks - currentTimeInTicks <= 0) Then
+                    timer.Promote()
                 End If
             Next timer
+            Me.UpdateWin32Timer()
         End Sub
         Public Shared Sub InitializeNativeLayer(ByVal g As Microsoft.Xna.Framework.Game)
             ' Only the first game is kept, and the window message is registered once. Later calls

@@ -40,7 +40,7 @@ Public Class DispatcherFrame
             _continue = value
             ' Queues a no-op at Send priority so a waiting pump has work to process and reads
             ' Continue again.
-            Me.Dispatcher.BeginInvoke(DispatcherPriority.Send, New DispatcherOperationCallback(Of Object, Object)(AddressOf Continuation), Nothing)
+            Me.Dispatcher.BeginInvoke(DispatcherPriority.Send, New DispatcherOperationCallback(AddressOf Continuation), Nothing)
         End Set
     End Property
 
