@@ -192,7 +192,9 @@ Public Class Frame
     Public Sub Navigation(ByVal page As Page, ByVal e As NavigationContext)
 
 
-        SafeNativeMethods.RegisterWindowClass(page)
+        ' A page shown again is registered already; registering it twice would hand it every
+        ' input message twice.
+        If Not SafeNativeMethods.Hwnds.Contains(page) Then SafeNativeMethods.RegisterWindowClass(page)
 
 
         Dim p As Page = Content

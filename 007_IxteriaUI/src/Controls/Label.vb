@@ -99,7 +99,7 @@ Namespace Controls
 					' Each new line is stacked below the summed heights of the lines already in
 					' the list.
 					Dim LocationY = lst_TextLine.Select(Function(item) item.Size.Y).Sum
-					TextLine.Location = New Vector2(0, Location.Y + LocationY)
+					TextLine.Location = New Vector2(0, LocationY)
 					lst_TextLine.Add(TextLine)
 				Next
 			Else
@@ -270,12 +270,11 @@ Namespace Controls
 			Get
 				Try
 					' Picks the last line whose bottom fits within the label's height. The marker
-					' goes at that line's DrawClip bottom-right, offset by the parent's location.
+					' goes at that line's DrawClip bottom-right, which is already absolute.
 					Dim LastLine = lst_TextLine.LastOrDefault(Function(item) item.Location.Y + item.Size.Y <= Me.Size.Y)
 					If LastLine IsNot Nothing Then
 						Dim LastLineSize As New Vector2(LastLine.DrawClip.Width, LastLine.DrawClip.Height)
 						Dim LastEndPosition As Vector2 = LastLine.DrawClip.Location.ToVector2 + LastLineSize
-						LastEndPosition += LastLine.Parent.Location
 						Return LastEndPosition
 					Else
 						Return Nothing

@@ -68,7 +68,8 @@ Namespace Controls
 
         ''' <summary>
         ''' Joins the parent's Children and takes its Game, Frame and Dispatcher. Parent may be
-        ''' Nothing; a Page sets those itself.
+        ''' Nothing; a Page sets those itself, and starts inactive until its frame shows it, so
+        ''' the pages loaded but not shown take no input.
         ''' </summary>
         Public Sub New(Name As String, Parent As UIElementBase)
             Me.Name = Name
@@ -78,6 +79,8 @@ Namespace Controls
                 Me.Dispatcher = Parent.Dispatcher
                 Me.Parent = Parent
                 Register()
+            Else
+                _IsActive = False
             End If
         End Sub
 
