@@ -115,7 +115,7 @@ Public Class ScriptTask
         End Try
     End Sub
 
-    Public Function Execute(ParamArray args As MutableTuple(Of String, Object)()) As Boolean
+    Public Function Execute(ParamArray args As Global.System.MutableTuple(Of String, Object)()) As Boolean
         Try
             ' Arguments are merged into Parameters first, so they persist for later calls even
             ' when this call returns False.
@@ -127,7 +127,7 @@ Public Class ScriptTask
                 ScriptScope = Engine.CreateScriptSourceFromString(Me.Script)
                 CompiledCode = ScriptScope.Compile(New CompilationErrorListener(Me, AddressOf OnCompilationFailed))
             End If
-            For Each arg As MutableTuple(Of String, Object) In args
+            For Each arg As Global.System.MutableTuple(Of String, Object) In args
                 ' Globals belong to the shared engine's runtime, so these values stay visible
                 ' to other tasks that use the same engine.
                 CompiledCode.Engine.Runtime.Globals.SetVariable(arg.Item1, arg.Item2)
@@ -143,7 +143,7 @@ Public Class ScriptTask
         End Try
     End Function
 
-    Public Function Execute(expression As String, ParamArray args As MutableTuple(Of String, Object)()) As Boolean
+    Public Function Execute(expression As String, ParamArray args As Global.System.MutableTuple(Of String, Object)()) As Boolean
         Try
             args = Me.MergeArgs(args)
             ' The Catch below handles these argument errors, so they surface as OnRuntimeError
@@ -165,7 +165,7 @@ Public Class ScriptTask
                 Throw New ArgumentException("Null or empty expression to execute.")
             End If
 
-            For Each arg As MutableTuple(Of String, Object) In args
+            For Each arg As Global.System.MutableTuple(Of String, Object) In args
                 CompiledCode.Engine.Runtime.Globals.SetVariable(arg.Item1, arg.Item2)
             Next
             Me.Result = CompiledCode.Execute()
@@ -185,17 +185,17 @@ Public Class ScriptTask
     ''' Same-named arguments overwrite stored parameters. The returned array holds every stored
     ''' parameter, not just the ones passed in.
     ''' </summary>
-    Private Function MergeArgs(args As MutableTuple(Of String, Object)()) As MutableTuple(Of String, Object)()
-        For Each arg As MutableTuple(Of String, Object) In args
+    Private Function MergeArgs(args As Global.System.MutableTuple(Of String, Object)()) As Global.System.MutableTuple(Of String, Object)()
+        For Each arg As Global.System.MutableTuple(Of String, Object) In args
             If Me.Parameters.ContainsKey(arg.Item1) Then
                 Me.Parameters(arg.Item1) = arg.Item2
             Else
                 Me.Parameters.Add(arg.Item1, arg.Item2)
             End If
         Next
-        Dim margs As List(Of MutableTuple(Of String, Object)) = New List(Of MutableTuple(Of String, Object))
+        Dim margs As List(Of Global.System.MutableTuple(Of String, Object)) = New List(Of Global.System.MutableTuple(Of String, Object))
         For Each pair In Me.Parameters
-            margs.Add(New MutableTuple(Of String, Object)(pair.Key, pair.Value))
+            margs.Add(New Global.System.MutableTuple(Of String, Object)(pair.Key, pair.Value))
         Next
         Return margs.ToArray
     End Function
