@@ -135,8 +135,8 @@ Public NotInheritable Class Tracer
         With stackinfo
             sb.AppendLine("Message: " & message)
             ' Explicit caller details take priority over what the stack frame reports.
-            sb.AppendLine("Function: " & (If(memberName, stackinfo.Item1)))
-            sb.AppendLine("Source: " & (If(sourcefilePath, stackinfo.Item2)))
+            sb.AppendLine("Function: " & (If(memberName, stackinfo.Item2)))
+            sb.AppendLine("Source: " & (If(sourcefilePath, stackinfo.Item1)))
             sb.AppendLine("Line: " & (If(sourceLineNumber, stackinfo.Item3)))
         End With
         Log.Add(New MutableTuple(Of DateTime, String)(DateTime.Now, sb.ToString().Trim()))
@@ -183,7 +183,7 @@ Public NotInheritable Class Tracer
             Dim d() As Byte = Me.GetData()
             Dim args As String = Environment.GetCommandLineArgs()(0)
             Dim dirPath As String = System.IO.Path.GetDirectoryName(args)
-            Dim path As String = IO.Path.Combine(dirPath, Date.Now.ToBinary.ToString + ".xml")
+            Dim path As String = System.IO.Path.Combine(dirPath, Date.Now.ToBinary.ToString + ".xml")
             System.IO.File.WriteAllBytes(path, d)
             ' After disposal Log is Nothing, so TraceMessage, Flush and GetData can no longer be
             ' used on this instance.

@@ -48,6 +48,15 @@ Namespace Messaging
         WM_USER_RESERVED3 = &H403
         WM_USER_RESERVED4 = &H404
 
+        KeyDown = WM_KEYDOWN
+        KeyUp = WM_KEYUP
+        MouseMove = WM_MOUSEMOVE
+        MouseLeftDown = WM_LBUTTONDOWN
+        MouseLeftUp = WM_LBUTTONUP
+        MouseRightDown = WM_RBUTTONDOWN
+        MouseRightUp = WM_RBUTTONUP
+        MouseWheel = WM_MOUSEWHEEL
+
     End Enum
 
     ''' <summary>

@@ -11,7 +11,7 @@ Namespace Threading
     Public NotInheritable Class Thread
         Implements IMessageQueue
 
-        Public Property ThreadID As Integer
+        Public Property ThreadID As Integer Implements IMessageQueue.ThreadID
 
         Public Property Task As Task
 
@@ -22,6 +22,12 @@ Namespace Threading
         Private ReadOnly Property MessageQueue As ConcurrentQueue(Of Message) Implements IMessageQueue.MessageQueue
             Get
                 Return m_threadMessageQueue
+            End Get
+        End Property
+
+        Private ReadOnly Property IMessageQueue_Thread As Thread Implements IMessageQueue.Thread
+            Get
+                Return Me
             End Get
         End Property
 
@@ -47,7 +53,7 @@ Namespace Threading
         Public Sub New(start As Action(Of Object), state As Object)
             m_parameter = Nothing
             m_parameter = state
-            Task = New Task(start, m_parameter)
+            Task = New Task(Sub(s) start(m_parameter), m_parameter)
             ThreadID = Task.Id
             ThreadPool.ThreadPool.TryAdd(ThreadID, Me)
         End Sub
@@ -71,7 +77,8 @@ Namespace Threading
         End Sub
 
         Public Sub Start(state As Object)
-            Task.Start(DirectCast(state, System.Threading.Tasks.TaskScheduler))
+            m_parameter = state
+            Task.Start()
         End Sub
 
         Public Shared Function FromThread(tid As Integer) As Thread
@@ -120,6 +127,7 @@ Namespace Threading
             Catch ex As Exception
                 Return False
             End Try
+            DirectCast(th, IMessageQueue).MessageQueue.Enqueue(m)
             For Each i As MessageFilter In GetFilters(Function(item)
                                                           Dim l As Boolean = False
                                                           If CheckFlag(FilterFlag, MessageFilterFlag.KeyMessage) Then
