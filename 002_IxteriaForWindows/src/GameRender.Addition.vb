@@ -207,10 +207,10 @@ Partial Public Class GameRender
     ''' </summary>
     Sub LoadAllTexutres()
 
-        Dim texturesList As List(Of String) = g_fileStorage.GetFiles(GameContentRoot & "\Images")
+        Dim texturesList As List(Of String) = g_fileStorage.GetFiles(Path.Combine(GameContentRoot, "Images"))
 
         For Each assetName As String In From texture As String In texturesList Where texture.ToLower.EndsWith(".xnb")
-            assetName = "Images\" & assetName
+            assetName = Path.Combine("Images", assetName)
             Textures.Add(Path.GetFileNameWithoutExtension(assetName),
                          m_contentManager.LoadTexture2D(assetName))
         Next
@@ -219,10 +219,10 @@ Partial Public Class GameRender
     ''' Same rules as textures: .xnb only, keyed by bare file name, a repeated name throws.
     ''' </summary>
     Sub LoadAllFonts()
-        Dim fontsList As List(Of String) = g_fileStorage.GetFiles(GameContentRoot & "\Fonts")
+        Dim fontsList As List(Of String) = g_fileStorage.GetFiles(Path.Combine(GameContentRoot, "Fonts"))
 
         For Each assetName As String In From font As String In fontsList Where font.ToLower.EndsWith(".xnb")
-            assetName = "Fonts\" & assetName
+            assetName = Path.Combine("Fonts", assetName)
             Fonts.Add(Path.GetFileNameWithoutExtension(assetName), m_contentManager.LoadSpriteFont(assetName))
         Next
     End Sub
@@ -230,10 +230,10 @@ Partial Public Class GameRender
     ''' Same rules as textures: .xnb only, keyed by bare file name, a repeated name throws.
     ''' </summary>
     Sub LoadAllAudios()
-        Dim audiosList As List(Of String) = g_fileStorage.GetFiles(GameContentRoot & "\Audios")
+        Dim audiosList As List(Of String) = g_fileStorage.GetFiles(Path.Combine(GameContentRoot, "Audios"))
 
         For Each assetName As String In From audio As String In audiosList Where audio.ToLower.EndsWith(".xnb")
-            assetName = "Audios\" & assetName
+            assetName = Path.Combine("Audios", assetName)
             Audios.Add(Path.GetFileNameWithoutExtension(assetName), m_contentManager.LoadAudio(assetName))
         Next
     End Sub
@@ -244,7 +244,7 @@ Partial Public Class GameRender
     Sub LoadAllPages()
         Try
             Dim scriptsList As List(Of String) =
-                            g_fileStorage.GetFiles(GameContentRoot & "\Pages").Where(Function(item) item.ToLower.EndsWith(".rb")).ToList
+                            g_fileStorage.GetFiles(Path.Combine(GameContentRoot, "Pages")).Where(Function(item) item.ToLower.EndsWith(".rb")).ToList
             Dim runtimeError As EventHandler(Of RuntimeErrorEventArgs) = AddressOf ScriptTask_OnRuntimeError
             Dim compilationError As EventHandler(Of CompilationErrorEventArgs) = AddressOf ScriptTask_OnCompilationFailed
             For Each assetName As String In scriptsList
@@ -274,12 +274,12 @@ Partial Public Class GameRender
                                 Effects.Add(item.Name, i)
                             End Sub)
 
-        Dim effectsList As List(Of String) = g_fileStorage.GetFiles(GameContentRoot & "\Effects")
+        Dim effectsList As List(Of String) = g_fileStorage.GetFiles(Path.Combine(GameContentRoot, "Effects"))
 
         ' Compiled effect files share the dictionary with the built-in effects, so a file named
         ' like a built-in type makes Add throw.
         For Each assetName As String In From effect As String In effectsList Where effect.ToLower.EndsWith(".xnb")
-            assetName = "Effects\" & assetName
+            assetName = Path.Combine("Effects", assetName)
             Effects.Add(Path.GetFileNameWithoutExtension(assetName), _
                         New EffectBase(Me, m_contentManager.Load(Of Effect)(assetName)))
         Next
