@@ -51,9 +51,12 @@ Namespace Microsoft.Xna.Framework.Content
             Return DirectCast(asset, T)
         End Function
 
-        ''' <summary>RootDirectory\assetName.xnb; a missing file throws ContentLoadException.</summary>
+        ''' <summary>
+        ''' RootDirectory\assetName.xnb (either slash separates folders); a missing file throws
+        ''' ContentLoadException.
+        ''' </summary>
         Protected Overridable Function OpenStream(assetName As String) As Stream
-            Dim path = IO.Path.Combine(RootDirectory, assetName & ".xnb")
+            Dim path = IO.Path.Combine(RootDirectory, assetName & ".xnb").Replace("\"c, IO.Path.DirectorySeparatorChar)
             Try
                 Return File.OpenRead(path)
             Catch ex As Exception When TypeOf ex Is FileNotFoundException OrElse TypeOf ex Is DirectoryNotFoundException

@@ -238,14 +238,33 @@ Namespace Microsoft.Xna.Framework
         End Sub
 
         Public Sub New(totalGameTime As TimeSpan, elapsedGameTime As TimeSpan, isRunningSlowly As Boolean)
-            Me.TotalGameTime = totalGameTime
-            Me.ElapsedGameTime = elapsedGameTime
-            Me.IsRunningSlowly = isRunningSlowly
+            m_totalGameTime = totalGameTime
+            m_elapsedGameTime = elapsedGameTime
+            m_isRunningSlowly = isRunningSlowly
         End Sub
 
-        Public Property TotalGameTime As TimeSpan
-        Public Property ElapsedGameTime As TimeSpan
-        Public Property IsRunningSlowly As Boolean
+        Private ReadOnly m_totalGameTime As TimeSpan
+        Private ReadOnly m_elapsedGameTime As TimeSpan
+        Private ReadOnly m_isRunningSlowly As Boolean
+
+        Public ReadOnly Property TotalGameTime As TimeSpan
+            Get
+                Return m_totalGameTime
+            End Get
+        End Property
+
+        Public ReadOnly Property ElapsedGameTime As TimeSpan
+            Get
+                Return m_elapsedGameTime
+            End Get
+        End Property
+
+        ''' <summary>True when the loop had to run more than one update to catch up.</summary>
+        Public ReadOnly Property IsRunningSlowly As Boolean
+            Get
+                Return m_isRunningSlowly
+            End Get
+        End Property
     End Class
 
     Public Interface IGameComponent
