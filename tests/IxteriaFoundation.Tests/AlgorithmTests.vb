@@ -1,4 +1,29 @@
+Imports Ixteria.Foundation.Algorithm
+Imports Microsoft.Xna.Framework
+Imports Microsoft.Xna.Framework.Graphics
+
 Public Class AlgorithmTests
+
+    <Fact>
+    Public Sub Image_AlphaTextureIsOpaqueWhiteAndScalesToANewTexture()
+        Using game As New Game()
+            Dim graphics As New GraphicsDeviceManager(game)
+            graphics.ApplyChanges()
+            Dim alpha = Image.GetAlphaTexture(game.GraphicsDevice, New Vector2(4, 2))
+            Assert.Equal(4, alpha.Width)
+            Assert.Equal(2, alpha.Height)
+
+            ' The extension form, as the resource textures use it.
+            Dim scaled = alpha.Scale(8, 6)
+            Assert.NotSame(alpha, scaled)
+            Assert.Same(game.GraphicsDevice, scaled.GraphicsDevice)
+            Assert.Equal(8, scaled.Width)
+            Assert.Equal(6, scaled.Height)
+            Dim pixels(8 * 6 - 1) As Color
+            scaled.GetData(pixels)
+            Assert.Equal(Color.White, pixels(3 * 8 + 4))
+        End Using
+    End Sub
 
     <Fact>
     Public Sub RandomBetween_StaysFromMinUpToMax()

@@ -80,7 +80,7 @@ Public Class IsolatedFileStorageGameDirectory
     End Function
 
     Public Overrides Function GetDirectories(relativePath As String) As List(Of String)
-        Return IsolatedStorageFile.GetDirectoryNames(relativePath).ToList
+        Return IsolatedStorageFile.GetDirectoryNames(Path.Combine(relativePath, "*.*")).ToList
     End Function
 
     Public Overrides Function GetFiles() As List(Of String)

@@ -53,13 +53,13 @@ Namespace Runtime.Serialization
             Select Case Type
                 Case SerializationType.XML
                     Dim s As New System.Xml.Serialization.XmlSerializer(GetType(T))
-                    Return s.Deserialize(stream).GenericCast(Of T)()
+                    Return ModuleTypeSystem.GenericCast(Of Object, T)(s.Deserialize(stream))
                 Case SerializationType.Binary
                     Dim b As New BinaryFormatter
                     Return b.Deserialize(stream)
                 Case SerializationType.Json
                     Dim s As New DataContractJsonSerializer(GetType(T))
-                    Return s.ReadObject(stream).GenericCast(Of T)()
+                    Return ModuleTypeSystem.GenericCast(Of Object, T)(s.ReadObject(stream))
                 Case Else
                     Throw New ArgumentException("Invalid serialization type.")
             End Select
