@@ -42,7 +42,7 @@ Public Class AudioObject
             Dim nt As New Thread(Sub(obj As Object)
                                      Try
 
-                                         Dim ss As Tuple(Of Int32, SoundEffectInstance) = obj
+                                         Dim ss As MutableTuple(Of Int32, Object, Boolean) = obj
                                          Dim s As SoundEffectInstance = ss.Item2
                                          s.IsLooped = isLoop
                                          s.Volume = vol

@@ -54,6 +54,7 @@ Public Class FontObject
         If Me.IsLoaded Then Return True
 
         Me.Font = g.Content.Load(Of SpriteFont)(Me.FileName)
+        Me.IsLoaded = True
         Return True
     End Function
 

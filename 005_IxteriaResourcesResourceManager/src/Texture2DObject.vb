@@ -88,17 +88,17 @@ Public Class Texture2DObject
                 ' Vector2.Zero.
                 Return New Vector2((Texture.Width \ 2), (Texture.Height \ 2))
             Case AnchorPoint.LeftLower
-                Return New Vector2(0, Texture.Width)
+                Return New Vector2(0, Texture.Height)
             Case AnchorPoint.LeftMiddle
-                Return New Vector2(0, (Texture.Width \ 2))
+                Return New Vector2(0, (Texture.Height \ 2))
             Case AnchorPoint.LeftUpper
                 Return New Vector2(0, 0)
             Case AnchorPoint.RightLower
-                Return New Vector2(Texture.Height, Texture.Width)
+                Return New Vector2(Texture.Width, Texture.Height)
             Case AnchorPoint.RightMiddle
-                Return New Vector2(Texture.Height, (Texture.Width \ 2))
+                Return New Vector2(Texture.Width, (Texture.Height \ 2))
             Case AnchorPoint.RightUpper
-                Return New Vector2(Texture.Height, 0)
+                Return New Vector2(Texture.Width, 0)
         End Select
     End Function
 
