@@ -42,8 +42,8 @@ Namespace GamePackage
                     If PhysicalStorage.DirectoryExists(GameContentRoot) Then
                         AnalyzeConfigurationFile()
                         Exit While
-                    Else
-                        ExtractGamePackage(gamePackageFileName)
+                    ElseIf Not ExtractGamePackage(gamePackageFileName) Then
+                        Throw New IOException(String.Format("Game package {0} could not be extracted.", gamePackageFileName))
                     End If
                 End While
             Else

@@ -88,7 +88,7 @@ Namespace GamePackage
 
                 Me.PhysicalStorage.CreateDirectory(GameContentRoot)
 
-                ZipConstants.DefaultCodePage = 936
+                ZipStrings.CodePage = 936
 
                 Using zipStream As Zip.ZipInputStream = New Zip.ZipInputStream(packageStream)
                     Using entryReader As New BinaryReader(zipStream)
@@ -116,6 +116,8 @@ Namespace GamePackage
                                 Continue While
                             End If
 
+                            ' A zip need not hold entries for its folders, so the file's folder is made first.
+                            PhysicalStorage.CreateDirectory(entryFileName.Remove(entryFileName.LastIndexOf("\"c)))
                             Using outputStream As Stream = Me.PhysicalStorage.OpenFile(entryFileName, Foundation.IO.FileMode.CreateNew, FileAccess.ReadWrite)
                                 Using m_fsWriterStream As BinaryWriter = New BinaryWriter(outputStream)
                                     Dim returnValue As Integer = 2048

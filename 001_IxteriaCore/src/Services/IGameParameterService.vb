@@ -12,6 +12,14 @@ Namespace Services
 
     Public Interface IGameParameterService
 
+        Property Name As String
+        Property Author As String
+        Property WindowHeight As Integer
+        Property WindowWidth As Integer
+        Property GameContentRoot As String
+        Property GlobalStatus As Dictionary(Of String, Object)
+        ReadOnly Property Game As Game
+
         Property LastScreenShot As RenderTarget2D
 
         Property GPUAccelerationEnabled As Boolean
