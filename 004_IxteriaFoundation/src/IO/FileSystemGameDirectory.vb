@@ -23,13 +23,20 @@ Public Class FileSystemGameDirectory
     End Sub
 
     ''' <summary>
+    ''' PhysicalPath combined with relativePath, whose "\" separators are read as this system's own.
+    ''' </summary>
+    Private Function Combine(relativePath As String) As String
+        Return Path.Combine(PhysicalPath, relativePath.Replace("\"c, Path.DirectorySeparatorChar))
+    End Function
+
+    ''' <summary>
     ''' Create Directory.
     ''' </summary>
     ''' <param name="relativePath"></param>
     ''' <returns></returns>
     Public Overrides Function CreateDirectory(relativePath As String) As Boolean
         Try
-            Dim info As New DirectoryInfo(Path.Combine(PhysicalPath, relativePath))
+            Dim info As New DirectoryInfo(Combine(relativePath))
             ' Creating a directory that already exists does nothing, so this still returns True.
             info.Create()
             Return True
@@ -45,7 +52,7 @@ Public Class FileSystemGameDirectory
     ''' <param name="recursive"></param>
     ''' <returns></returns>
     Public Overrides Function DeleteDirectory(relativePath As String, Optional recursive As Boolean = False) As Boolean
-        Dim info As New DirectoryInfo(Path.Combine(PhysicalPath, relativePath))
+        Dim info As New DirectoryInfo(Combine(relativePath))
         Try
             ' With recursive False, a directory that still has contents throws and the call
             ' returns False.
@@ -62,7 +69,7 @@ Public Class FileSystemGameDirectory
     ''' <param name="relativePath"></param>
     ''' <returns></returns>
     Public Overrides Function DeleteFile(relativePath As String) As Boolean
-        Dim info As New FileInfo(Path.Combine(PhysicalPath, relativePath))
+        Dim info As New FileInfo(Combine(relativePath))
         Try
             ' Deleting a file that does not exist does not throw, so a missing file also returns
             ' True.
@@ -79,7 +86,7 @@ Public Class FileSystemGameDirectory
     ''' <param name="relativePath"></param>
     ''' <returns></returns>
     Public Overrides Function DirectoryExists(relativePath As String) As Boolean
-        Dim info As New DirectoryInfo(Path.Combine(PhysicalPath, relativePath))
+        Dim info As New DirectoryInfo(Combine(relativePath))
         Return info.Exists
     End Function
 
@@ -89,7 +96,7 @@ Public Class FileSystemGameDirectory
     ''' <param name="relativePath"></param>
     ''' <returns></returns>
     Public Overrides Function FileExists(relativePath As String) As Boolean
-        Dim info As New FileInfo(Path.Combine(PhysicalPath, relativePath))
+        Dim info As New FileInfo(Combine(relativePath))
         Return info.Exists
     End Function
 
@@ -108,7 +115,7 @@ Public Class FileSystemGameDirectory
     ''' <returns></returns>
     Public Overrides Function GetDirectories(relativePath As String) As System.Collections.Generic.List(Of String)
 
-        Dim info As New DirectoryInfo(Path.Combine(PhysicalPath, relativePath))
+        Dim info As New DirectoryInfo(Combine(relativePath))
         ' A missing directory throws rather than returning an empty list.
         Return info.GetDirectories.Select(Function(item) item.Name).ToList
     End Function
@@ -127,7 +134,7 @@ Public Class FileSystemGameDirectory
     ''' <param name="relativePath"></param>
     ''' <returns></returns>
     Public Overrides Function GetFiles(relativePath As String) As System.Collections.Generic.List(Of String)
-        Dim info As New DirectoryInfo(Path.Combine(PhysicalPath, relativePath))
+        Dim info As New DirectoryInfo(Combine(relativePath))
         Return info.GetFiles.Select(Function(item) item.Name).ToList
     End Function
 
@@ -139,7 +146,7 @@ Public Class FileSystemGameDirectory
     ''' <param name="fileAccess"></param>
     ''' <returns></returns>
     Public Overrides Function OpenFile(relativePath As String, mode As FileMode, Optional fileAccess As FileAccess = System.IO.FileAccess.ReadWrite) As System.IO.Stream
-        Dim info As New FileInfo(Path.Combine(PhysicalPath, relativePath))
+        Dim info As New FileInfo(Combine(relativePath))
         ' Errors propagate here, unlike the create and delete methods. FileShare.Read lets others
         ' read but not write while the stream is open; the caller owns the stream and must dispose
         ' it.
