@@ -35,15 +35,16 @@ Public Class ScriptTaskTests
             "    end" & vbLf &
             "  end" & vbLf &
             "end" & vbLf)
-        Dim game As New Microsoft.Xna.Framework.Game()
         Dim task As New ScriptTask("GameLoop.rb", "")
 
         task.LoadScriptFromGameDirectory("GameLoop.rb", New FileSystemGameDirectory(root))
         task.LoadAssembly(GetType(BasicGameLoopGameComponent).Assembly)
 
-        Assert.True(task.Execute("gl = GameLoop.new(MyGame)" & vbCrLf & "gl", Arg("MyGame", game)))
-        Dim gameLoop = Assert.IsAssignableFrom(Of BasicGameLoopGameComponent)(task.Result)
-        Assert.Same(game, gameLoop.Game)
+        Using game As New Microsoft.Xna.Framework.Game()
+            Assert.True(task.Execute("gl = GameLoop.new(MyGame)" & vbCrLf & "gl", Arg("MyGame", game)))
+            Dim gameLoop = Assert.IsAssignableFrom(Of BasicGameLoopGameComponent)(task.Result)
+            Assert.Same(game, gameLoop.Game)
+        End Using
         Directory.Delete(root, True)
     End Sub
 
