@@ -14,6 +14,7 @@ Namespace IronRuby.Runtime
         Private ReadOnly m_options As IDictionary(Of String, Object)
         Private ReadOnly m_classes As New Dictionary(Of String, Type)
         Private m_module As ModuleBuilder
+        Private m_emitted As Integer
 
         Public Sub New(manager As ScriptDomainManager, options As IDictionary(Of String, Object))
             MyBase.New(manager)
@@ -77,7 +78,8 @@ Namespace IronRuby.Runtime
                 m_module = AssemblyBuilder.DefineDynamicAssembly(New AssemblyName("IronRuby.ScriptClasses"),
                     AssemblyBuilderAccess.Run).DefineDynamicModule("IronRuby.ScriptClasses")
             End If
-            Dim tb = m_module.DefineType(name & "$" & (m_classes.Count + 1), TypeAttributes.Public Or TypeAttributes.Class, baseType)
+            m_emitted += 1
+            Dim tb = m_module.DefineType(name & "$" & m_emitted, TypeAttributes.Public Or TypeAttributes.Class, baseType)
             Const instanceMembers = BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic
             For Each ctor In baseType.GetConstructors(instanceMembers).Where(Function(c) Not c.IsPrivate AndAlso Not c.IsAssembly)
                 Dim types = ctor.GetParameters().Select(Function(p) p.ParameterType).ToArray()
