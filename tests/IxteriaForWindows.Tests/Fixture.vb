@@ -45,6 +45,19 @@ Friend Module Fixture
         Return dir
     End Function
 
+    ''' <summary>
+    ''' A package holding only its configuration, with this name.
+    ''' </summary>
+    Function ConfigurationOnlyPackage(gameName As String) As MemoryStream
+        Dim result As New MemoryStream()
+        Using archive As New ZipArchive(result, ZipArchiveMode.Create, True)
+            Using writer As New StreamWriter(archive.CreateEntry("Configuration.xml").Open())
+                writer.Write("<Game><Name>" & gameName & "</Name></Game>")
+            End Using
+        End Using
+        Return result
+    End Function
+
     Sub AddZip(dir As String, name As String, content As MemoryStream)
         File.WriteAllBytes(Path.Combine(dir, name), content.ToArray())
     End Sub

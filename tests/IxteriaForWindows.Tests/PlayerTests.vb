@@ -11,18 +11,19 @@ Public Class PlayerTests
     Public Sub GetGames_ListsEachGameOnce_AndSkipsABrokenPackage()
         Dim dir = NewGamesFolder()
         AddZip(dir, "Lakeside.zip", SamplePackage())
+        AddZip(dir, "Harbor.zip", ConfigurationOnlyPackage("Harbor Lights"))
         AddZip(dir, "Broken.zip", New MemoryStream(New Byte() {1, 2, 3, 4}))
 
         ' First start: the zip is unpacked beside itself.
         Dim games = GetGames()
-        Assert.Equal({"Lakeside Story"}, games.Select(Function(g) g.Name))
+        Assert.Equal({"Harbor Lights", "Lakeside Story"}, games.Select(Function(g) g.Name).OrderBy(Function(n) n))
         Assert.True(File.Exists(Path.Combine(dir, "Lakeside", "GameLoop.rb")))
         games.ForEach(Sub(g) g.Dispose())
 
         ' Later starts: the folder and its zip are one game.
         games = GetGames()
-        Assert.Equal({"Lakeside Story"}, games.Select(Function(g) g.Name))
-        Assert.Equal("Lakeside", games(0).GameContentRoot)
+        Assert.Equal({"Harbor Lights", "Lakeside Story"}, games.Select(Function(g) g.Name).OrderBy(Function(n) n))
+        Assert.Equal({"Harbor", "Lakeside"}, games.Select(Function(g) g.GameContentRoot).OrderBy(Function(n) n))
         games.ForEach(Sub(g) g.Dispose())
     End Sub
 
