@@ -34,7 +34,12 @@ Public Class FormGameChooser
         GameName = g_gameList(0).Name
     End Sub
 
+    Private m_closing As Boolean
+
     Private Sub FormGameChooser_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+        ' Application.Exit below raises FormClosing again; Mono's Exit does not stop that itself.
+        If m_closing Then Return
+        m_closing = True
         ' Errors during the fade are ignored so Application.Exit is still reached.
         On Error Resume Next
         ' Eleven steps of 0.1 with 100 ms sleeps, so closing blocks the UI thread for about a
