@@ -53,6 +53,12 @@ Namespace Controls
         Private m_initialized As Boolean
         Private m_isMouseOver As Boolean
         Private m_disposed As Boolean
+        ''' <summary>
+        ''' The element that took the last left click, and that click's message, which every
+        ''' element under the pointer is handed in turn.
+        ''' </summary>
+        Private Shared s_focused As UIElementBase
+        Private Shared s_lastClick As Message
 
 #End Region
 
@@ -391,6 +397,7 @@ Namespace Controls
             If Not m_disposed AndAlso disposing Then
                 If SafeNativeMethods IsNot Nothing Then SafeNativeMethods.UnRegisterWindowClass(Me)
                 Parent = Nothing
+                If s_focused Is Me Then s_focused = Nothing
             End If
             m_disposed = True
         End Sub
@@ -400,9 +407,10 @@ Namespace Controls
 #Region "Messages"
 
         ''' <summary>
-        ''' Turns an input message into this element's events when the pointer is over it. The
-        ''' game tries the deepest elements first; returning e.Handled lets an unhandled message go
-        ''' on to the elements below, such as the parent.
+        ''' Turns an input message into this element's events: mouse messages when the pointer is
+        ''' over it, key messages when it has the focus. The game tries the deepest elements first;
+        ''' returning e.Handled lets an unhandled message go on to the elements below, such as the
+        ''' parent.
         ''' </summary>
         Public Overridable Function WndProc(ByRef m As Message) As Boolean Implements IMessageFilter.WndProc
             If Not IsActive OrElse Not IsInputEnabled() Then Return False
@@ -410,7 +418,7 @@ Namespace Controls
             Dim inside As Boolean = AbsoluteBounds.Contains(m.Pt)
             Select Case m.Message
                 Case MessageType.WM_KEYDOWN, MessageType.WM_KEYUP
-                    If Not inside Then Return False
+                    If Not TakesKeys(inside) Then Return False
                     Dim k As New KeyboradInputEventArgs(m.Message, Keyboard.GetState(), cpi)
                     Dim keys = If(cpi IsNot Nothing, TryCast(cpi.NewValue, Keys()), Nothing)
                     If keys IsNot Nothing AndAlso keys.Length > 0 Then k.KeyValue = keys(0)
@@ -436,6 +444,12 @@ Namespace Controls
                         Case MessageType.WM_MOUSEMOVE
                             RaiseEvent MouseMove(Me, e)
                         Case MessageType.WM_LBUTTONDOWN
+                            ' The first element to get the click, the deepest under the pointer,
+                            ' takes the focus.
+                            If s_lastClick IsNot m Then
+                                s_lastClick = m
+                                s_focused = Me
+                            End If
                             RaiseEvent MouseLeftButtonDown(Me, e)
                         Case MessageType.WM_LBUTTONUP
                             RaiseEvent MouseLeftButtonUp(Me, e)
@@ -450,6 +464,15 @@ Namespace Controls
                     Return e.Handled
             End Select
             Return False
+        End Function
+
+        ''' <summary>
+        ''' Keys go to the focused element and on up to its ancestors, while it is on an active
+        ''' page; without one, to the elements under the pointer.
+        ''' </summary>
+        Private Function TakesKeys(inside As Boolean) As Boolean
+            If s_focused Is Nothing OrElse Not s_focused.IsActive Then Return inside
+            Return IsSubControl(s_focused)
         End Function
 
         ''' <summary>
