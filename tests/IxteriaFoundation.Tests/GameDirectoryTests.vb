@@ -38,4 +38,23 @@ Public Class GameDirectoryTests
         dir.DeleteDirectory(prefix)
     End Sub
 
+    <Fact>
+    Public Sub FileSystemGameDirectory_ReadsWindowsPaths()
+        ' Game packages name their files as on Windows: "\" separators and any case.
+        Dim root = Path.Combine(Path.GetTempPath(), "ixteria-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Path.Combine(root, "Game", "Pages"))
+        File.WriteAllText(Path.Combine(root, "Game", "Pages", "Title.xaml"), "<Page/>")
+        Dim dir As New FileSystemGameDirectory(root)
+
+        Assert.True(dir.FileExists("game\pages\title.xaml"))
+        Assert.Equal({"Title.xaml"}, dir.GetFiles("Game\Pages"))
+        Using reader As New StreamReader(dir.OpenFile("Game\PAGES\Title.xaml", FileMode.Open, FileAccess.Read))
+            Assert.Equal("<Page/>", reader.ReadToEnd())
+        End Using
+        Assert.True(dir.CreateDirectory("Game\Saves\Slot"))
+        Assert.True(Directory.Exists(Path.Combine(root, "Game", "Saves", "Slot")))
+        Assert.False(dir.FileExists("Game\Pages\Missing.xaml"))
+        Directory.Delete(root, True)
+    End Sub
+
 End Class

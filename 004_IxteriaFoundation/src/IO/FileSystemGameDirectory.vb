@@ -23,10 +23,21 @@ Public Class FileSystemGameDirectory
     End Sub
 
     ''' <summary>
-    ''' PhysicalPath combined with relativePath, whose "\" separators are read as this system's own.
+    ''' PhysicalPath combined with relativePath as Windows reads it: "\" separates names, and a name that
+    ''' doesn't exist as written matches an existing one that differs only in case.
     ''' </summary>
     Private Function Combine(relativePath As String) As String
-        Return Path.Combine(PhysicalPath, relativePath.Replace("\"c, Path.DirectorySeparatorChar))
+        Dim result As String = Path.Combine(PhysicalPath, relativePath.Replace("\"c, Path.DirectorySeparatorChar))
+        If File.Exists(result) OrElse Directory.Exists(result) OrElse Path.IsPathRooted(relativePath) Then Return result
+        result = PhysicalPath
+        For Each part As String In relativePath.Split("\"c, "/"c).Where(Function(p) p <> "")
+            Dim entry As String = Path.Combine(result, part)
+            If Directory.Exists(result) AndAlso Not (File.Exists(entry) OrElse Directory.Exists(entry)) Then
+                entry = If(Directory.EnumerateFileSystemEntries(result).FirstOrDefault(Function(e) String.Equals(Path.GetFileName(e), part, StringComparison.OrdinalIgnoreCase)), entry)
+            End If
+            result = entry
+        Next
+        Return result
     End Function
 
     ''' <summary>
