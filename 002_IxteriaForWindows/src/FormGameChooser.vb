@@ -34,7 +34,12 @@ Public Class FormGameChooser
         GameName = g_gameList(0).Name
     End Sub
 
+    Private m_closing As Boolean
+
     Private Sub FormGameChooser_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+        ' Application.Exit below raises FormClosing again; Mono's Exit does not stop that itself.
+        If m_closing Then Return
+        m_closing = True
         ' Errors during the fade are ignored so Application.Exit is still reached.
         On Error Resume Next
         ' Eleven steps of 0.1 with 100 ms sleeps, so closing blocks the UI thread for about a
@@ -86,7 +91,7 @@ Public Class FormGameChooser
                                     Me.BeginInvoke(
                                         Sub()
                                             PB_Progress.Visible = False
-                                            StartGame(name)
+                                            StartGame(game.Name)
                                         End Sub
                                         )
                                     stm.Close()
@@ -119,11 +124,12 @@ Public Class FormGameChooser
     Private Sub DeleteToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles DeleteToolStripMenuItem.Click
         Dim l As ListBox = CMS.SourceControl
         GameName = l.SelectedItem.ToString
+        Dim root = g_gameList.First(Function(game) game.Name = GameName).GameContentRoot
         Dim folders = g_filestorage.GetDirectories()
         ' The confirmation appears only when a folder with this name exists.
-        If folders.Contains(GameName) AndAlso MessageBox.Show("Are you sure to delete this game?", "Warning", MessageBoxButtons.OKCancel, MessageBoxIcon.Warning) = System.Windows.Forms.DialogResult.OK Then
-            g_filestorage.DeleteDirectory(GameName, True)
-            g_filestorage.DeleteFile(GameName + ".zip")
+        If folders.Contains(root) AndAlso MessageBox.Show("Are you sure to delete this game?", "Warning", MessageBoxButtons.OKCancel, MessageBoxIcon.Warning) = System.Windows.Forms.DialogResult.OK Then
+            g_filestorage.DeleteDirectory(root, True)
+            g_filestorage.DeleteFile(root + ".zip")
         End If
     End Sub
 
