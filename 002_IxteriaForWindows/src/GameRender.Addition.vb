@@ -207,7 +207,7 @@ Partial Public Class GameRender
     ''' </summary>
     Sub LoadAllTexutres()
 
-        Dim texturesList As List(Of String) = g_fileStorage.GetFiles(Path.Combine(GameContentRoot, "Images"))
+        Dim texturesList As List(Of String) = g_fileStorage.GetFiles(GameContentRoot & "\Images")
 
         For Each assetName As String In From texture As String In texturesList Where texture.ToLower.EndsWith(".xnb")
             assetName = Path.Combine("Images", assetName)
@@ -219,7 +219,7 @@ Partial Public Class GameRender
     ''' Same rules as textures: .xnb only, keyed by bare file name, a repeated name throws.
     ''' </summary>
     Sub LoadAllFonts()
-        Dim fontsList As List(Of String) = g_fileStorage.GetFiles(Path.Combine(GameContentRoot, "Fonts"))
+        Dim fontsList As List(Of String) = g_fileStorage.GetFiles(GameContentRoot & "\Fonts")
 
         For Each assetName As String In From font As String In fontsList Where font.ToLower.EndsWith(".xnb")
             assetName = Path.Combine("Fonts", assetName)
@@ -230,7 +230,7 @@ Partial Public Class GameRender
     ''' Same rules as textures: .xnb only, keyed by bare file name, a repeated name throws.
     ''' </summary>
     Sub LoadAllAudios()
-        Dim audiosList As List(Of String) = g_fileStorage.GetFiles(Path.Combine(GameContentRoot, "Audios"))
+        Dim audiosList As List(Of String) = g_fileStorage.GetFiles(GameContentRoot & "\Audios")
 
         For Each assetName As String In From audio As String In audiosList Where audio.ToLower.EndsWith(".xnb")
             assetName = Path.Combine("Audios", assetName)
@@ -244,7 +244,7 @@ Partial Public Class GameRender
     Sub LoadAllPages()
         Try
             Dim scriptsList As List(Of String) =
-                            g_fileStorage.GetFiles(Path.Combine(GameContentRoot, "Pages")).Where(Function(item) item.ToLower.EndsWith(".rb")).ToList
+                            g_fileStorage.GetFiles(GameContentRoot & "\Pages").Where(Function(item) item.ToLower.EndsWith(".rb")).ToList
             Dim runtimeError As EventHandler(Of RuntimeErrorEventArgs) = AddressOf ScriptTask_OnRuntimeError
             Dim compilationError As EventHandler(Of CompilationErrorEventArgs) = AddressOf ScriptTask_OnCompilationFailed
             For Each assetName As String In scriptsList
@@ -274,7 +274,7 @@ Partial Public Class GameRender
                                 Effects.Add(item.Name, i)
                             End Sub)
 
-        Dim effectsList As List(Of String) = g_fileStorage.GetFiles(Path.Combine(GameContentRoot, "Effects"))
+        Dim effectsList As List(Of String) = g_fileStorage.GetFiles(GameContentRoot & "\Effects")
 
         ' Compiled effect files share the dictionary with the built-in effects, so a file named
         ' like a built-in type makes Add throw.
