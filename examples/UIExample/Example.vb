@@ -1,0 +1,72 @@
+' README example for the UI library: the player's game window on the sample game, with the part its
+' game script would play done here, as on the IronRuby stand-in no script method body runs.
+Imports Ixteria.UI.Compoents
+Imports Ixteria.UI.Controls
+Imports Microsoft.Xna.Framework
+
+' The game's default log is named from the GuidAttribute of the loaded .exe, as for the player.
+<Assembly: System.Runtime.InteropServices.Guid("c18110f3-97ea-427a-8dd7-18266ae11763")>
+
+Module Example
+
+    Sub Main()
+        ' The player's own start-up (its log, the DownloadedGames folder beside the program) and game
+        ' list, then the game the chooser lists as "Lakeside Story", as GameThread starts it.
+        Program.Main()
+        g_gameList = GetGames()
+        g_gamePkg = GameThread.Find("Lakeside Story")
+        Dim game As New GameRender(g_gamePkg)
+        AddHandler game.Shown, AddressOf Game_Shown
+        ' Ends by disposing the game, which ends the process.
+        game.Run()
+    End Sub
+
+    ''' <summary>
+    ''' What GameLoop.rb's LoadContent does once the game has loaded, but for LoadAllEffect, which
+    ''' throws on this sample: it has no Effects folder.
+    ''' </summary>
+    Private Sub Game_Shown(sender As Object, e As EventArgs)
+        Dim game = DirectCast(sender, GameRender)
+        game.LoadAllTexutres()
+        game.LoadAllAudios()
+        game.RootFrame = New Frame(game)
+        game.LoadAllPages()
+        game.RootFrame.Navigation(game.Pages("Title"))
+        game.Components.Add(New TreePrinter(game))
+    End Sub
+
+    ''' <summary>
+    ''' Lets the game run a few frames, prints the shown page's control tree and exits the game.
+    ''' </summary>
+    Private Class TreePrinter
+        Inherits GameComponent
+
+        Private m_frames As Integer
+
+        Public Sub New(game As Game)
+            MyBase.New(game)
+        End Sub
+
+        Public Overrides Sub Update(gameTime As GameTime)
+            m_frames += 1
+            If m_frames = 5 Then
+                Print(DirectCast(Game, GameRender).RootFrame.Content, "")
+                Console.Out.Flush()
+                Game.Exit()
+            End If
+        End Sub
+
+        Private Sub Print(control As UIElementBase, indent As String)
+            Console.WriteLine("{0}{1} ""{2}"" {3}", indent, control.GetType().Name, control.Name, control.AbsoluteBounds)
+            If TypeOf control Is Label Then
+                For Each line In DirectCast(control, Label).VisibleLines
+                    Console.WriteLine("{0}  | {1}", indent, line)
+                Next
+            End If
+            For Each child In control.Children
+                Print(child, indent & "  ")
+            Next
+        End Sub
+    End Class
+
+End Module
