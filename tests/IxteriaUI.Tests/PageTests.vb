@@ -1,11 +1,92 @@
+Imports System.IO
+Imports System.Xml.Linq
+Imports Ixteria.UI.Controls
+Imports Ixteria.UI.Metadata
+Imports Ixteria.UI.Xaml
+Imports Microsoft.Xna.Framework
 Imports Xunit
 
-Public Class PageTests
-    <Fact>
-    Public Sub Smoke()
+''' <summary>
+''' The sample game, started with its title page laid out from the given XAML.
+''' </summary>
+Friend Module TitlePage
+    Function ShowTitle(xaml As String) As GameRender
         Dim game = SampleGame.Install()
+        WriteGameFile(Path.Combine("Pages", "Title.xaml"), xaml)
+        Return Show(game)
+    End Function
+
+    ''' <summary>
+    ''' Starts the game and does what GameLoop.rb's LoadContent does (the stand-in script language
+    ''' runs no method body): loads the package, builds the pages in a frame, shows the title.
+    ''' Effects are left out: the sample has no Effects folder, which LoadAllEffect needs.
+    ''' </summary>
+    Function Show(game As GameRender) As GameRender
         game.Start()
-        game.Frame()
-        Assert.NotNull(game.Pages)
+        game.LoadAllTexutres()
+        game.LoadAllAudios()
+        game.RootFrame = New Ixteria.UI.Compoents.Frame(game)
+        game.LoadAllPages()
+        game.RootFrame.Navigation(game.Pages("Title"))
+        Return game
+    End Function
+
+    Sub WriteGameFile(relativePath As String, text As String)
+        Dim file = Path.Combine(g_fileStorage.PhysicalPath, "Lakeside", relativePath)
+        Directory.CreateDirectory(Path.GetDirectoryName(file))
+        IO.File.WriteAllText(file, text)
+    End Sub
+
+    Function Control(Of T As UIElementBase)(game As GameRender, name As String) As T
+        Return DirectCast(game.Pages("Title").FindControl(name), T)
+    End Function
+End Module
+
+Public Class PageTests
+
+    <Fact>
+    Public Sub TitlePage_BuildsItsControlsFromItsXaml()
+        Dim game = ShowTitle("<Page>" &
+                             "<Image Name='Lake' Foreground='Images\Lake.xnb' Size='800, 600' Opacity='0.5' />" &
+                             "<Label Name='Heading' Location='40, 60' Size='300, 40' Text='Lakeside Story'>" &
+                             "<Label.TextStyle TextColor='255, 200, 0, 255' /></Label>" &
+                             "<ListBox Name='Saves' Location='40, 200' Size='200, 300' />" &
+                             "</Page>")
+        Dim page = game.Pages("Title")
+
+        Assert.Equal({"Lake", "Heading", "Saves"}, page.Children.Select(Function(c) c.Name))
+        Assert.Equal({GetType(Image), GetType(Label), GetType(ListBox)}, page.Children.Select(Function(c) c.GetType()))
+        Dim lake = DirectCast(page.Children(0), Image)
+        Assert.Equal(800, lake.Foreground.Texture.Width)
+        Assert.Equal(0.5F, lake.Opacity)
+        Dim heading = DirectCast(page.Children(1), Label)
+        Assert.Equal(New Vector2(40, 60), heading.Location)
+        Assert.Equal({"Lakeside Story"}, heading.VisibleLines)
+        ' The property element gives the label a style of its own, its colour in 0-255 channels.
+        Assert.Equal(New Color(255, 200, 0, 255), heading.TextStyle.TextColor)
+    End Sub
+
+    ''' <summary>
+    ''' A game's own page type, whose layout must give its heading.
+    ''' </summary>
+    Public Class ChapterPage
+        Inherits Page
+        Public Sub New(frame As Ixteria.UI.Compoents.Frame)
+            MyBase.New("Chapter", frame)
+        End Sub
+        <XamlAware(CanBeNull:=False)>
+        Public Property Heading As String
+    End Class
+
+    <Fact>
+    Public Sub Xaml_MandatoryProperty_IsAppliedWhenGiven_AndNamedWhenMissing()
+        Dim game = ShowTitle("<Page />")
+        Dim chapter As New ChapterPage(game.RootFrame)
+
+        chapter.LoadFromXaml(XElement.Parse("<ChapterPage Heading='Dawn'><Label Name='Mist' /></ChapterPage>"))
+        Assert.Equal("Dawn", chapter.Heading)
+        Assert.Equal("Mist", chapter.Children.Single().Name)
+        Dim ex = Assert.Throws(Of ArgumentException)(Sub() XamlReader.Load(XElement.Parse("<ChapterPage><Label /></ChapterPage>"), New ChapterPage(game.RootFrame), game))
+        Assert.Contains("Heading", ex.Message)
     End Sub
 End Class

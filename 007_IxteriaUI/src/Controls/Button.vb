@@ -38,10 +38,6 @@ Namespace Controls
         End Sub
 
 
-        ''' <summary>
-        ''' This overload does not create a style, so Style must be assigned before drawing or mouse
-        ''' events.
-        ''' </summary>
         Sub New(Name As String, Parent As UIElementBase, Optional StyleName As String = "Default")
             MyBase.New(Name, Parent)
             LoadStyle(StyleName)
@@ -82,8 +78,13 @@ Namespace Controls
         End Sub
 
 
+        ''' <summary>
+        ''' The named style, with the skin embedded in this library, as the parent-only constructor
+        ''' gives.
+        ''' </summary>
         Private Sub LoadStyle(StyleName As String)
-
+            Me.Style = New ButtonStyle(StyleName, Game)
+            Style.Skin = ResourceContentManager.LoadTexture2D("skin.xnb")
         End Sub
     End Class
 End Namespace

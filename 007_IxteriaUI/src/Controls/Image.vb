@@ -157,8 +157,7 @@ Namespace Controls
                     ' Changing Size later does not rescale; Foreground or SizeMode must be set
                     ' again.
                     If Not Size = Vector2.Zero Then
-                        _Foreground_Actual = New Texture2DObject(f.Name, f.FileName, Game)
-                        _Foreground_Actual.Texture = f.Scale(Size.X, Size.Y, False)
+                        _Foreground_Actual = New Texture2DObject(f.Name, f.FileName, f.Scale(Size.X, Size.Y, False))
                     End If
                     Exit Sub
             End Select

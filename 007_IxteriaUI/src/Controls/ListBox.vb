@@ -73,16 +73,17 @@ Namespace Controls
 
 		Public Property Items As New List(Of ListBoxItem)
 
-		Private m_scrollBar As ScrollBar
+		''' <summary>
+		''' Built with the list, as XAML lays the list out (UpdateLayout) before Initialize runs.
+		''' </summary>
+		Private m_scrollBar As ScrollBar = New VScrollBar(Me)
 
 		''' <summary>
 		''' ItemsSource must be assigned before Initialize runs, because its CollectionChanged event
 		''' is hooked here. The scroll bar sits at x = Size.X, just right of the content.
 		''' </summary>
 		Protected Overrides Sub Initialize()
-			m_scrollBar = New VScrollBar(Me) With {
-				.Location = New Vector2(Me.Size.X, 0)
-			}
+			m_scrollBar.Location = New Vector2(Me.Size.X, 0)
 			AddHandler Me.ItemsSource.CollectionChanged, AddressOf ItemsSource_CollectionChanged '其实还有移除事件
 			MyBase.Initialize()
 		End Sub

@@ -43,7 +43,7 @@ Namespace Controls
                     ' Fill width in pixels. For example, Size.X 300, MinValue 0, MaxValue 100 and
                     ' Value 50 give 300 × 50 / 100 = 150. MaxValue equal to MinValue divides by
                     ' zero, and CInt then throws on the infinite or NaN result.
-                    Dim pos As Single = Size.X * (Me.Value / (Me.MaxValue - Me.MinValue))
+                    Dim pos As Single = Size.X * ((Me.Value - Me.MinValue) / (Me.MaxValue - Me.MinValue))
                     With Me.ProgressBarRectangle
                         .DrawBounds = New Rectangle(.AbsoluteBounds.X, .AbsoluteBounds.Y, CInt(pos), CInt(Size.Y))
                     End With
@@ -105,10 +105,10 @@ Namespace Controls
         End Property
 
         ''' <summary>
-        ''' Created in Initialize. Value, Foreground and Size dereference it, so they fail if used
-        ''' before Initialize runs.
+        ''' Built with the bar, because XAML sets Value, Foreground and Size, which use it, before
+        ''' Initialize runs.
         ''' </summary>
-        Private Property ProgressBarRectangle As Image
+        Private Property ProgressBarRectangle As Image = New Image(Me)
 
         Public Sub New(Parent As UIElementBase)
             MyBase.New("", Parent)
@@ -120,17 +120,12 @@ Namespace Controls
         End Sub
 
         ''' <summary>
-        ''' The fill is created before Value is set, because the Value setter writes its DrawBounds.
+        ''' Lays the fill out again for the Value set so far, now that the bar has its size; the
+        ''' range, Value and colours keep what code or XAML gave them.
         ''' </summary>
         Protected Overrides Sub Initialize()
-            Me.ProgressBarRectangle = New Image(Me)
             Me.ProgressBarRectangle.Location = New Vector2(0, 0)
-
-            ' The range is reset before Value, so the range check accepts 0.
-            Me.MinValue = 0
-            Me.MaxValue = 100
-            Me.Value = 0
-            Me.BackgroundColor = Color.Gray
+            Me.Value = Me.Value
             MyBase.Initialize()
         End Sub
 

@@ -39,6 +39,7 @@ Namespace Controls
         Private Sub Slider_MouseLeftButtonDown(sender As Object, e As Ixteria.UI.Input.MouseInputEventArgs) Handles Slider.MouseLeftButtonDown
             e.Handled = True
             m_mouseLeftButtonDown = True
+            m_lastPoint = Microsoft.Xna.Framework.Extension.ToVector2(e.Location)
         End Sub
 
         Private Sub Slider_MouseLeftButtonUp(sender As Object, e As Ixteria.UI.Input.MouseInputEventArgs) Handles Slider.MouseLeftButtonUp

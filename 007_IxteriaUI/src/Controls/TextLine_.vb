@@ -30,8 +30,9 @@ Namespace Controls
         Public Sub New(Name As String, Parent As UIElementBase, Text As String, textStyle As TextStyle)
             MyBase.New(Name, Parent)
             Me._TextStyle = textStyle
-            Me.Text = Text
+            ' Sized first: the text is rendered at the line's size.
             Me.Size = textStyle.Font.MeasureString(Text)
+            Me.Text = Text
             IsUseDrawBounds = False
         End Sub
         Protected _Progress As Single

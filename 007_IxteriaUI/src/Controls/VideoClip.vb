@@ -203,8 +203,12 @@ Namespace Controls
 #Region "Overrides"
 
         Protected Overrides Sub Initialize()
-            ' The player exists before the base initialization runs.
+            ' The player exists before the base initialization runs, and takes the settings made
+            ' before it existed.
             m_videoPlayer = New VideoPlayer
+            For Each setting In m_dicParameters
+                CallByName(m_videoPlayer, setting.Key, CallType.Let, setting.Value)
+            Next
             MyBase.Initialize()
         End Sub
 

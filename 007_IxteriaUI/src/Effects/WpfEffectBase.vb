@@ -51,11 +51,10 @@ Namespace Effects
                 Return MyBase.Effect
             End Get
             Set(value As Effect)
-                ' Under the Reach profile the effect is not stored, so Effect keeps its earlier
-                ' value.
-                If GameParameterService.IsHiDefSupported Then
-                    MyBase.Effect = value
-                Else
+                ' Stored under the Reach profile too, with a warning that it may not run properly
+                ' there.
+                MyBase.Effect = value
+                If Not GameParameterService.IsHiDefSupported Then
                     Foundation.Diagnostics.Tracer.Default.TraceMessage("Warning: Under Reach Profile, some effect may not run properly.", Nothing, Nothing, Nothing)
                 End If
                 ' Opacity returns to 1 on every assignment, even when the effect was not stored.

@@ -26,7 +26,8 @@ Public Class ColorConverter
         Try
             Dim v4Convertor As New Vector4Converter(Me.Game)
             color4 = v4Convertor.ConvertFromString(text)
-            Return Color.FromNonPremultiplied(color4)
+            ' The channels are written 0-255.
+            Return Color.FromNonPremultiplied(color4 / 255.0F)
         Catch ex As Exception
             Return Color.Transparent
         End Try

@@ -20,7 +20,7 @@ Public Class Style
     ''' Holds the style's named values. The indexer and Save both work on this dictionary, and Load
     ''' can replace it whole.
     ''' </summary>
-    Public Propertys As New Dictionary(Of String, Object)
+    Public Propertys As Dictionary(Of String, Object) = New SerializableDictionary(Of String, Object)
     Protected Game As Microsoft.Xna.Framework.Game
 
     Protected ReadOnly Property _ResourceContentManager As Ixteria.Resources.ContentManagers.ResourceStreamContentManager
@@ -52,7 +52,7 @@ Public Class Style
     End Sub
 
     Protected Overridable Sub Load(xml As XmlReader)
-        Dim ser As New XmlSerializer(GetType(SerializableDictionary(Of String, IXmlSerializable)))
+        Dim ser As New XmlSerializer(GetType(SerializableDictionary(Of String, Object)))
         Dim g = TryCast(ser.Deserialize(xml), SerializableDictionary(Of String, Object)) '因为Serializable要求特定键和值类型，必须使用显式类型定义
         ' Propertys is replaced only when the cast succeeds; otherwise the existing entries stay.
         If g IsNot Nothing Then Propertys = g
@@ -65,6 +65,7 @@ Public Class Style
         ' The serializer follows the runtime type of Propertys, not a fixed type.
         ser = New XmlSerializer(Propertys.[GetType]())
         ser.Serialize(xw, Propertys)
+        xw.Flush()
         Return sb
     End Function
 

@@ -42,10 +42,8 @@ Namespace Xaml
             ' has CanBeNull set to False.
             Dim [mand] As List(Of PropertyInfo) = (From item In properties Where item.GetCustomAttributes(GetType(XamlAwareAttribute), True).Contains(Function(a As Object) (TypeOf (a) Is XamlAwareAttribute AndAlso DirectCast(a, XamlAwareAttribute).CanBeNull = False)) Select item).ToList
             Dim it As PropertyInfo = Nothing
-            If [mand].Count > 0 AndAlso Not [mand].Contains(Function(p) attrs.Contains(Function(a) p.Name.ToLower = a.Name.LocalName.ToLower), it) Then
+            If [mand].Contains(Function(p) Not attrs.Contains(Function(a) p.Name.ToLower = a.Name.LocalName.ToLower), it) Then
                 Throw New ArgumentException(String.Format("Must specify value for property {0}.", it.Name))
-            ElseIf [mand].Count > 0 Then
-                Return False
             End If
 
             ' Every attribute is tested against every property, so one attribute can set several
@@ -85,9 +83,8 @@ Namespace Xaml
             Static type_candidates As List(Of Type) = (From item In GetType(UIElementBase).Assembly.ExportedTypes Where item.FullName.Contains("Ixteria.UI.Controls.") Select item).ToList()
             For Each elem As XElement In xaml.Elements
 
-                ' This is a case-sensitive substring match, so the first candidate whose full name
-                ' merely contains the element name is used.
-                Dim t_propc As Type = type_candidates.FirstOrDefault(Function(t) t.FullName.Contains(elem.Name.LocalName))
+                ' The candidate whose simple name is the element name, case included.
+                Dim t_propc As Type = type_candidates.FirstOrDefault(Function(t) t.Name = elem.Name.LocalName)
                 If t_propc IsNot Nothing Then
                     ' Child controls are constructed with the parent element as argument, not with
                     ' the Game.
@@ -110,7 +107,7 @@ Namespace Xaml
                             If p.PropertyType Is GetType(Controls.UIElementBase) Then
                                 If elem.Elements.Count = 1 Then
                                     Dim t_el As XElement = elem.Elements.First()
-                                    t_propc = type_candidates.FirstOrDefault(Function(t) t.FullName.Contains(t_el.Name.LocalName))
+                                    t_propc = type_candidates.FirstOrDefault(Function(t) t.Name = t_el.Name.LocalName)
                                     If t_propc IsNot Nothing Then
                                         Dim c As Controls.UIElementBase = Activator.CreateInstance(t_propc, [Me].Game)
                                         ' The control becomes Content only when its load returns
@@ -145,10 +142,8 @@ Namespace Xaml
             Dim properties() As PropertyInfo = [Me].GetType.GetProperties
             ' This uses the same mandatory-property rule as Load.
             Dim [mand] As List(Of PropertyInfo) = (From item In properties Where item.GetCustomAttributes(GetType(XamlAwareAttribute), True).Contains(Function(a As Object) (TypeOf (a) Is XamlAwareAttribute AndAlso DirectCast(a, XamlAwareAttribute).CanBeNull = False)) Select item).ToList
-            If [mand].Count > 0 AndAlso Not [mand].Contains(Function(p) attrs.Contains(Function(a) p.Name.ToLower = a.Name.LocalName.ToLower), i) Then
+            If [mand].Contains(Function(p) Not attrs.Contains(Function(a) p.Name.ToLower = a.Name.LocalName.ToLower), i) Then
                 Throw New ArgumentException(String.Format("Must specify value for property {0}.", i.Name))
-            ElseIf [mand].Count > 0 Then
-                Return False
             End If
             For Each attribute As XAttribute In attrs
                 For Each p As PropertyInfo In properties

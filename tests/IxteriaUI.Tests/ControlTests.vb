@@ -1,0 +1,102 @@
+Imports System.IO
+Imports Ixteria.Foundation.Messaging
+Imports Ixteria.Resources.ResourceManager
+Imports Ixteria.UI.Controls
+Imports Ixteria.UI.Effects
+Imports Microsoft.Xna.Framework
+Imports Microsoft.Xna.Framework.Graphics
+Imports Xunit
+
+Public Class ControlTests
+
+    <Fact>
+    Public Sub ProgressBar_AndScrollBar_FillTheirValuesShareOfTheRange()
+        Dim game = ShowTitle("<Page>" &
+                             "<ProgressBar Name='Loading' Location='40, 560' Size='200, 10' MinValue='50' MaxValue='150' Value='100' />" &
+                             "<HScrollBar Name='Pan' Location='40, 580' Size='300, 10' MinValue='-100' MaxValue='100' Value='50' />" &
+                             "</Page>")
+        game.Frame()
+        Dim loading = Control(Of ProgressBar)(game, "Loading")
+        Dim pan = Control(Of HScrollBar)(game, "Pan")
+
+        Assert.Equal(New Rectangle(40, 560, 100, 10), loading.Children.Single().DrawBounds)
+        Assert.Equal(New Rectangle(40, 580, 225, 10), pan.Children.Single().DrawBounds)
+        loading.Value = 150
+        Assert.Equal(200, loading.Children.Single().DrawBounds.Width)
+    End Sub
+
+    <Fact>
+    Public Sub Button_WithAStyleName_TakesThatStyle_AndDraws()
+        Dim game = ShowTitle("<Page />")
+        Dim page = game.Pages("Title")
+
+        Dim start As New Button("Start", page, "Default") With {.Size = New Vector2(120, 30)}
+        Assert.Equal("Default", start.Style.Name)
+        Assert.Equal(start.Style.ButtonTintColors(0), start.ButtonTintColor)
+        page.Draw(New SpriteBatch(game.GraphicsDevice))
+    End Sub
+
+    ''' <summary>
+    ''' A mouse message at (x, y), handed on as the game hands on what its input handlers report.
+    ''' </summary>
+    Private Shared Sub Send(game As GameRender, type As MessageType, x As Integer, y As Integer)
+        Dim m = Message.Create(New Object(), type)
+        m.Pt = New Point(x, y)
+        game.TranslateMessage(m)
+        game.DispachMessage(m)
+    End Sub
+
+    <Fact>
+    Public Sub SliderBar_FirstDrag_MovesTheThumbAsFarAsThePointer()
+        Dim game = ShowTitle("<Page><SliderBar Name='Volume' Location='40, 500' Size='200, 20' SliderTexture='Images\Lake.xnb' /></Page>")
+        Dim thumb = Control(Of SliderBar)(game, "Volume").Children.Single()
+        thumb.Size = New Vector2(20, 20)
+
+        Send(game, MessageType.WM_LBUTTONDOWN, 45, 505)
+        Send(game, MessageType.WM_MOUSEMOVE, 55, 505)
+        Assert.Equal(New Vector2(10, 0), thumb.Location)
+    End Sub
+
+    <Fact>
+    Public Sub VideoClip_KeepsTheSettingsItsXamlGaveBeforeItsPlayerExisted()
+        Dim game = SampleGame.Install()
+        WriteGameFile(Path.Combine("Videos", "Intro.xnb"), "64 48 2")
+        WriteGameFile(Path.Combine("Pages", "Title.xaml"), "<Page><VideoClip Name='Intro' Video='Videos\Intro.xnb' IsLooped='True' IsMuted='True' Volume='0.5' /></Page>")
+        Show(game).Frame()
+        Dim intro = Control(Of VideoClip)(game, "Intro")
+
+        Assert.True(intro.PlayerReady)
+        Assert.Equal({True, True}, {intro.IsLooped, intro.IsMuted})
+        Assert.Equal(0.5F, intro.Volume)
+    End Sub
+
+    <Fact>
+    Public Sub Image_Stretch_ScalesAPictureThatHasNoFile()
+        Dim game = ShowTitle("<Page><Image Name='Fade' SizeMode='Stretch' Size='800, 600' /></Page>")
+        Dim fade = Control(Of Image)(game, "Fade")
+
+        fade.Foreground = Texture2DObject.GetPureColorTextureObject(Color.Black, 4, 4, game.GraphicsDevice)
+        Assert.Equal(New Vector2(800, 600), fade.Foreground.Size)
+    End Sub
+
+    <Fact>
+    Public Sub Image_Trans_RunsItsEffectsProgress_ThenShowsTheNewPicture()
+        Dim game = ShowTitle("<Page><Image Name='Lake' Foreground='Images\Lake.xnb' Size='800, 600' /></Page>")
+        Dim lake = Control(Of Image)(game, "Lake")
+        Dim dusk = Texture2DObject.GetPureColorTextureObject(Color.Navy, 800, 600, game.GraphicsDevice)
+        Dim ended = False
+        AddHandler lake.AnimationEnd, Sub(sender, e) ended = True
+
+        lake.Background = dusk
+        Dim fade As New TransMaskEffect(game)
+        lake.Trans(fade, dusk, TimeSpan.FromSeconds(0.5))
+        Assert.Same(dusk, lake.Foreground)
+        ' Half a second at 60 frames a second.
+        For i = 1 To 40
+            game.Frame()
+        Next
+        Assert.Equal(1.0F, fade.Progress)
+        Assert.True(ended)
+        Assert.Empty(fade.Animations)
+    End Sub
+End Class

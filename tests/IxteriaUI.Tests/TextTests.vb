@@ -1,0 +1,33 @@
+Imports Ixteria.UI.Controls
+Imports Microsoft.Xna.Framework
+Imports Xunit
+
+Public Class TextTests
+
+    <Fact>
+    Public Sub Label_WrapsItsTextIntoLines_ThatRevealWithProgress()
+        Dim game = ShowTitle("<Page><Label Name='Story' Location='40, 400' Size='100, 60' Text='Morning mist over the lake' /></Page>")
+        Dim story = Control(Of Label)(game, "Story")
+
+        ' The stand-in font is 10 pixels a character: each line is what stays narrower than 100.
+        Assert.Equal({"Morning m", "ist over ", "the lake"}, story.VisibleLines)
+        ' Three lines a third each: at 0.75 the last line (from y 440) shows its first quarter.
+        story.Progress = 0.75F
+        Assert.Equal(New Vector2(65, 460), story.EndingPoint.Value)
+        story.Progress = 0.5F
+        Assert.Equal(New Vector2(40, 460), story.EndingPoint.Value)
+        story.Progress = 1.0F
+        Assert.Equal(New Vector2(140, 460), story.EndingPoint.Value)
+    End Sub
+
+    <Fact>
+    Public Sub TextLine_WithItsText_IsSizedToIt()
+        Dim game = ShowTitle("<Page><Label Name='Story' /></Page>")
+        Dim story = Control(Of Label)(game, "Story")
+
+        Dim caption As New TextLine("Caption", story, "Lakeside", story.TextStyle)
+        Assert.Equal(New Vector2(80, 20), caption.Size)
+        Assert.Equal("Lakeside", caption.Content.Text)
+        Assert.Equal(80, caption.Content.TextTexture.Texture.Width)
+    End Sub
+End Class
