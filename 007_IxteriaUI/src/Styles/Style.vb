@@ -65,7 +65,6 @@ Public Class Style
         ' The serializer follows the runtime type of Propertys, not a fixed type.
         ser = New XmlSerializer(Propertys.[GetType]())
         ser.Serialize(xw, Propertys)
-        xw.Flush()
         Return sb
     End Function
 
