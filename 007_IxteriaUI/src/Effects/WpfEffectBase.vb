@@ -57,7 +57,7 @@ Namespace Effects
                 If Not GameParameterService.IsHiDefSupported Then
                     Foundation.Diagnostics.Tracer.Default.TraceMessage("Warning: Under Reach Profile, some effect may not run properly.", Nothing, Nothing, Nothing)
                 End If
-                ' Opacity returns to 1 on every assignment, even when the effect was not stored.
+                ' Opacity returns to 1 on every assignment.
                 Me.Opacity = 1.0F
             End Set
         End Property
