@@ -57,9 +57,9 @@ Namespace Threading
 
         Private ReadOnly Property IsInputPending() As Boolean
             Get
-                ' Any nonzero queue status counts as pending input, which holds back
+                ' A queued key or mouse message counts as pending input, which holds back
                 ' lower-priority work.
-                Return SafeNativeMethods.GetQueueStatus(&HFFUI) > 0
+                Return SafeNativeMethods.GetQueueStatus(CUInt(Ixteria.Common.Helper.QS_INPUT)) > 0
             End Get
         End Property
 
@@ -465,7 +465,7 @@ Namespace Threading
             ' message.
             If Me.IsInputPending Then
                 Me._postedProcessingType = 1
-                SafeNativeMethods.SetTimer(0, 1, 1, Nothing)
+                SafeNativeMethods.SetTimer(Me.ThreadID, 1, 1, Nothing)
                 Return True
             End If
             Return Me.RequestForegroundProcessing()
@@ -536,7 +536,7 @@ Namespace Threading
             ElseIf (msg = _msgProcessQueue) Then
                 Me.ProcessQueue()
             ElseIf ((msg = &H113) AndAlso CInt(m.WParam) = 1) Then
-                SafeNativeMethods.KillTimer(CInt(m.HWnd), 1)
+                SafeNativeMethods.KillTimer(Me.ThreadID, 1)
                 Me.ProcessQueue()
             ElseIf ((msg = &H113) AndAlso CInt(m.WParam) = 2) Then
                 Me.KillWin32Timer()
