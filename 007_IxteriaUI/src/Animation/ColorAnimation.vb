@@ -65,12 +65,22 @@ Public Class ColorAnimation
     ''' <remarks></remarks>
     Private Function CalculateIncremental(ByVal Orgion As Color, ByVal [End] As Color, ByVal Time As TimeSpan) As Vector4
         Dim TotalFrames As Integer = Time.TotalSeconds * FPS
-        Dim VOrgion As New Vector4(Orgion.A, Orgion.R, Orgion.G, Orgion.B)
-        Dim VEnd As New Vector4([End].A, [End].R, [End].G, [End].B)
+        Dim VOrgion As Vector4 = Orgion.ToVector4()
+        Dim VEnd As Vector4 = [End].ToVector4()
         Return (VEnd - VOrgion) / TotalFrames
     End Function
 
 #End Region
+
+    ''' <summary>
+    ''' Starts from From, or else from the property's current value.
+    ''' </summary>
+    Public Overrides Sub BeginAnimation(ByVal TargetObject As IAnimatable, ByVal TargetPropertyName As String)
+        MyBase.BeginAnimation(TargetObject, TargetPropertyName)
+        Dim start As Color = If(From, CType(TargetProperty.GetValue(TargetObject, Nothing), Color))
+        Value = start.ToVector4()
+        Incremental = CalculateIncremental(start, [To], Duration)
+    End Sub
 
     Public Overrides Sub OnComplete()
         ' Writing To exactly on completion removes any drift left by the per-frame steps.

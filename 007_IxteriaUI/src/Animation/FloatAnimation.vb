@@ -57,6 +57,15 @@ Public Class FloatAnimation
 
 #End Region
 
+    ''' <summary>
+    ''' Starts from From, or else from the property's current value.
+    ''' </summary>
+    Public Overrides Sub BeginAnimation(ByVal TargetObject As IAnimatable, ByVal TargetPropertyName As String)
+        MyBase.BeginAnimation(TargetObject, TargetPropertyName)
+        Value = If(From, CSng(TargetProperty.GetValue(TargetObject, Nothing)))
+        Incremental = CalculateIncremental(Value, [To], Duration)
+    End Sub
+
     Public Overrides Sub OnComplete()
         ' Sets the exact To value, covering the gap the guard in Updata leaves.
         TargetProperty.SetValue(TargetObject, [To], Nothing)

@@ -61,6 +61,15 @@ Public Class Vector2Animation
 
 #Region "动画"
 
+    ''' <summary>
+    ''' Starts from From, or else from the property's current value.
+    ''' </summary>
+    Public Overrides Sub BeginAnimation(ByVal TargetObject As IAnimatable, ByVal TargetPropertyName As String)
+        MyBase.BeginAnimation(TargetObject, TargetPropertyName)
+        Value = If(From, CType(TargetProperty.GetValue(TargetObject, Nothing), Vector2))
+        Incremental = CalculateIncremental(Value, [To], Duration)
+    End Sub
+
     Public Overrides Sub OnComplete()
         ' Writing To exactly on completion removes drift accumulated from per-frame steps.
         TargetProperty.SetValue(TargetObject, [To], Nothing)

@@ -1,0 +1,48 @@
+Imports Ixteria.UI.Animation
+Imports Ixteria.UI.Controls
+Imports Microsoft.Xna.Framework
+Imports Xunit
+
+''' <summary>
+''' Animations on a control of the title page, stepped by the root frame one game frame at a time
+''' (60 a second).
+''' </summary>
+Public Class AnimationTests
+
+    <Fact>
+    Public Sub Vector2FloatAndColor_PassThroughIntermediateValues_EndAtTo_AndComplete()
+        Dim game = DispatcherTests.StartAlone()
+        Dim button As New Button(game.RootFrame.Content) With {.ButtonTintColor = Color.Black}
+        ' Location and tint start from the control's own values; the fade from its From.
+        Dim move As New Vector2Animation With {.Duration = TimeSpan.FromSeconds(0.5), .[To] = New Vector2(100, 50)}
+        Dim fade As New FloatAnimation With {.Duration = TimeSpan.FromSeconds(0.5), .From = 0.5F, .[To] = 1.0F}
+        Dim tint As New ColorAnimation With {.Duration = TimeSpan.FromSeconds(0.5), .[To] = Color.White}
+        Dim completed As New List(Of AnimationBase)
+        For Each animation As AnimationBase In {move, fade, tint}
+            AddHandler animation.Complete, Sub(sender, e) completed.Add(DirectCast(sender, AnimationBase))
+        Next
+        move.BeginAnimation(button, "Location")
+        fade.BeginAnimation(button, "Opacity")
+        tint.BeginAnimation(button, "ButtonTintColor")
+
+        For i = 1 To 15
+            game.Frame()
+        Next
+        Assert.InRange(button.Location.X, 45.0F, 55.0F)
+        Assert.InRange(button.Location.Y, 22.5F, 27.5F)
+        Assert.InRange(button.Opacity, 0.7F, 0.8F)
+        Assert.InRange(button.ButtonTintColor.R, CByte(115), CByte(140))
+        Assert.Equal(button.ButtonTintColor.R, button.ButtonTintColor.B)
+        Assert.Equal(CByte(255), button.ButtonTintColor.A)
+        Assert.Empty(completed)
+
+        For i = 1 To 20
+            game.Frame()
+        Next
+        Assert.Equal(New Vector2(100, 50), button.Location)
+        Assert.Equal(1.0F, button.Opacity)
+        Assert.Equal(Color.White, button.ButtonTintColor)
+        Assert.Equal(New AnimationBase() {move, fade, tint}, completed.OrderBy(Function(a) Array.IndexOf(New AnimationBase() {move, fade, tint}, a)))
+    End Sub
+
+End Class
