@@ -13,8 +13,8 @@ Public Class NavigationContext
     ''' Parse Query String
     ''' </summary>
     Sub New(u As Uri)
-        ' Pairs are split on commas, not '&'. Uri.Query keeps the leading '?'.
-        Dim s() As String = u.Query.Split(","c)
+        ' Pairs are split on commas, not '&'. The leading '?' of Uri.Query is dropped.
+        Dim s() As String = u.Query.TrimStart("?"c).Split(","c)
         Dim prop As String
         Dim value As String
 
