@@ -1,0 +1,71 @@
+Imports System.Reflection
+Imports Ixteria.UI.Controls
+Imports Ixteria.UI.Input
+Imports Microsoft.Xna.Framework
+Imports Microsoft.Xna.Framework.Input
+Imports Xunit
+
+''' <summary>
+''' Input from the game window's mouse and keyboard handlers, through the game's message dispatch,
+''' to the controls of the title page.
+''' </summary>
+Public Class InputTests
+
+    Private Shared Function Form(game As GameRender) As System.Windows.Forms.Control
+        Return System.Windows.Forms.Control.FromHandle(game.Window.Handle)
+    End Function
+
+    ''' <summary>
+    ''' The pointer over this point of the window, then the left button as the mouse handler's
+    ''' Update sets it from the mouse state.
+    ''' </summary>
+    Private Shared Sub Click(game As GameRender, x As Integer, y As Integer)
+        System.Windows.Forms.Cursor.Position = Form(game).PointToScreen(New System.Drawing.Point(x, y))
+        Dim mouse = game.InputManager.InputHandlers.OfType(Of MouseInputHandler)().Single()
+        mouse.LeftButtonState = ButtonState.Pressed
+        mouse.LeftButtonState = ButtonState.Released
+    End Sub
+
+    ''' <summary>
+    ''' What the window gets from WinForms: it becomes active, then a key goes down.
+    ''' </summary>
+    Private Shared Sub PressKey(game As GameRender, key As System.Windows.Forms.Keys)
+        Dim raise = Sub(name As String, e As EventArgs) GetType(System.Windows.Forms.Form).GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Form(game), {e})
+        raise("OnActivated", EventArgs.Empty)
+        raise("OnKeyDown", New System.Windows.Forms.KeyEventArgs(key))
+    End Sub
+
+    <Fact>
+    Public Sub MousePress_InsideAButton_RaisesItsEvents_OutsideDoesNot()
+        Dim game = DispatcherTests.StartAlone()
+        Dim button As New Button(game.RootFrame.Content) With {.Location = New Vector2(100, 100), .Size = New Vector2(200, 50)}
+        Dim events As New List(Of String)
+        AddHandler button.MouseLeftButtonDown, Sub() events.Add("down")
+        AddHandler button.MouseLeftButtonUp, Sub() events.Add("up")
+
+        Click(game, 500, 400)
+        Assert.Empty(events)
+        Click(game, 150, 120)
+        Assert.Equal({"down", "up"}, events)
+        Assert.Equal(button.Style.ButtonTintColors(2), button.ButtonTintColor)
+    End Sub
+
+    <Fact>
+    Public Sub KeyPress_ReachesTheFocusedTextBox()
+        Dim game = DispatcherTests.StartAlone()
+        Dim page = game.RootFrame.Content
+        ' Above the page's background image, which takes the clicks on an equal ZIndex first.
+        Dim box As New TextBox(page) With {.Location = New Vector2(100, 300), .Size = New Vector2(300, 40), .ZIndex = 1}
+        Dim other As New TextBox(page) With {.Location = New Vector2(100, 400), .Size = New Vector2(300, 40), .ZIndex = 1}
+        Dim boxKeys As New List(Of Keys), otherKeys As New List(Of Keys)
+        AddHandler box.KeyDown, Sub(sender, e) boxKeys.Add(e.KeyValue)
+        AddHandler other.KeyDown, Sub(sender, e) otherKeys.Add(e.KeyValue)
+
+        Click(game, 150, 320)
+        PressKey(game, System.Windows.Forms.Keys.A)
+        game.Frame()
+        Assert.Equal(CType(65, Keys), Assert.Single(boxKeys))
+        Assert.Empty(otherKeys)
+    End Sub
+
+End Class
