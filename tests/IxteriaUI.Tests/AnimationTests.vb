@@ -42,7 +42,8 @@ Public Class AnimationTests
         Assert.Equal(New Vector2(100, 50), button.Location)
         Assert.Equal(1.0F, button.Opacity)
         Assert.Equal(Color.White, button.ButtonTintColor)
-        Assert.Equal(New AnimationBase() {move, fade, tint}, completed.OrderBy(Function(a) Array.IndexOf(New AnimationBase() {move, fade, tint}, a)))
+        Assert.Equal(3, completed.Count)
+        Assert.Equal(New HashSet(Of AnimationBase)({move, fade, tint}), New HashSet(Of AnimationBase)(completed))
     End Sub
 
 End Class
