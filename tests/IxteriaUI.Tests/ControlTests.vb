@@ -91,8 +91,12 @@ Public Class ControlTests
         Dim fade As New TransMaskEffect(game)
         lake.Trans(fade, dusk, TimeSpan.FromSeconds(0.5))
         Assert.Same(dusk, lake.Foreground)
-        ' Half a second at 60 frames a second.
-        For i = 1 To 40
+        ' Half a second at 60 frames a second: half-way after 15 frames, done within 40.
+        For i = 1 To 15
+            game.Frame()
+        Next
+        Assert.InRange(fade.Progress, 0.4F, 0.6F)
+        For i = 16 To 40
             game.Frame()
         Next
         Assert.Equal(1.0F, fade.Progress)
