@@ -62,6 +62,8 @@ Module Example
                 For Each line In DirectCast(control, Label).VisibleLines
                     Console.WriteLine("{0}  | {1}", indent, line)
                 Next
+            ElseIf TypeOf control Is TextLine Then
+                Console.WriteLine("{0}  | {1}", indent, DirectCast(control, TextLine).Text)
             End If
             For Each child In control.Children
                 Print(child, indent & "  ")
