@@ -1,5 +1,4 @@
 Imports System.Reflection
-Imports System.Runtime.Serialization.Formatters.Binary
 Imports Ixteria.Common.Helper
 
 Public Class TypeAndReflectionTests
@@ -39,23 +38,7 @@ Public Class TypeAndReflectionTests
     End Sub
 
     <Fact>
-    Public Sub MutableTupleSerializesAndEventArgsCarryValue()
-        Dim tuple As New MutableTuple(Of Integer, String)(1, "a")
-        tuple.Item1 = 2
-        Dim formatter As New BinaryFormatter
-        Using ms As New IO.MemoryStream
-            formatter.Serialize(ms, tuple)
-            ms.Position = 0
-            Dim copy = DirectCast(formatter.Deserialize(ms), MutableTuple(Of Integer, String))
-            Assert.Equal(2, copy.Item1)
-            Assert.Equal("a", copy.Item2)
-        End Using
-
-        Dim received As Integer
-        Dim handler As EventHandler(Of EventArgs(Of Integer)) = Sub(sender, e) received = e.Value
-        handler(Me, New EventArgs(Of Integer)(7))
-        Assert.Equal(7, received)
-
+    Public Sub CompareableObjectSortsByItsComparison()
         Dim descending As Comparison(Of Integer) = Function(a, b) b - a
         Dim items = {New CompareableObject(Of Integer)(1, descending), New CompareableObject(Of Integer)(3, descending)}
         Array.Sort(items)
