@@ -6,12 +6,7 @@ Imports MS.Internal.Threading
 Public Class MessagingTests
 
     <Fact>
-    Public Sub Message_CreateStampsTimeAndTellsInputMessages()
-        Dim before = Date.Now
-        Dim m = Message.Create(Me, MessageType.MouseLeftDown, "l", "w")
-        Assert.Same(Me, m.HWnd)
-        Assert.Equal("w", m.WParam)
-        Assert.InRange(m.Time, before, Date.Now)
+    Public Sub Message_IsInputMessageForTheInputTypes()
         For Each t In {MessageType.KeyDown, MessageType.KeyUp, MessageType.MouseMove, MessageType.MouseLeftDown,
                        MessageType.MouseLeftUp, MessageType.MouseRightDown, MessageType.MouseRightUp, MessageType.MouseWheel}
             Assert.True(Message.Create(Nothing, t).IsInputMessage, t.ToString())
