@@ -109,9 +109,6 @@ Namespace Microsoft.Xna.Framework.Content
     Public Class ContentLoadException
         Inherits Exception
 
-        Public Sub New()
-        End Sub
-
         Public Sub New(message As String)
             MyBase.New(message)
         End Sub

@@ -222,15 +222,6 @@ Namespace Microsoft.Xna.Framework
                 Return m_form.Handle
             End Get
         End Property
-
-        Public Property Title As String
-            Get
-                Return m_form.Text
-            End Get
-            Set(value As String)
-                m_form.Text = value
-            End Set
-        End Property
     End Class
 
     Public Class GameTime
