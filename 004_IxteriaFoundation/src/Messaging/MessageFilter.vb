@@ -11,7 +11,6 @@ Namespace Messaging
 
     <Flags>
     Public Enum MessageFilterFlag As UInteger
-        None = 0
         KeyMessage = 1
         MouseMessage = 2
         TimerMessage = 4
