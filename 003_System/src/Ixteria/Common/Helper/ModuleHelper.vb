@@ -77,15 +77,12 @@ Public Module ModuleHelper
     End Function
     ''' <summary>
     ''' Handles WM_SETICON (&amp;H80) for the WinForms window behind hWnd: the icon lParam becomes its
-    ''' icon. Other messages and other windows are left alone. Returns the previous icon's handle.
+    ''' icon. Other messages and other windows are left alone.
     ''' </summary>
-    Private Function SendMessage(hWnd As IntPtr, msg As Integer, wParam As Integer, lParam As IntPtr) As IntPtr
+    Private Sub SendMessage(hWnd As IntPtr, msg As Integer, wParam As Integer, lParam As IntPtr)
         Dim form As Form = TryCast(Control.FromHandle(hWnd), Form)
-        If msg <> &H80 OrElse form Is Nothing Then Return IntPtr.Zero
-        Dim previous As Icon = form.Icon
-        form.Icon = Icon.FromHandle(lParam)
-        Return If(previous Is Nothing, IntPtr.Zero, previous.Handle)
-    End Function
+        If msg = &H80 AndAlso form IsNot Nothing Then form.Icon = Icon.FromHandle(lParam)
+    End Sub
 
     ''' <summary>
     ''' Get commandlines.
