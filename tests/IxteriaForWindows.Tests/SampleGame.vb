@@ -1,3 +1,4 @@
+Imports System.IO
 Imports System.Reflection
 Imports System.Runtime.CompilerServices
 Imports Ixteria.Core.GamePackage
@@ -41,6 +42,24 @@ Friend Module SampleGame
     <Extension>
     Sub Finish(game As GameRender)
         Invoke(game, "UnloadContent")
+    End Sub
+
+    ''' <summary>
+    ''' Writes a file of the installed sample, relative to its folder.
+    ''' </summary>
+    Sub WriteGameFile(relativePath As String, text As String)
+        Dim file = Path.Combine(g_fileStorage.PhysicalPath, "Lakeside", relativePath)
+        Directory.CreateDirectory(Path.GetDirectoryName(file))
+        IO.File.WriteAllText(file, text)
+    End Sub
+
+    ''' <summary>
+    ''' Empties this thread's message queue.
+    ''' </summary>
+    Sub DrainQueue(game As GameRender)
+        Dim m As Ixteria.Foundation.Messaging.Message = Nothing
+        Do While game.PeekMessage(m, Ixteria.Foundation.Threading.Thread.CurrentThread.ThreadID, True)
+        Loop
     End Sub
 
     ''' <summary>

@@ -17,15 +17,8 @@ Public Class DispatcherTests
         Dim game = SampleGame.Install()
         GetType(Dispatcher).GetField("_game", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
         DirectCast(GetType(Dispatcher).GetProperty("Dispachers", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), IDictionary).Clear()
-        Dim m As Message = Nothing
-        Do While game.PeekMessage(m, Ixteria.Foundation.Threading.Thread.CurrentThread.ThreadID, True)
-        Loop
-        game.Start()
-        game.LoadAllTexutres()
-        game.RootFrame = New Ixteria.UI.Compoents.Frame(game)
-        game.LoadAllPages()
-        game.RootFrame.Navigation(game.Pages("Title"))
-        Return game
+        DrainQueue(game)
+        Return TitlePage.Show(game)
     End Function
 
     Private Shared Sub Frames(game As GameRender, count As Integer)

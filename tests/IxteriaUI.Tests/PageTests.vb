@@ -31,12 +31,6 @@ Friend Module TitlePage
         Return game
     End Function
 
-    Sub WriteGameFile(relativePath As String, text As String)
-        Dim file = Path.Combine(g_fileStorage.PhysicalPath, "Lakeside", relativePath)
-        Directory.CreateDirectory(Path.GetDirectoryName(file))
-        IO.File.WriteAllText(file, text)
-    End Sub
-
     Function Control(Of T As UIElementBase)(game As GameRender, name As String) As T
         Return DirectCast(game.Pages("Title").FindControl(name), T)
     End Function
