@@ -18,7 +18,7 @@ Namespace Threading
             _dispatcher = dispatcher
             _method = method
             Me.Priority = priority
-            _args = If(args, New Object() {}).Take(numArgs).ToArray()
+            _args = args.Take(numArgs).ToArray()
         End Sub
 
         Public ReadOnly Property Dispatcher As Dispatcher
