@@ -22,13 +22,13 @@ Module Example
     End Sub
 
     ''' <summary>
-    ''' What GameLoop.rb's LoadContent does once the game has loaded, but for LoadAllEffect, which
-    ''' throws on this sample: it has no Effects folder.
+    ''' What GameLoop.rb's LoadContent does once the game has loaded.
     ''' </summary>
     Private Sub Game_Shown(sender As Object, e As EventArgs)
         Dim game = DirectCast(sender, GameRender)
         game.LoadAllTexutres()
         game.LoadAllAudios()
+        game.LoadAllEffect()
         game.RootFrame = New Frame(game)
         game.LoadAllPages()
         game.RootFrame.Navigation(game.Pages("Title"))

@@ -11,6 +11,8 @@ Public Class TextTests
 
         ' The stand-in font is 10 pixels a character: each line is what stays narrower than 100.
         Assert.Equal({"Morning m", "ist over ", "the lake"}, story.VisibleLines)
+        ' The lines laid out before (XAML lays the label out again) are gone from its children.
+        Assert.Equal(3, story.Children.OfType(Of TextLine)().Count())
         ' Three lines a third each: at 0.75 the last line (from y 440) shows its first quarter.
         story.Progress = 0.75F
         Assert.Equal(New Vector2(65, 460), story.EndingPoint.Value)
@@ -18,6 +20,16 @@ Public Class TextTests
         Assert.Equal(New Vector2(40, 460), story.EndingPoint.Value)
         story.Progress = 1.0F
         Assert.Equal(New Vector2(140, 460), story.EndingPoint.Value)
+    End Sub
+
+    <Fact>
+    Public Sub Label_WithoutASize_IsAsWideAsItsText_OnOneLine()
+        Dim game = ShowTitle("<Page><Label Name='Caption' Text='Lakeside Story' /></Page>")
+        Dim caption = Control(Of Label)(game, "Caption")
+
+        Assert.Equal(New Vector2(140, 20), caption.Size)
+        Assert.Equal({"Lakeside Story"}, caption.GetTextOfEachLine())
+        Assert.Single(caption.Children.OfType(Of TextLine)())
     End Sub
 
     <Fact>

@@ -162,7 +162,7 @@ Namespace Controls
 		End Function
 
 		''' <summary>
-		''' Splits on LF. The CR of a CRLF stays at the end of the preceding piece. Pieces narrower
+		''' Splits on LF. The CR of a CRLF stays at the end of the preceding piece. Pieces no wider
 		''' than width are kept whole.
 		''' </summary>
 		Private Function GetTextOfEachLine(font As SpriteFont, text As String, width As Double) As List(Of String)
@@ -182,7 +182,7 @@ Namespace Controls
 
 			For Each ss As String In s
 				Dim sw As Single = font.MeasureString(ss).X
-				If sw < width Then
+				If sw <= width Then
 					res.Add(ss) : Continue For
 				End If
 				Dim index As Integer = 0
@@ -242,6 +242,7 @@ Namespace Controls
 			_TextLineType = GetType(TextLine)
 
 			lst_Text = New List(Of String)
+			lst_TextLine.ForEach(Sub(line) line.Dispose())
 			lst_TextLine = New List(Of TextLine)
 			lst_TextLinesProgress = New List(Of Single)
 
@@ -359,6 +360,7 @@ Namespace Controls
 				'假如不为追加
 				If v.StartsWith(_Text) = False Or String.IsNullOrWhiteSpace(_Text) = True Then
 					lst_Text.Clear()
+					lst_TextLine.ForEach(Sub(line) line.Dispose())
 					lst_TextLine.Clear()
 					lst_TextLinesProgress.Clear()
 				ElseIf v.StartsWith(_Text) Then
