@@ -46,4 +46,29 @@ Public Class AnimationTests
         Assert.Equal(New HashSet(Of AnimationBase)({move, fade, tint}), New HashSet(Of AnimationBase)(completed))
     End Sub
 
+    <Fact>
+    Public Sub Vector4AndRectangle_PassThroughIntermediateValues_AndEndAtTo()
+        Dim game = DispatcherTests.StartAlone()
+        Dim sized As New ContentControl(game.RootFrame.Content) With {.Size = New Vector2(200, 100)}
+        Dim placed As New ContentControl(game.RootFrame.Content)
+        Dim share As New Vector4Animation With {.Duration = TimeSpan.FromSeconds(0.5), .[To] = New Vector4(0, 0, 1, 1)}
+        Dim bounds As New RectangleAnimation With {.Duration = TimeSpan.FromSeconds(0.5), .[To] = New Rectangle(100, 40, 60, 20)}
+        share.BeginAnimation(sized, "ContentBoundsPercentage")
+        bounds.BeginAnimation(placed, "ContentBounds")
+
+        For i = 1 To 15
+            game.Frame()
+        Next
+        Assert.InRange(sized.ContentBoundsPercentage.Z, 0.45F, 0.55F)
+        Assert.InRange(placed.ContentBounds.X, 45, 55)
+        Assert.InRange(placed.ContentBounds.Height, 8, 12)
+
+        For i = 1 To 20
+            game.Frame()
+        Next
+        Assert.Equal(New Vector4(0, 0, 1, 1), sized.ContentBoundsPercentage)
+        Assert.Equal(New Rectangle(0, 0, 200, 100), sized.ContentBounds)
+        Assert.Equal(New Rectangle(100, 40, 60, 20), placed.ContentBounds)
+    End Sub
+
 End Class

@@ -69,6 +69,17 @@ Public Class RectangleAnimation
 
 #End Region
 
+    ''' <summary>
+    ''' Starts from From, or else from the property's current value.
+    ''' </summary>
+    Public Overrides Sub BeginAnimation(ByVal TargetObject As IAnimatable, ByVal TargetPropertyName As String)
+        MyBase.BeginAnimation(TargetObject, TargetPropertyName)
+        Dim start As Rectangle = If(From, CType(TargetProperty.GetValue(TargetObject, Nothing), Rectangle))
+        LoctionValue = New Vector2(start.X, start.Y)
+        SizeValue = New Vector2(start.Width, start.Height)
+        CalculateIncremental(start, [To], Duration)
+    End Sub
+
     Public Overrides Sub OnComplete()
         ' Writing To exactly on completion replaces the rounded, accumulated rectangle.
         TargetProperty.SetValue(TargetObject, [To], Nothing)

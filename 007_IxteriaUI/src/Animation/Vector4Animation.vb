@@ -61,6 +61,15 @@ Public Class Vector4Animation
 
 #Region "动画"
 
+    ''' <summary>
+    ''' Starts from From, or else from the property's current value.
+    ''' </summary>
+    Public Overrides Sub BeginAnimation(ByVal TargetObject As IAnimatable, ByVal TargetPropertyName As String)
+        MyBase.BeginAnimation(TargetObject, TargetPropertyName)
+        Value = If(From, CType(TargetProperty.GetValue(TargetObject, Nothing), Vector4))
+        Incremental = CalculateIncremental(Value, [To], Duration)
+    End Sub
+
     Public Overrides Sub OnComplete()
         ' The final write of To removes accumulated rounding from the per-frame steps.
         TargetProperty.SetValue(TargetObject, [To], Nothing)
