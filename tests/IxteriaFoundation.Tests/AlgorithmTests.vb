@@ -2,6 +2,10 @@ Imports Ixteria.Foundation.Algorithm
 Imports Microsoft.Xna.Framework
 Imports Microsoft.Xna.Framework.Graphics
 
+' Mono's WinForms and libgdiplus are not safe to use from several threads at once (the test host
+' crashed now and then), so the test classes, which make windows and bitmaps, run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Public Class AlgorithmTests
 
     <Fact>

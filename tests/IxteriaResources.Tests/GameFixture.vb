@@ -3,6 +3,10 @@ Imports Microsoft.Xna.Framework
 Imports Ixteria.Foundation.IO
 Imports Ixteria.Resources.ContentManagers
 
+' Mono's WinForms and libgdiplus are not safe to use from several threads at once (the test host
+' crashed now and then), so the test classes, which make windows and bitmaps, run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' A game with its graphics device and a game directory the test fills, holding its content under
 ''' "Game" as the player does: Hero.xnb (a 4 by 2 PNG), Hello.txt, Beep.xnb (a WAV) and Hud.xnb (a

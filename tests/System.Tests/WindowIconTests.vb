@@ -2,6 +2,10 @@ Imports System.Drawing
 Imports System.Windows.Forms
 Imports Ixteria.Common.Helper
 
+' Mono's WinForms and libgdiplus are not safe to use from several threads at once (the test host
+' crashed now and then), so the test classes, which make windows and bitmaps, run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Public Class WindowIconTests
     <Fact>
     Public Sub ChangeWindowIconSetsTheIconOfTheFormBehindTheHandle()
