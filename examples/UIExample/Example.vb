@@ -1,6 +1,5 @@
-' README example for the UI library: the player's game window on the sample game, with the part its
-' game script would play done here, as on the IronRuby stand-in no script method body runs.
-Imports Ixteria.UI.Compoents
+' README example for the UI library: the player's game window on the sample game, whose GameLoop.rb
+' shows the title page; the example prints that page's control tree.
 Imports Ixteria.UI.Controls
 Imports Microsoft.Xna.Framework
 
@@ -22,16 +21,10 @@ Module Example
     End Sub
 
     ''' <summary>
-    ''' What GameLoop.rb's LoadContent does once the game has loaded.
+    ''' Once the game has loaded (GameLoop.rb's LoadContent has shown the title page), prints its tree.
     ''' </summary>
     Private Sub Game_Shown(sender As Object, e As EventArgs)
         Dim game = DirectCast(sender, GameRender)
-        game.LoadAllTexutres()
-        game.LoadAllAudios()
-        game.LoadAllEffect()
-        game.RootFrame = New Frame(game)
-        game.LoadAllPages()
-        game.RootFrame.Navigation(game.Pages("Title"))
         game.Components.Add(New TreePrinter(game))
     End Sub
 

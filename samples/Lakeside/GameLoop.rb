@@ -16,7 +16,9 @@ class GameLoop < Ixteria::Foundation::Runtime::BasicGameLoopGameComponent
     @game.LoadAllEffect
     @game.RootFrame = Ixteria::UI::Compoents::Frame.new(@game)
     @game.LoadAllPages
-    @game.GlobalSetValue("Visits", (@game.GlobalStatus["Visits"] || 0) + 1)
+    visits = 0
+    visits = @game.GlobalStatus["Visits"] if @game.GlobalStatus.ContainsKey("Visits")
+    @game.GlobalSetValue("Visits", visits + 1)
     @game.RootFrame.Navigation(@game.Pages["Title"])
   end
 

@@ -12,6 +12,7 @@ Namespace Microsoft.Xna.Framework.Input
     ''' <summary>Key codes as Windows virtual-key codes (A is 65, Enter 13, LeftShift 160, ...).</summary>
     Public Enum Keys
         None = 0
+        Escape = 27
     End Enum
 
     Public Structure MouseState
@@ -99,6 +100,10 @@ Namespace Microsoft.Xna.Framework.Input
         Public Function GetPressedKeys() As Keys()
             If m_pressedKeys Is Nothing Then Return New Keys() {}
             Return DirectCast(m_pressedKeys.Clone(), Keys())
+        End Function
+
+        Public Function IsKeyDown(key As Keys) As Boolean
+            Return m_pressedKeys IsNot Nothing AndAlso m_pressedKeys.Contains(key)
         End Function
     End Structure
 

@@ -48,6 +48,42 @@ Public Class ScriptTaskTests
         Directory.Delete(root, True)
     End Sub
 
+    Private Const TallyScript As String =
+        "class Tally < Meter" & vbLf &
+        "  def initialize" & vbLf &
+        "    @cap = 10" & vbLf &
+        "  end" & vbLf &
+        "  # Caps each amount, noting it in the log it is handed, then adds it as the base class does." & vbLf &
+        "  def Add(amount, log)" & vbLf &
+        "    if amount > @cap" & vbLf &
+        "      log.Add(""capped "" + amount.ToString)" & vbLf &
+        "      amount = @cap" & vbLf &
+        "    end" & vbLf &
+        "    super(amount, log)" & vbLf &
+        "  end" & vbLf &
+        "  def Broken" & vbLf &
+        "    self.Missing" & vbLf &
+        "  end" & vbLf &
+        "end"
+
+    <Fact>
+    Public Sub ARubyClassOverAVbClass_RunsItsOverrideBodies_AndReportsTheirErrors()
+        Dim task As New ScriptTask("Tally.rb", TallyScript)
+        task.LoadAssembly(GetType(Meter).Assembly)
+        Dim raised As RuntimeErrorEventArgs = Nothing
+        AddHandler task.OnRuntimeError, Sub(s, e) raised = e
+
+        Assert.True(task.Execute("Tally.new"), If(task.LastError?.ToString, ""))
+        Dim meter = Assert.IsAssignableFrom(Of Meter)(task.Result)
+        Dim log As New List(Of String)
+        Assert.Equal(4, meter.Add(4, log))
+        Assert.Equal(14, meter.Add(25, log))
+        Assert.Equal({"capped 25"}, log)
+
+        Assert.False(task.Execute("Tally.new.Broken"))
+        Assert.IsType(Of MissingMemberException)(raised.Error)
+    End Sub
+
     <Fact>
     Public Sub ParametersBecomeGlobalsOnEveryExecute()
         Dim task As New ScriptTask("Parameters.rb", "level")
@@ -113,4 +149,15 @@ Public Class ScriptTaskTests
         End Try
     End Sub
 
+End Class
+
+''' <summary>
+''' A VB base class for a Ruby script class.
+''' </summary>
+Public MustInherit Class Meter
+    Public Property Total As Integer
+    Public Overridable Function Add(amount As Integer, log As List(Of String)) As Integer
+        Total += amount
+        Return Total
+    End Function
 End Class

@@ -17,17 +17,11 @@ Friend Module TitlePage
     End Function
 
     ''' <summary>
-    ''' Starts the game and does what GameLoop.rb's LoadContent does (the stand-in script language
-    ''' runs no method body): loads the package, builds the pages in a frame, shows the title.
-    ''' Effects are left out: the sample has no Effects folder, which LoadAllEffect needs.
+    ''' Starts the game: GameLoop.rb's LoadContent loads the package, builds the pages in a frame and
+    ''' shows the title.
     ''' </summary>
     Function Show(game As GameRender) As GameRender
         game.Start()
-        game.LoadAllTexutres()
-        game.LoadAllAudios()
-        game.RootFrame = New Ixteria.UI.Compoents.Frame(game)
-        game.LoadAllPages()
-        game.RootFrame.Navigation(game.Pages("Title"))
         Return game
     End Function
 
