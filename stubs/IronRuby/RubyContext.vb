@@ -201,7 +201,7 @@ Namespace IronRuby.Runtime
             Dim method = TryCast(current, RubyMethod)
             If method IsNot Nothing AndAlso method.Name = "initialize" Then Return Nothing
             If method Is Nothing OrElse method.BaseCaller Is Nothing Then
-                Throw New MissingMemberException(String.Format("super: no superclass method `{0}'", method?.Name))
+                Throw New MissingMemberException(If(method Is Nothing, "super called outside of method", String.Format("super: no superclass method `{0}'", method.Name)))
             End If
             Return NewLateBinding.LateGet(locals("self"), Nothing, method.BaseCaller, If(args, DirectCast(locals(" args"), Object())), Nothing, Nothing, Nothing)
         End Function

@@ -97,13 +97,7 @@ Namespace IronRuby.Runtime
         End Function
     End Class
 
-    ''' <summary>
-    ''' One statement a line: "class Name &lt; Base" holding "def name(params)" ... "end";
-    ''' "if cond" ... ["else" ...] "end"; "local = expr", "@ivar = expr", "target.Member = expr" or
-    ''' an expression, each with an optional trailing "if cond" or "unless cond". Expressions:
-    ''' literals, true, false, nil, self, super, locals, @ivars, globals, constant paths A::B::C,
-    ''' x.Member, x.Member(args), x[key], + - * /, == != &lt; &gt; &lt;= &gt;=, &amp;&amp;, ||, ! and parentheses.
-    ''' </summary>
+    ''' <summary>Reads the subset of Ruby that the README's stand-in section lists, one statement a line.</summary>
     Friend NotInheritable Class RubyParser
 
         Private Shared ReadOnly ClassHeader As New Regex("^\s*class\s+([A-Za-z_]\w*)\s*<\s*([A-Za-z_]\w*(?:::[A-Za-z_]\w*)*)\s*$")
