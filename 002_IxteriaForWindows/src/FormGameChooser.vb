@@ -130,13 +130,15 @@ Public Class FormGameChooser
         If folders.Contains(root) AndAlso MessageBox.Show("Are you sure to delete this game?", "Warning", MessageBoxButtons.OKCancel, MessageBoxIcon.Warning) = System.Windows.Forms.DialogResult.OK Then
             g_filestorage.DeleteDirectory(root, True)
             g_filestorage.DeleteFile(root + ".zip")
+            g_gameList.RemoveAll(Function(game) game.Name = GameName)
+            l.Items.Remove(GameName)
         End If
     End Sub
 
     Private Sub PropertyToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PropertyToolStripMenuItem.Click
-        ' Looks up GameName, not the selection: the last game started or deleted, else the first
-        ' listed. First throws if none matches.
-        Dim game = (From obj As GamePackageBase In g_gameList Where obj.Name = GameName).First
+        ' Looks up the game selected in the list the menu was opened on. First throws if none matches.
+        Dim l As ListBox = CMS.SourceControl
+        Dim game = (From obj As GamePackageBase In g_gameList Where obj.Name = l.SelectedItem.ToString).First
         Dim sb As New System.Text.StringBuilder()
         With game
             sb.AppendLine("Name: " & .Name)

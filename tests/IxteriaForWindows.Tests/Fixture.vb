@@ -61,4 +61,24 @@ Friend Module Fixture
     Sub AddZip(dir As String, name As String, content As MemoryStream)
         File.WriteAllBytes(Path.Combine(dir, name), content.ToArray())
     End Sub
+
+    ''' <summary>
+    ''' Runs the action, answering each message box it shows; returns the last box's text (which
+    ''' Mono's message box form keeps in msgbox_text).
+    ''' </summary>
+    Function AnswerMessageBox(action As Action, answer As System.Windows.Forms.DialogResult) As String
+        Dim text As String = Nothing
+        Using timer As New System.Windows.Forms.Timer With {.Interval = 50}
+            AddHandler timer.Tick,
+                Sub()
+                    For Each box In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).Where(Function(f) f.Modal).ToList()
+                        text = CStr(box.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(box))
+                        box.DialogResult = answer
+                    Next
+                End Sub
+            timer.Start()
+            action()
+        End Using
+        Return text
+    End Function
 End Module

@@ -44,4 +44,41 @@ Public Class PlayerTests
         Assert.Equal({"Lakeside Story"}, GetGames().Select(Function(g) g.Name))
     End Sub
 
+    ''' <summary>
+    ''' The chooser on two installed games, its menu opened by a right-click on the list with the second game selected.
+    ''' </summary>
+    Private Shared Function ChooserWithMenuOnSecondGame() As FormGameChooser
+        Dim dir = NewGamesFolder()
+        AddZip(dir, "Lakeside.zip", SamplePackage())
+        AddZip(dir, "Harbor.zip", ConfigurationOnlyPackage("Harbor Tale"))
+        g_gameList = GetGames()
+        Dim chooser As New FormGameChooser()
+        chooser.Show()
+        chooser.LB_GameList.SelectedIndex = 1
+        ' A right-click's WM_CONTEXTMENU, at (-1, -1): the list opens its menu at its middle.
+        Dim rightClick = System.Windows.Forms.Message.Create(chooser.LB_GameList.Handle, &H7B, chooser.LB_GameList.Handle, New IntPtr(-1))
+        GetType(System.Windows.Forms.Control).GetMethod("WndProc", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(chooser.LB_GameList, {rightClick})
+        Return chooser
+    End Function
+
+    <Fact>
+    Public Sub Property_ShowsTheGameTheMenuWasOpenedOn()
+        Using chooser = ChooserWithMenuOnSecondGame()
+            Dim game = g_gameList(1)
+            Dim text = AnswerMessageBox(AddressOf chooser.PropertyToolStripMenuItem.PerformClick, System.Windows.Forms.DialogResult.OK)
+            Assert.Equal("Name: " & game.Name & Environment.NewLine & "Author: " & game.Author, text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Delete_RemovesTheGameFromDiskAndFromTheList()
+        Using chooser = ChooserWithMenuOnSecondGame()
+            Dim kept = g_gameList(0).Name, root = g_gameList(1).GameContentRoot
+            Assert.Equal("Are you sure to delete this game?", AnswerMessageBox(AddressOf chooser.DeleteToolStripMenuItem.PerformClick, System.Windows.Forms.DialogResult.OK))
+            Assert.False(g_fileStorage.DirectoryExists(root) OrElse g_fileStorage.FileExists(root & ".zip"))
+            Assert.Equal({kept}, chooser.LB_GameList.Items.Cast(Of String))
+            Assert.Equal({kept}, g_gameList.Select(Function(g) g.Name))
+        End Using
+    End Sub
+
 End Class
