@@ -27,4 +27,20 @@ Public Class TracerTests
         Ixteria.Common.Helper.ModuleHelper.FileStorage.DeleteFile(t.LogFileName)
     End Sub
 
+    <Fact>
+    Public Sub Tracer_ReadsTheLogItsFileHolds_AfterARestart()
+        ' Each run of the game is a tracer on the same file; line ends come back from it as LF.
+        Dim file = "test-" & Guid.NewGuid().ToString("N")
+        Tracer.Add(file & "-1", file).TraceMessage(String.Join(vbCrLf, Enumerable.Repeat("line", 500)))
+        Tracer.Add(file & "-2", file).TraceMessage("second run")
+
+        Dim third = Tracer.Add(file & "-3", file)
+        Assert.Equal(2, third.Log.Count)
+        Assert.StartsWith("Message: second run", third.Log(1).Item2)
+        For Each run In {"-1", "-2", "-3"}
+            Tracer.Remove(file & run)
+        Next
+        Ixteria.Common.Helper.ModuleHelper.FileStorage.DeleteFile(third.LogFileName)
+    End Sub
+
 End Class

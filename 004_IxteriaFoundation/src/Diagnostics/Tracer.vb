@@ -150,7 +150,7 @@ Public NotInheritable Class Tracer
         ' The parent directory must exist before OpenFile can create the file.
         If FileStorage.DirectoryExists(path) = False Then FileStorage.CreateDirectory(path)
         Dim bytes As Byte()
-        Using fs = FileStorage.OpenFile(Me.LogFileName, IO.FileMode.OpenOrCreate)
+        Using fs = FileStorage.OpenFile(Me.LogFileName, IO.FileMode.Create)
             Using ms = Serializer.XmlSerializer.Serialize(Me.Log)
                 bytes = ms.ToArray
             End Using
