@@ -168,12 +168,13 @@ Public Class AudioObject
     ''' traced and rethrown as ArgumentException carrying the file name.
     ''' </summary>
     Public Shared Function LoadFromStream(name As String, filename As String, stream As IO.Stream) As AudioObject
+        Dim start = stream.Position
         Try
             Dim sef = Microsoft.Xna.Framework.Audio.SoundEffect.FromStream(stream)
             Return New AudioObject(name, filename, sef)
         Catch ex As Exception
             Try
-                Dim wstream = LoadNonXnbStream(stream)
+                Dim wstream = LoadNonXnbStream(stream, start)
                 Return New AudioObject(name, filename, wstream)
             Catch ex2 As Exception
                 Dim msg As String = filename & vbCrLf & ex2.Message & vbCrLf & ex2.StackTrace.ToString
@@ -184,14 +185,15 @@ Public Class AudioObject
     End Function
 
     ''' <summary>
-    ''' Tries MP3, then WAV, then AIFF, and returns the result converted to PCM.
+    ''' Tries MP3, then WAV, then AIFF, each from start, and returns the result converted to PCM.
     ''' </summary>
-    Private Shared Function LoadNonXnbStream(stream As IO.Stream) As WaveStream
+    Private Shared Function LoadNonXnbStream(stream As IO.Stream, start As Long) As WaveStream
         Dim count = 0
         Dim wchannel As WaveStream = Nothing
 
         While wchannel Is Nothing
             Try
+                stream.Position = start
                 Select Case count
                     Case 0
                         wchannel = New Mp3FileReader(stream)

@@ -146,6 +146,17 @@ Public Class ResourceObjectTests
         Assert.Throws(Of ArgumentException)(Function() AudioObject.LoadFromData("Noise", "Noise.xnb", New Byte(63) {}))
     End Sub
 
+    <Fact>
+    Public Sub Audio_LoadsAnAiffThroughNAudio()
+        Dim aiff As New MemoryStream
+        Using writer As New NAudio.Wave.AiffFileWriter(aiff, New NAudio.Wave.WaveFormat(8000, 16, 1))
+            writer.Write(New Byte(3199) {}, 0, 3200)
+        End Using
+        Dim tone = AudioObject.LoadFromData("Tone", "Tone.aiff", aiff.ToArray())
+        Assert.True(tone.IsLoaded)
+        Assert.False(tone.IsXnaFormat)
+    End Sub
+
 #End Region
 
 End Class
