@@ -159,7 +159,8 @@ Namespace System.Speech.Synthesis
                         Try
                             Dim wave As Byte() = RunEspeak(arguments, textToSpeak, generation)
                             If wave Is Nothing Then Return New SpeakCompletedEventArgs(Nothing, True)
-                            If waveFile IsNot Nothing Then waveFile.Append(wave)
+                            ' espeak-ng writes nothing for empty text, which leaves the file a wave with no samples.
+                            If waveFile IsNot Nothing AndAlso wave.Length > 0 Then waveFile.Append(wave)
                             Return New SpeakCompletedEventArgs(Nothing, False)
                         Catch ex As Exception
                             Return New SpeakCompletedEventArgs(ex, False)

@@ -24,6 +24,10 @@ Public Class SpeechTests
     <Fact>
     Public Sub SpeakToFileFillsResultWithAWaveThatGrowsWithTheText()
         Const sentence As String = "This sentence is a good deal longer than the first one."
+        ' Empty text gives a wave with no samples.
+        Assert.True(speaker.SpeakToFile("", english, PromptRate.NotSet, speaker.Formats(0)))
+        AssertWave(speaker.Result, 16384)
+        Assert.Equal(44, speaker.Result.Length)
         Assert.True(speaker.SpeakToFile("Hello.", english, PromptRate.NotSet, speaker.Formats(0)))
         Dim shortWave As Byte() = speaker.Result
         AssertWave(shortWave, 16384)
