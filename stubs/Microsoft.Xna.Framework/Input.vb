@@ -12,6 +12,14 @@ Namespace Microsoft.Xna.Framework.Input
     ''' <summary>Key codes as Windows virtual-key codes (A is 65, Enter 13, LeftShift 160, ...).</summary>
     Public Enum Keys
         None = 0
+        Back = 8
+        Space = 32
+        D0 = 48
+        D9 = 57
+        A = 65
+        Z = 90
+        LeftShift = 160
+        RightShift = 161
     End Enum
 
     Public Structure MouseState
@@ -99,6 +107,10 @@ Namespace Microsoft.Xna.Framework.Input
         Public Function GetPressedKeys() As Keys()
             If m_pressedKeys Is Nothing Then Return New Keys() {}
             Return DirectCast(m_pressedKeys.Clone(), Keys())
+        End Function
+
+        Public Function IsKeyDown(key As Keys) As Boolean
+            Return m_pressedKeys IsNot Nothing AndAlso m_pressedKeys.Contains(key)
         End Function
     End Structure
 

@@ -19,7 +19,7 @@ Public Class InputTests
     ''' The pointer over this point of the window, then the left button as the mouse handler's
     ''' Update sets it from the mouse state.
     ''' </summary>
-    Private Shared Sub Click(game As GameRender, x As Integer, y As Integer)
+    Friend Shared Sub Click(game As GameRender, x As Integer, y As Integer)
         System.Windows.Forms.Cursor.Position = Form(game).PointToScreen(New System.Drawing.Point(x, y))
         Dim mouse = game.InputManager.InputHandlers.OfType(Of MouseInputHandler)().Single()
         mouse.LeftButtonState = ButtonState.Pressed
@@ -29,7 +29,7 @@ Public Class InputTests
     ''' <summary>
     ''' What the window gets from WinForms: it becomes active, then a key goes down.
     ''' </summary>
-    Private Shared Sub PressKey(game As GameRender, key As System.Windows.Forms.Keys)
+    Friend Shared Sub PressKey(game As GameRender, key As System.Windows.Forms.Keys)
         Dim raise = Sub(name As String, e As EventArgs) GetType(System.Windows.Forms.Form).GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Form(game), {e})
         raise("OnActivated", EventArgs.Empty)
         raise("OnKeyDown", New System.Windows.Forms.KeyEventArgs(key))
@@ -66,6 +66,21 @@ Public Class InputTests
         game.Frame()
         Assert.Equal(CType(65, Keys), Assert.Single(boxKeys))
         Assert.Empty(otherKeys)
+    End Sub
+
+    <Fact>
+    Public Sub Typing_IntoTheFocusedTextBox_EditsItsText()
+        Dim game = DispatcherTests.StartAlone()
+        Dim box As New TextBox(game.RootFrame.Content) With {.Location = New Vector2(100, 300), .Size = New Vector2(300, 40), .ZIndex = 1}
+
+        Click(game, 150, 320)
+        ' Each key is held from then on, so Shift stays down for B and C.
+        For Each key In {System.Windows.Forms.Keys.A, System.Windows.Forms.Keys.D1, System.Windows.Forms.Keys.Space, System.Windows.Forms.Keys.ShiftKey,
+                         System.Windows.Forms.Keys.B, System.Windows.Forms.Keys.Back, System.Windows.Forms.Keys.C}
+            PressKey(game, key)
+            game.Frame()
+        Next
+        Assert.Equal("a1 C", box.Text)
     End Sub
 
 End Class

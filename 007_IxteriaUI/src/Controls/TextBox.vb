@@ -1,7 +1,9 @@
 Imports Ixteria.UI.Styles
+Imports Microsoft.Xna.Framework.Input
 Namespace Controls
     ''' <summary>
-    ''' Label subclass whose constructors and Initialize pass straight through to Label.
+    ''' Label subclass whose constructors and Initialize pass straight through to Label; the keys
+    ''' it gets edit its Text.
     ''' </summary>
     Public Class TextBox
         Inherits Label
@@ -26,7 +28,20 @@ Namespace Controls
             MyBase.Initialize()
         End Sub
 
+        ''' <summary>
+        ''' A letter, digit or space key appends its character (a letter upper-case only while Shift
+        ''' is held); Back removes the last character.
+        ''' </summary>
         Private Sub TextBox_KeyDown(sender As Object, e As Ixteria.UI.Input.KeyboradInputEventArgs) Handles Me.KeyDown
+            Dim key = e.KeyValue
+            If key = Keys.Back Then
+                If Text.Length > 0 Then Text = Text.Remove(Text.Length - 1)
+            ElseIf key >= Keys.A AndAlso key <= Keys.Z Then
+                Dim shift = e.KeyboardState.IsKeyDown(Keys.LeftShift) OrElse e.KeyboardState.IsKeyDown(Keys.RightShift)
+                Text &= If(shift, ChrW(key), Char.ToLower(ChrW(key)))
+            ElseIf (key >= Keys.D0 AndAlso key <= Keys.D9) OrElse key = Keys.Space Then
+                Text &= ChrW(key)
+            End If
         End Sub
     End Class
 End Namespace
