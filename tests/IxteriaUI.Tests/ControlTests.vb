@@ -36,6 +36,26 @@ Public Class ControlTests
         page.Draw(New SpriteBatch(game.GraphicsDevice))
     End Sub
 
+    <Fact>
+    Public Sub ListBox_ListsItsItemsSource_AndAClickSelectsAnItem()
+        Dim game = ShowTitle("<Page><ListBox Name='Saves' Location='40, 200' Size='200, 300' /></Page>")
+        Dim saves = Control(Of ListBox)(game, "Saves")
+        Dim events As New List(Of String)
+        AddHandler saves.ItemClick, Sub(sender, e) events.Add("click " & e.Value)
+        AddHandler saves.SelectionChanged, Sub(sender, e) events.Add("selected " & e.Value)
+        AddHandler saves.ItemDblClick, Sub(sender, e) events.Add("double " & e.Value)
+        ' One entry before the list's first frame, one after.
+        saves.ItemsSource.Add("Dawn")
+        game.Frame()
+        saves.ItemsSource.Add("Dusk")
+
+        Assert.Equal({New Rectangle(40, 200, 200, 20), New Rectangle(40, 220, 200, 20)}, saves.Items.Select(Function(item) item.AbsoluteBounds))
+        InputTests.Click(game, 50, 225)
+        InputTests.Click(game, 50, 225)
+        Assert.Equal("Dusk", saves.SelectedItem)
+        Assert.Equal({"click Dusk", "selected Dusk", "click Dusk", "double Dusk"}, events)
+    End Sub
+
     ''' <summary>
     ''' A mouse message at (x, y), handed on as the game hands on what its input handlers report.
     ''' </summary>

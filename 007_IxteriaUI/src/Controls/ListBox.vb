@@ -64,7 +64,7 @@ Namespace Controls
 		Public Event ItemClick(sender As Object, e As EventArgs(Of Object)) '行点击 比如ListBox的行
 		Public Event ItemDblClick(sender As Object, e As EventArgs(Of Object)) 'list行点击
 
-		Public Property ItemsSource As ObservableCollection(Of Object)
+		Public Property ItemsSource As New ObservableCollection(Of Object)
 		Public Property SelectedItem As Object
 		Public Property SelectedItems As IEnumerable(Of Object)
 		Public Property ScrollAlwaysVisible As Boolean = True '滚动条总是可见
@@ -80,11 +80,13 @@ Namespace Controls
 
 		''' <summary>
 		''' ItemsSource must be assigned before Initialize runs, because its CollectionChanged event
-		''' is hooked here. The scroll bar sits at x = Size.X, just right of the content.
+		''' is hooked here and its entries laid out. The scroll bar sits at x = Size.X, just right of
+		''' the content.
 		''' </summary>
 		Protected Overrides Sub Initialize()
 			m_scrollBar.Location = New Vector2(Me.Size.X, 0)
 			AddHandler Me.ItemsSource.CollectionChanged, AddressOf ItemsSource_CollectionChanged '其实还有移除事件
+			UpdateLayout()
 			MyBase.Initialize()
 		End Sub
 
@@ -104,8 +106,45 @@ Namespace Controls
 			Me.m_scrollBar.Location = New Vector2(Me.Size.X, 0)
 
 			Dim ss As Single = Me.m_scrollBar.Value
+			' One item per entry, built anew on every pass and stacked top to bottom, as wide as
+			' the list and as high as its content.
+			Items.ForEach(Sub(item) item.Dispose())
+			Items.Clear()
+			Dim y As Single = 0
+			For Each entry In ItemsSource
+				Dim item = If(TypeOf entry Is UIElementBase, New ListBoxItem(DirectCast(entry, UIElementBase)), New ListBoxItem(Game, entry.ToString()))
+				item.Parent = Me
+				item.Location = New Vector2(0, y)
+				item.Size = New Vector2(Me.Size.X, item.Content.Size.Y)
+				AddHandler item.MouseLeftButtonDown, AddressOf Item_MouseLeftButtonDown
+				Items.Add(item)
+				y += item.Size.Y
+			Next
 			MyBase.UpdateLayout()
 
+		End Sub
+
+		Private m_lastClicked As ListBoxItem
+		Private m_lastClickTime As Date
+
+		''' <summary>
+		''' A click on an item selects its entry; a second click on the same item within the
+		''' system's double-click time is a double click.
+		''' </summary>
+		Private Sub Item_MouseLeftButtonDown(sender As Object, e As Ixteria.UI.Input.MouseInputEventArgs)
+			Dim entry = ItemsSource(Items.IndexOf(sender))
+			RaiseEvent ItemClick(Me, New EventArgs(Of Object)(entry))
+			If Not Object.Equals(entry, SelectedItem) Then
+				SelectedItem = entry
+				RaiseEvent SelectionChanged(Me, New EventArgs(Of Object)(entry))
+			End If
+			If sender Is m_lastClicked AndAlso (Date.Now - m_lastClickTime).TotalMilliseconds <= System.Windows.Forms.SystemInformation.DoubleClickTime Then
+				m_lastClicked = Nothing
+				RaiseEvent ItemDblClick(Me, New EventArgs(Of Object)(entry))
+			Else
+				m_lastClicked = sender
+				m_lastClickTime = Date.Now
+			End If
 		End Sub
 
 		Private Sub ItemsSource_CollectionChanged(sender As Object, e As System.Collections.Specialized.NotifyCollectionChangedEventArgs)
