@@ -489,8 +489,9 @@ Partial Public Class GameRender
             m.Result = True
             ' The first two registered filters never get input here; the game registers itself in
             ' Initialize. The rest are ordered active elements first, then higher ZIndex, then
-            ' deeper level under RootFrame; filters that are not UI elements come last.
-            Dim wnds = (From w In Hwnds.Skip(2)
+            ' deeper level under RootFrame, then the later-registered, drawn on top (the sort is
+            ' stable on the reversed list); filters that are not UI elements come last.
+            Dim wnds = (From w In Hwnds.Skip(2).Reverse()
                         Order By (TypeOf w Is UIElementBase AndAlso DirectCast(w, UIElementBase).IsActive) Descending,
                                  If(TypeOf w Is UIElementBase, DirectCast(w, UIElementBase).ZIndex, -1.0F) Descending,
                                  If(RootFrame Is Nothing OrElse Not TypeOf w Is UIElementBase OrElse Not DirectCast(w, UIElementBase).IsActive, -1, RootFrame.GetLevel(DirectCast(w, UIElementBase))) Descending).ToList()

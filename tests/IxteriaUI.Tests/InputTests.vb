@@ -51,12 +51,24 @@ Public Class InputTests
     End Sub
 
     <Fact>
+    Public Sub Click_OnAButtonOverTheBackgroundImage_ReachesTheButtonFirst()
+        Dim game = DispatcherTests.StartAlone()
+        Dim lake = game.RootFrame.Content.Children.OfType(Of Image)().Single()
+        Dim button As New Button(game.RootFrame.Content) With {.Location = New Vector2(100, 100), .Size = New Vector2(200, 50)}
+        Dim events As New List(Of String)
+        AddHandler lake.MouseLeftButtonDown, Sub() events.Add("image")
+        AddHandler button.MouseLeftButtonDown, Sub() events.Add("button")
+
+        Click(game, 150, 120)
+        Assert.Equal({"button", "image"}, events)
+    End Sub
+
+    <Fact>
     Public Sub KeyPress_ReachesTheFocusedTextBox()
         Dim game = DispatcherTests.StartAlone()
         Dim page = game.RootFrame.Content
-        ' Above the page's background image, which takes the clicks on an equal ZIndex first.
-        Dim box As New TextBox(page) With {.Location = New Vector2(100, 300), .Size = New Vector2(300, 40), .ZIndex = 1}
-        Dim other As New TextBox(page) With {.Location = New Vector2(100, 400), .Size = New Vector2(300, 40), .ZIndex = 1}
+        Dim box As New TextBox(page) With {.Location = New Vector2(100, 300), .Size = New Vector2(300, 40)}
+        Dim other As New TextBox(page) With {.Location = New Vector2(100, 400), .Size = New Vector2(300, 40)}
         Dim boxKeys As New List(Of Keys), otherKeys As New List(Of Keys)
         AddHandler box.KeyDown, Sub(sender, e) boxKeys.Add(e.KeyValue)
         AddHandler other.KeyDown, Sub(sender, e) otherKeys.Add(e.KeyValue)
@@ -71,7 +83,7 @@ Public Class InputTests
     <Fact>
     Public Sub Typing_IntoTheFocusedTextBox_EditsItsText()
         Dim game = DispatcherTests.StartAlone()
-        Dim box As New TextBox(game.RootFrame.Content) With {.Location = New Vector2(100, 300), .Size = New Vector2(300, 40), .ZIndex = 1}
+        Dim box As New TextBox(game.RootFrame.Content) With {.Location = New Vector2(100, 300), .Size = New Vector2(300, 40)}
 
         Click(game, 150, 320)
         ' Each key is held from then on, so Shift stays down for B and C.
