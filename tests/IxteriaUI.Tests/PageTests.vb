@@ -60,6 +60,19 @@ Public Class PageTests
         Assert.Equal(New Color(255, 200, 0, 255), heading.TextStyle.TextColor)
     End Sub
 
+    <Fact>
+    Public Sub FrameControls_OnTheSamplesTitlePage_HoldsTheUnnamedLabelAndItsLine_EachByItsOwnName()
+        Dim game = Show(SampleGame.Install())
+        Dim heading = game.Pages("Title").Children.OfType(Of Label)().Single()
+        Dim line = heading.Children.Single()
+
+        Dim controls = game.RootFrame.Controls
+        Assert.StartsWith("Label_", heading.Name)
+        Assert.StartsWith("TextLine_", line.Name)
+        Assert.Same(heading, controls(heading.Name))
+        Assert.Same(line, controls(line.Name))
+    End Sub
+
     ''' <summary>
     ''' A game's own page type, whose layout must give its heading.
     ''' </summary>

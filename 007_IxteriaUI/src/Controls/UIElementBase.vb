@@ -68,6 +68,7 @@ Namespace Controls
         ''' An element without a parent, for example the root of a XAML tree.
         ''' </summary>
         Public Sub New(g As Game)
+            Me.Name = NameOrNew("")
             Me.Game = g
             Register()
         End Sub
@@ -78,7 +79,7 @@ Namespace Controls
         ''' the pages loaded but not shown take no input.
         ''' </summary>
         Public Sub New(Name As String, Parent As UIElementBase)
-            Me.Name = Name
+            Me.Name = NameOrNew(Name)
             If Parent IsNot Nothing Then
                 Me.Game = Parent.Game
                 Me.Frame = Parent.Frame
@@ -94,7 +95,7 @@ Namespace Controls
         ''' A top-level element owned by a frame, which may be Nothing.
         ''' </summary>
         Public Sub New(Name As String, frame As Compoents.Frame)
-            Me.Name = Name
+            Me.Name = NameOrNew(Name)
             If frame IsNot Nothing Then
                 Me.Game = frame.Game
                 Me.Frame = frame
@@ -102,6 +103,15 @@ Namespace Controls
                 Register()
             End If
         End Sub
+
+        ''' <summary>
+        ''' An empty name becomes the type's name, "_" and a new Guid's text, as the controls name an
+        ''' unnamed instance, so every element has its own name.
+        ''' </summary>
+        Private Function NameOrNew(Name As String) As String
+            If Name <> "" Then Return Name
+            Return Me.GetType().Name & "_" & Ixteria.Common.Helper.ModuleTypeSystem.BytesToString(Guid.NewGuid().ToByteArray())
+        End Function
 
         ''' <summary>
         ''' Puts this element among the game's message receivers, so input reaches WndProc.
