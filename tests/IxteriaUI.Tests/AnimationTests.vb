@@ -47,6 +47,20 @@ Public Class AnimationTests
     End Sub
 
     <Fact>
+    Public Sub Animation_AtFps30_StepsThirtyTimesASecond_AndEndsAtTo()
+        Dim game = DispatcherTests.StartAlone()
+        Dim button As New Button(game.RootFrame.Content)
+        Dim move As New Vector2Animation(30) With {.Duration = TimeSpan.FromSeconds(1), .[To] = New Vector2(60, 60)}
+        move.BeginAnimation(button, "Location")
+
+        For i = 1 To 45
+            game.Frame()
+        Next
+        Assert.Equal(New Vector2(60, 60), button.Location)
+        Assert.True(move.IsFinished)
+    End Sub
+
+    <Fact>
     Public Sub Vector4AndRectangle_PassThroughIntermediateValues_AndEndAtTo()
         Dim game = DispatcherTests.StartAlone()
         Dim sized As New ContentControl(game.RootFrame.Content) With {.Size = New Vector2(200, 100)}

@@ -184,9 +184,9 @@ Public MustInherit Class AnimationBase
     End Sub
 
     Private Function CalculateProgressIncremental(ByVal Time As TimeSpan) As Single
-        ' Steps assume 60 calls per second whatever FPS holds. A 2-second Duration gives 1/120, so
-        ' Progress reaches 1 after 120 calls.
-        Return 1.0F / CSng(Time.TotalSeconds * 60.0)
+        ' FPS steps a second, as the typed animations step their values. A 2-second Duration at
+        ' FPS 60 gives 1/120, so Progress reaches 1 after 120 calls.
+        Return 1.0F / CSng(Time.TotalSeconds * FPS)
     End Function
 
 #End Region
