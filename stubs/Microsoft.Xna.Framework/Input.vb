@@ -12,7 +12,15 @@ Namespace Microsoft.Xna.Framework.Input
     ''' <summary>Key codes as Windows virtual-key codes (A is 65, Enter 13, LeftShift 160, ...).</summary>
     Public Enum Keys
         None = 0
+        Back = 8
         Escape = 27
+        Space = 32
+        D0 = 48
+        D9 = 57
+        A = 65
+        Z = 90
+        LeftShift = 160
+        RightShift = 161
     End Enum
 
     Public Structure MouseState

@@ -19,7 +19,7 @@ Public Class InputTests
     ''' The pointer over this point of the window, then the left button as the mouse handler's
     ''' Update sets it from the mouse state.
     ''' </summary>
-    Private Shared Sub Click(game As GameRender, x As Integer, y As Integer)
+    Friend Shared Sub Click(game As GameRender, x As Integer, y As Integer)
         System.Windows.Forms.Cursor.Position = Form(game).PointToScreen(New System.Drawing.Point(x, y))
         Dim mouse = game.InputManager.InputHandlers.OfType(Of MouseInputHandler)().Single()
         mouse.LeftButtonState = ButtonState.Pressed
@@ -29,7 +29,7 @@ Public Class InputTests
     ''' <summary>
     ''' What the window gets from WinForms: it becomes active, then a key goes down.
     ''' </summary>
-    Private Shared Sub PressKey(game As GameRender, key As System.Windows.Forms.Keys)
+    Friend Shared Sub PressKey(game As GameRender, key As System.Windows.Forms.Keys)
         Dim raise = Sub(name As String, e As EventArgs) GetType(System.Windows.Forms.Form).GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Form(game), {e})
         raise("OnActivated", EventArgs.Empty)
         raise("OnKeyDown", New System.Windows.Forms.KeyEventArgs(key))
@@ -51,12 +51,24 @@ Public Class InputTests
     End Sub
 
     <Fact>
+    Public Sub Click_OnAButtonOverTheBackgroundImage_ReachesTheButtonFirst()
+        Dim game = DispatcherTests.StartAlone()
+        Dim lake = game.RootFrame.Content.Children.OfType(Of Image)().Single()
+        Dim button As New Button(game.RootFrame.Content) With {.Location = New Vector2(100, 100), .Size = New Vector2(200, 50)}
+        Dim events As New List(Of String)
+        AddHandler lake.MouseLeftButtonDown, Sub() events.Add("image")
+        AddHandler button.MouseLeftButtonDown, Sub() events.Add("button")
+
+        Click(game, 150, 120)
+        Assert.Equal({"button", "image"}, events)
+    End Sub
+
+    <Fact>
     Public Sub KeyPress_ReachesTheFocusedTextBox()
         Dim game = DispatcherTests.StartAlone()
         Dim page = game.RootFrame.Content
-        ' Above the page's background image, which takes the clicks on an equal ZIndex first.
-        Dim box As New TextBox(page) With {.Location = New Vector2(100, 300), .Size = New Vector2(300, 40), .ZIndex = 1}
-        Dim other As New TextBox(page) With {.Location = New Vector2(100, 400), .Size = New Vector2(300, 40), .ZIndex = 1}
+        Dim box As New TextBox(page) With {.Location = New Vector2(100, 300), .Size = New Vector2(300, 40)}
+        Dim other As New TextBox(page) With {.Location = New Vector2(100, 400), .Size = New Vector2(300, 40)}
         Dim boxKeys As New List(Of Keys), otherKeys As New List(Of Keys)
         AddHandler box.KeyDown, Sub(sender, e) boxKeys.Add(e.KeyValue)
         AddHandler other.KeyDown, Sub(sender, e) otherKeys.Add(e.KeyValue)
@@ -66,6 +78,21 @@ Public Class InputTests
         game.Frame()
         Assert.Equal(CType(65, Keys), Assert.Single(boxKeys))
         Assert.Empty(otherKeys)
+    End Sub
+
+    <Fact>
+    Public Sub Typing_IntoTheFocusedTextBox_EditsItsText()
+        Dim game = DispatcherTests.StartAlone()
+        Dim box As New TextBox(game.RootFrame.Content) With {.Location = New Vector2(100, 300), .Size = New Vector2(300, 40)}
+
+        Click(game, 150, 320)
+        ' Each key is held from then on, so Shift stays down for B and C.
+        For Each key In {System.Windows.Forms.Keys.A, System.Windows.Forms.Keys.D1, System.Windows.Forms.Keys.Space, System.Windows.Forms.Keys.ShiftKey,
+                         System.Windows.Forms.Keys.B, System.Windows.Forms.Keys.Back, System.Windows.Forms.Keys.C}
+            PressKey(game, key)
+            game.Frame()
+        Next
+        Assert.Equal("a1 C", box.Text)
     End Sub
 
 End Class
