@@ -53,7 +53,7 @@ Partial Public Class GameRender
 #Region "ISafeNativeMethods"
 
     ''' <summary>
-    ''' Each entry pairs a timer with its creation time; ticks are measured from that time.
+    ''' Each entry pairs a timer with the time of its last tick, at first of its creation.
     ''' </summary>
     Property Timers As List(Of Tuple(Of Date, Win32Timer)) = New List(Of Tuple(Of Date, Win32Timer)) Implements ISafeNativeMethods.Timers
     Public Property Hwnds As List(Of IMessageFilter) = New List(Of IMessageFilter) Implements ISafeNativeMethods.Hwnds
@@ -82,10 +82,8 @@ Partial Public Class GameRender
     End Sub
 
     ''' <summary>
-    ''' Runs once per Update, so a timer ticks only on frames where the rounded milliseconds since
-    ''' creation are an exact multiple of Interval. At 60 frames per second with an Interval of 100,
-    ''' 100.02 ms rounds to 100 and fires, but multiples falling between frames are skipped. An
-    ''' Interval of 0 makes Mod throw, which Update logs before the game loop updates.
+    ''' Runs once per Update: a timer ticks on the first frame once Interval has passed since its
+    ''' last tick, and the next is measured from then.
     ''' </summary>
     Private Sub UpdateTimers(gameTime As GameTimeEventArgs) Implements ISafeNativeMethods.UpdateTimers
         SyncLock Timers
@@ -97,7 +95,8 @@ Partial Public Class GameRender
                 ElseIf t.Item2.Invalid Then
                     Timers.Remove(t)
                 Else
-                    If CInt(elapsedTime.TotalMilliseconds) Mod t.Item2.Interval = 0 Then
+                    If elapsedTime.TotalMilliseconds >= t.Item2.Interval Then
+                        Timers(Timers.IndexOf(t)) = New Tuple(Of Date, Win32Timer)(Date.Now, t.Item2)
                         t.Item2.FireTick(elapsedTime)
                     End If
                 End If

@@ -60,15 +60,30 @@ Public Class AnimationTests
         Assert.True(move.IsFinished)
     End Sub
 
+    ''' <summary>
+    ''' A content control with a Vector3 property.
+    ''' </summary>
+    Private Class Placed
+        Inherits ContentControl
+
+        Public Sub New(parent As UIElementBase)
+            MyBase.New(parent)
+        End Sub
+
+        Public Property Position As Vector3
+    End Class
+
     <Fact>
-    Public Sub Vector4AndRectangle_PassThroughIntermediateValues_AndEndAtTo()
+    Public Sub Vector3Vector4AndRectangle_PassThroughIntermediateValues_AndEndAtTo()
         Dim game = DispatcherTests.StartAlone()
         Dim sized As New ContentControl(game.RootFrame.Content) With {.Size = New Vector2(200, 100)}
-        Dim placed As New ContentControl(game.RootFrame.Content)
+        Dim placed As New Placed(game.RootFrame.Content) With {.Position = New Vector3(1, 2, 3)}
         Dim share As New Vector4Animation With {.Duration = TimeSpan.FromSeconds(0.5), .[To] = New Vector4(0, 0, 1, 1)}
         Dim bounds As New RectangleAnimation With {.Duration = TimeSpan.FromSeconds(0.5), .[To] = New Rectangle(100, 40, 60, 20)}
+        Dim move As New Vector3Animation With {.Duration = TimeSpan.FromSeconds(0.5), .[To] = New Vector3(11, 12, 13)}
         share.BeginAnimation(sized, "ContentBoundsPercentage")
         bounds.BeginAnimation(placed, "ContentBounds")
+        move.BeginAnimation(placed, "Position")
 
         For i = 1 To 15
             game.Frame()
@@ -76,6 +91,8 @@ Public Class AnimationTests
         Assert.InRange(sized.ContentBoundsPercentage.Z, 0.45F, 0.55F)
         Assert.InRange(placed.ContentBounds.X, 45, 55)
         Assert.InRange(placed.ContentBounds.Height, 8, 12)
+        Assert.InRange(placed.Position.X, 5.5F, 6.5F)
+        Assert.InRange(placed.Position.Z, 7.5F, 8.5F)
 
         For i = 1 To 20
             game.Frame()
@@ -83,6 +100,7 @@ Public Class AnimationTests
         Assert.Equal(New Vector4(0, 0, 1, 1), sized.ContentBoundsPercentage)
         Assert.Equal(New Rectangle(0, 0, 200, 100), sized.ContentBounds)
         Assert.Equal(New Rectangle(100, 40, 60, 20), placed.ContentBounds)
+        Assert.Equal(New Vector3(11, 12, 13), placed.Position)
     End Sub
 
 End Class

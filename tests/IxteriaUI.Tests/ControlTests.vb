@@ -66,11 +66,39 @@ Public Class ControlTests
         game.DispachMessage(m)
     End Sub
 
+    ''' <summary>
+    ''' An element that counts the updates and draws it is given.
+    ''' </summary>
+    Private Class Probe
+        Inherits UIElementBase
+        Public Updates, Draws As Integer
+
+        Public Sub New(parent As UIElementBase)
+            MyBase.New("", parent)
+        End Sub
+
+        Public Overrides Sub Update(gameTime As GameTime)
+            Updates += 1
+        End Sub
+
+        Public Overrides Sub Draw(SpriteBatch As SpriteBatch)
+            Draws += 1
+        End Sub
+    End Class
+
     <Fact>
-    Public Sub SliderBar_FirstDrag_MovesTheThumbAsFarAsThePointer()
+    Public Sub SliderBar_UpdatesAndDrawsItsThumb_AndTheFirstDragMovesItAsFarAsThePointer()
         Dim game = ShowTitle("<Page><SliderBar Name='Volume' Location='40, 500' Size='200, 20' SliderTexture='Images\Lake.xnb' /></Page>")
-        Dim thumb = Control(Of SliderBar)(game, "Volume").Children.Single()
+        Dim thumb = DirectCast(Control(Of SliderBar)(game, "Volume").Children.Single(), Image)
         thumb.Size = New Vector2(20, 20)
+        Dim probe As New Probe(thumb)
+        thumb.Content = probe
+
+        For i = 1 To 3
+            game.Frame()
+        Next
+        game.Pages("Title").Draw(New SpriteBatch(game.GraphicsDevice))
+        Assert.Equal({3, 1}, {probe.Updates, probe.Draws})
 
         Send(game, MessageType.WM_LBUTTONDOWN, 45, 505)
         Send(game, MessageType.WM_MOUSEMOVE, 55, 505)

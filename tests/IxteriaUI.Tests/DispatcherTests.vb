@@ -77,19 +77,28 @@ Public Class DispatcherTests
     End Sub
 
     <Fact>
-    Public Sub DispatcherTimer_Ticks_UntilStopped()
+    Public Sub DispatcherTimer_TicksEveryInterval_UntilStopped()
         Dim game = StartAlone()
-        Dim timer As New DispatcherTimer(game.RootFrame.Dispatcher) With {.Interval = TimeSpan.Zero}
-        Dim ticks = 0
-        AddHandler timer.Tick, Sub() ticks += 1
-        timer.Start()
+        ' Started once the game has run a while, as game code starts it.
         Frames(game, 10)
-        Assert.InRange(ticks, 2, 10)
+        Dim timer As New DispatcherTimer(game.RootFrame.Dispatcher) With {.Interval = TimeSpan.FromMilliseconds(200)}
+        Dim clock = Diagnostics.Stopwatch.StartNew()
+        Dim ticks As New List(Of Long)
+        AddHandler timer.Tick, Sub() ticks.Add(clock.ElapsedMilliseconds)
+        timer.Start()
+        ' Frames about 60 a second for 1.5 s, the first a frame's time after the start: a tick
+        ' about every 200 ms.
+        Do While clock.ElapsedMilliseconds < 1500
+            Threading.Thread.Sleep(15)
+            game.Frame()
+        Loop
+        Assert.InRange(ticks.Count, 5, 8)
+        Assert.All(ticks.Zip(ticks.Skip(1), Function(a, b) b - a), Sub(gap) Assert.InRange(gap, 180L, 400L))
 
         timer.Stop()
-        Dim stoppedAt = ticks
-        Frames(game, 5)
-        Assert.Equal(stoppedAt, ticks)
+        Dim stoppedAt = ticks.Count
+        Frames(game, 30)
+        Assert.Equal(stoppedAt, ticks.Count)
     End Sub
 
     <Fact>

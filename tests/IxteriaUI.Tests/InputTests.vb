@@ -88,10 +88,19 @@ Public Class InputTests
         Click(game, 150, 320)
         ' Each key is held from then on, so Shift stays down for B and C.
         For Each key In {System.Windows.Forms.Keys.A, System.Windows.Forms.Keys.D1, System.Windows.Forms.Keys.Space, System.Windows.Forms.Keys.ShiftKey,
-                         System.Windows.Forms.Keys.B, System.Windows.Forms.Keys.Back, System.Windows.Forms.Keys.C}
+                         System.Windows.Forms.Keys.B}
             PressKey(game, key)
             game.Frame()
         Next
+        ' A click on the text focuses its line; Back replaces that line, and what is left stays shown.
+        Click(game, 105, 305)
+        PressKey(game, System.Windows.Forms.Keys.Back)
+        game.Frame()
+        Assert.Equal(1.0F, box.Children.OfType(Of TextLine)().Single().Progress)
+        ' The keys still reach the box with the pointer elsewhere.
+        System.Windows.Forms.Cursor.Position = Form(game).PointToScreen(New System.Drawing.Point(700, 50))
+        PressKey(game, System.Windows.Forms.Keys.C)
+        game.Frame()
         Assert.Equal("a1 C", box.Text)
     End Sub
 

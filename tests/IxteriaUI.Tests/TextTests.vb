@@ -20,6 +20,12 @@ Public Class TextTests
         Assert.Equal(New Vector2(40, 460), story.EndingPoint.Value)
         story.Progress = 1.0F
         Assert.Equal(New Vector2(140, 460), story.EndingPoint.Value)
+
+        ' 24 words, 119 characters: cut until what is left fits, so no line is wider than the label.
+        story.Text = String.Join(" ", Enumerable.Repeat("mist", 24))
+        Assert.Equal(14, story.VisibleLines.Count)
+        Assert.All(story.VisibleLines, Sub(line) Assert.InRange(line.Length, 1, 10))
+        Assert.Equal(story.Text, String.Concat(story.VisibleLines))
     End Sub
 
     <Fact>

@@ -70,6 +70,15 @@ Public Class Vector3Animation
 
 #Region "动画"
 
+    ''' <summary>
+    ''' Starts from From, or else from the property's current value.
+    ''' </summary>
+    Public Overrides Sub BeginAnimation(ByVal TargetObject As IAnimatable, ByVal TargetPropertyName As String)
+        MyBase.BeginAnimation(TargetObject, TargetPropertyName)
+        Value = If(From, CType(TargetProperty.GetValue(TargetObject, Nothing), Vector3))
+        Incremental = CalculateIncremental(Value, [To], Duration)
+    End Sub
+
     Public Overrides Sub OnComplete()
         ' Sets the exact target at the end, since summed floating-point steps rarely land on To.
         TargetProperty.SetValue(TargetObject, [To], Nothing)

@@ -186,22 +186,18 @@ Namespace Controls
 					res.Add(ss) : Continue For
 				End If
 				Dim index As Integer = 0
-				' Number of chunks to cut, for example sw 450 and width 200 give 2.25 + 0.5, which
-				' rounds to 3.
-				Dim i As Integer = CType((sw / width + 0.5), Integer)
-				Dim j As Integer = CType((ss.Length / i), Integer)
-				For k As Integer = 0 To i - 1
+				' Chunks are cut until what is left fits.
+				Do While font.MeasureString(ss.Substring(index)).X > width
 					Dim ToIndex As Integer = ss.Length - index
-					' Each chunk is the longest prefix still narrower than width.
-					For l As Integer = 0 To ss.Length - index - 1
+					' Each chunk is the longest prefix still narrower than width, at least one
+					' character.
+					For l As Integer = 0 To ss.Length - index
 						Dim LineChar As String = ss.Substring(index, l)
-						If font.MeasureString(LineChar).X >= width Then ToIndex = l - 1 : Exit For
+						If font.MeasureString(LineChar).X >= width Then ToIndex = Math.Max(l - 1, 1) : Exit For
 					Next
 					res.Add(ss.Substring(index, ToIndex))
 					index += ToIndex
-				Next
-				' Any text left after the estimated chunks becomes one more line, without further
-				' splitting.
+				Loop
 				If index < ss.Length Then res.Add(ss.Substring(index))
 			Next
 			Return res

@@ -36,6 +36,19 @@ Namespace Controls
         ''' </summary>
         Private WithEvents Slider As Image
 
+        ''' <summary>
+        ''' The thumb is updated and drawn here, as a Panel updates and draws its children.
+        ''' </summary>
+        Public Overrides Sub Update(gameTime As GameTime)
+            Slider.Update(gameTime)
+            MyBase.Update(gameTime)
+        End Sub
+
+        Public Overrides Sub Draw(SpriteBatch As Microsoft.Xna.Framework.Graphics.SpriteBatch)
+            If Visible Then Slider.Draw(SpriteBatch)
+            MyBase.Draw(SpriteBatch)
+        End Sub
+
         Private Sub Slider_MouseLeftButtonDown(sender As Object, e As Ixteria.UI.Input.MouseInputEventArgs) Handles Slider.MouseLeftButtonDown
             e.Handled = True
             m_mouseLeftButtonDown = True

@@ -42,6 +42,9 @@ Namespace Controls
             ElseIf (key >= Keys.D0 AndAlso key <= Keys.D9) OrElse key = Keys.Space Then
                 Text &= ChrW(key)
             End If
+            ' What is typed stays shown in full, also after Back rebuilds the lines (a rebuilt
+            ' text restarts the Label's reveal at 0).
+            Progress = 1
         End Sub
     End Class
 End Namespace

@@ -401,13 +401,14 @@ Namespace Controls
         End Sub
 
         ''' <summary>
-        ''' Leaves the game's message receivers and the parent's Children.
+        ''' Leaves the game's message receivers and the parent's Children; the focus passes to the
+        ''' parent.
         ''' </summary>
         Protected Overridable Sub Dispose(disposing As Boolean)
             If Not m_disposed AndAlso disposing Then
                 If SafeNativeMethods IsNot Nothing Then SafeNativeMethods.UnRegisterWindowClass(Me)
+                If s_focused Is Me Then s_focused = Parent
                 Parent = Nothing
-                If s_focused Is Me Then s_focused = Nothing
             End If
             m_disposed = True
         End Sub
