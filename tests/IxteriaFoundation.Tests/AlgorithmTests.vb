@@ -30,6 +30,17 @@ Public Class AlgorithmTests
     End Sub
 
     <Fact>
+    Public Sub Image_GradientStepsFromTheTopRowToTheBottomRow_InBandsOfDivisorRows()
+        Dim rows = Function(divisor As Integer)
+                       Dim pixels(7) As Color
+                       Image.GetGradientColorTexture(Nothing, New Vector2(2, 4), Color.Black, Color.White, divisor).GetData(pixels)
+                       Return {0, 2, 4, 6}.Select(Function(i) pixels(i).R).ToArray()
+                   End Function
+        Assert.Equal(New Byte() {0, 85, 170, 255}, rows(1))
+        Assert.Equal(New Byte() {0, 0, 170, 170}, rows(2))
+    End Sub
+
+    <Fact>
     Public Sub RandomBetween_StaysFromMinUpToMax()
         For i = 1 To 200
             Dim v = Ixteria.Foundation.Algorithm.Math.RandomBetween(2.0F, 5.0F)

@@ -88,6 +88,20 @@ Public Class MessagingTests
     End Sub
 
     <Fact>
+    Public Sub Timer_CallsBackAfterItsDueTime_ThenEveryPeriod_UntilDisposed()
+        Dim states As New Concurrent.ConcurrentQueue(Of Object)
+        Dim timer As New Ixteria.Foundation.Threading.Timer(Sub(state) states.Enqueue(state), "st", TimeSpan.FromMilliseconds(50), TimeSpan.FromMilliseconds(50))
+        Global.System.Threading.Thread.Sleep(600)
+        timer.Dispose()
+        Assert.InRange(states.Count, 5, 12)
+        Assert.All(states, Sub(state) Assert.Equal("st", state))
+
+        Dim stoppedAt = states.Count
+        Global.System.Threading.Thread.Sleep(200)
+        Assert.Equal(stoppedAt, states.Count)
+    End Sub
+
+    <Fact>
     Public Sub Win32Timer_FireTickRaisesTickAndCallsTheCallback()
         Dim calls As New List(Of String)
         Dim timer As New Win32Timer(3, 1, 100, Sub(s, e) calls.Add("callback " & CType(e, EventArgs(Of TimeSpan)).Value.TotalMilliseconds))

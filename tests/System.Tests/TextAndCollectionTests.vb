@@ -29,6 +29,26 @@ Public Class TextAndCollectionTests
     End Sub
 
     <Fact>
+    Public Sub ListViewItemListsEachTextOnce()
+        Dim item As New Windows.Forms.ListViewItem({"a", "b", "c"})
+        ' Called as the module's, since the item's own ToString hides the extension form.
+        Assert.Equal("{a, b, c}", Windows.Forms.Extension.ToString(item))
+    End Sub
+
+    <Fact>
+    Public Sub ListBoxSortsNumbersAndStrings()
+        Using numbers As New Windows.Forms.ListBox(), words As New Windows.Forms.ListBox()
+            numbers.Items.AddRange({3, 1, 2})
+            ' Called as the module's, since ListBox's own protected Sort hides the extension form.
+            Windows.Forms.Extension.Sort(Of Integer)(numbers)
+            Assert.Equal({1, 2, 3}, numbers.Items.Cast(Of Integer))
+            words.Items.AddRange({"dusk", "dawn"})
+            Windows.Forms.Extension.Sort(Of String)(words)
+            Assert.Equal({"dawn", "dusk"}, words.Items.Cast(Of String))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub SearchConvertAndJoin()
         Dim list As New List(Of Integer) From {1, 2, 3}
         Dim found As Integer

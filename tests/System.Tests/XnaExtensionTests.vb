@@ -14,6 +14,14 @@ Public Class XnaExtensionTests
     End Sub
 
     <Fact>
+    Public Sub RectangleTextureColoursTheTopRowAndTheLeftColumn()
+        Dim texture = New Rectangle(10, 10, 5, 2).GenerateRetangleTexture(Nothing, c:=Color.Red)
+        Dim pixels(9) As Color
+        texture.GetData(pixels)
+        Assert.Equal({"#####", "#...."}, {0, 1}.Select(Function(row) String.Concat(pixels.Skip(row * 5).Take(5).Select(Function(p) If(p = Color.Red, "#", ".")))))
+    End Sub
+
+    <Fact>
     Public Sub PreMultiplyAlphasScalesColoursByAlpha()
         Dim texture As New Texture2D(Nothing, 2, 1)
         texture.SetData({New Color(200, 100, 50, 128), New Color(10, 20, 30, 255)})
@@ -26,7 +34,10 @@ Public Class XnaExtensionTests
 
     <Fact>
     Public Sub PointsVectorsAndIntersectionDepth()
-        Assert.Equal(New Point(2, 3), New Vector2(1.5F, 2.4F).ToPoint())
+        ' Rounded once, halves up.
+        Assert.Equal(New Point(1, 3), New Vector2(1, 3).ToPoint())
+        Assert.Equal(New Point(1, 3), New Vector2(1.4F, 2.6F).ToPoint())
+        Assert.Equal(New Point(2, 3), New Vector2(1.5F, 2.5F).ToPoint())
         Assert.Equal(New Vector2(2, 3), New Point(2, 3).ToVector2())
         Assert.Equal(New Vector2(-2, -4), GetIntersectionDepth(New Rectangle(0, 0, 4, 4), New Rectangle(2, 0, 4, 4)))
         Assert.Equal(Vector2.Zero, GetIntersectionDepth(New Rectangle(0, 0, 4, 4), New Rectangle(10, 0, 4, 4)))

@@ -89,13 +89,15 @@ Public NotInheritable Class Image
         Dim diffComp As Vector4 = endColor.ToVector4() - startColor.ToVector4()
         Dim pixel As Color
         pixel = New Color(startColor.ToVector4() + 0 * (diffComp / divisor))
+        ' Row i's share of the way from startColor (top row) to endColor (bottom row).
+        Dim steps As Integer = Global.System.Math.Max(CInt(r.Y) - 1, 1)
 
         For i As Integer = 0 To CInt(r.Y) - 1
             ' The colour is recomputed only on rows that are multiples of divisor, giving bands
             ' divisor rows tall. A divisor of 0 throws DivideByZeroException.
             If (i Mod divisor) = 0 Then
                 'Pixel色計算
-                pixel = New Color(startColor.ToVector4() + i * (diffComp / divisor))
+                pixel = New Color(startColor.ToVector4() + i * (diffComp / steps))
             End If
 
             For j As Integer = 0 To CInt(r.X) - 1

@@ -166,10 +166,22 @@ Namespace Threading
 
         Private m_period As TimeSpan
 
+        ''' <summary>
+        ''' Calls callback(state) once dueTime has passed, then every period, until disposed.
+        ''' </summary>
         Public Sub New(callback As TimerCallback, state As Object, dueTime As TimeSpan, period As TimeSpan)
+            m_callBack = callback
+            m_state = state
+            m_dueTime = dueTime
+            m_period = period
             m_task = New Task(Sub()
-
-                              End Sub)
+                                  Task.Delay(m_dueTime).Wait()
+                                  Do Until disposedValue
+                                      m_callBack(m_state)
+                                      Task.Delay(m_period).Wait()
+                                  Loop
+                              End Sub, TaskCreationOptions.LongRunning)
+            m_task.Start()
         End Sub
 
         Private disposedValue As Boolean  ' To detect redundant calls

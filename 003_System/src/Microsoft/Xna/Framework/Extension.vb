@@ -7,7 +7,8 @@ Namespace Microsoft.Xna.Framework
     Public Module Extension
         <Extension>
         Public Function ToPoint(source As Vector2) As Point
-            Dim ret As New Point(source.X + 0.5, source.Y + 0.5)
+            ' Half a pixel up, then down to the whole pixel: 1.5 gives 2 and 1.4 gives 1.
+            Dim ret As New Point(CInt(Math.Floor(source.X + 0.5)), CInt(Math.Floor(source.Y + 0.5)))
             Return ret
         End Function
 
@@ -52,10 +53,11 @@ Namespace Microsoft.Xna.Framework
 
             For i = 0 To rect.Width - 1
                 For j = 0 To rect.Height - 1
+                    ' Pixels are stored row by row: column i of row j is at j * Width + i.
                     If i = 0 Or j = 0 Then
-                        ca(i * rect.Height + j) = c
+                        ca(j * rect.Width + i) = c
                     Else
-                        ca(i * rect.Height + j) = Color.Transparent
+                        ca(j * rect.Width + i) = Color.Transparent
                     End If
                 Next
             Next

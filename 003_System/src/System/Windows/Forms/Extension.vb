@@ -117,9 +117,8 @@ Public Module Extension
 
     <System.Runtime.CompilerServices.Extension()>
     Public Function ToString(ByRef item As ListViewItem, Optional delim$ = ", ") As String
+        ' The first sub-item is the item's own text.
         Dim l As New List(Of String)
-        l.Add(item.Text)
-
         For Each subItem As ListViewItem.ListViewSubItem In item.SubItems
             l.Add(subItem.Text)
         Next
@@ -179,9 +178,8 @@ Public Module Extension
     Public Sub Sort(Of T As IComparable(Of T))(ByVal [Me] As ListBox)
         If [Me].Items.Count = 0 Then Return
 
-        ' An array of Count elements. CopyTo throws if any item is not a T.
-        Dim items([Me].Items.Count - 1) As T
-        [Me].Items.CopyTo(items, 0)
+        ' An array of Count elements. Cast throws if any item is not a T.
+        Dim items = [Me].Items.Cast(Of T).ToArray()
         Array.Sort(items)
 
         ' Items are cleared and re-added, so the current selection is lost.
