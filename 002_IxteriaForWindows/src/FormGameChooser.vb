@@ -80,29 +80,36 @@ Public Class FormGameChooser
                             PB_Progress.Visible = True
                             Dim thrd As New Threading.Thread(
                                 Sub()
-                                    ' Creates an empty name.zip and closes it at once; Delete
-                                    ' removes this file along with the game folder.
-                                    Using stream = g_filestorage.OpenFile(name + ".zip", Ixteria.Foundation.IO.FileMode.Create, FileAccess.ReadWrite)
-                                    End Using
-                                    Dim game As New IxteriaGamePackage(name, stm, g_filestorage)
-                                    g_gameList.Add(game)
-                                    ' The worker thread cannot touch controls, so hiding the bar
-                                    ' and starting the game are posted to the UI thread.
-                                    Me.BeginInvoke(
-                                        Sub()
-                                            PB_Progress.Visible = False
-                                            StartGame(game.Name)
-                                        End Sub
-                                        )
-                                    stm.Close()
+                                    Try
+                                        ' Creates an empty name.zip and closes it at once; Delete
+                                        ' removes this file along with the game folder.
+                                        Using stream = g_filestorage.OpenFile(name + ".zip", Ixteria.Foundation.IO.FileMode.Create, FileAccess.ReadWrite)
+                                        End Using
+                                        Dim game As New IxteriaGamePackage(name, stm, g_filestorage)
+                                        g_gameList.Add(game)
+                                        ' The worker thread cannot touch controls, so hiding the bar
+                                        ' and starting the game are posted to the UI thread.
+                                        Me.BeginInvoke(
+                                            Sub()
+                                                PB_Progress.Visible = False
+                                                StartGame(game.Name)
+                                            End Sub
+                                            )
+                                    Catch ex As Exception
+                                        ' A file that is no game package is logged as the dialog's
+                                        ' errors are, and the chooser stays as it was.
+                                        Common.Debuger.TraceListener.WriteLine(String.Format("{0}: {1}" & vbCrLf & "{2}" & vbCrLf, Now.ToString, ex.Message, ex.StackTrace.ToString))
+                                        Me.BeginInvoke(Sub() PB_Progress.Visible = False)
+                                    Finally
+                                        stm.Close()
+                                    End Try
                                 End Sub)
                             thrd.Start()
                         End If
                     End With
                 End Using
             Catch ex As Exception
-                ' Covers only the dialog and thread setup; exceptions thrown inside the worker
-                ' thread are not caught here.
+                ' Covers only the dialog and thread setup; the worker thread catches its own.
                 Common.Debuger.TraceListener.WriteLine(String.Format("{0}: {1}" & vbCrLf & "{2}" & vbCrLf, Now.ToString, ex.Message, ex.StackTrace.ToString))
             End Try
         End If
@@ -116,13 +123,15 @@ Public Class FormGameChooser
     End Sub
 
     Private Sub StartToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles StartToolStripMenuItem.Click
-        ' Requires a selected item in the list the menu was opened on.
+        ' Starts the item selected in the list the menu was opened on; with none, nothing happens.
         Dim l As ListBox = CMS.SourceControl
+        If l.SelectedItem Is Nothing Then Return
         StartGame(l.SelectedItem.ToString)
     End Sub
 
     Private Sub DeleteToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles DeleteToolStripMenuItem.Click
         Dim l As ListBox = CMS.SourceControl
+        If l.SelectedItem Is Nothing Then Return
         GameName = l.SelectedItem.ToString
         Dim root = g_gameList.First(Function(game) game.Name = GameName).GameContentRoot
         Dim folders = g_filestorage.GetDirectories()
@@ -136,8 +145,9 @@ Public Class FormGameChooser
     End Sub
 
     Private Sub PropertyToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PropertyToolStripMenuItem.Click
-        ' Looks up the game selected in the list the menu was opened on. First throws if none matches.
+        ' Looks up the game selected in the list the menu was opened on, if any. First throws if none matches.
         Dim l As ListBox = CMS.SourceControl
+        If l.SelectedItem Is Nothing Then Return
         Dim game = (From obj As GamePackageBase In g_gameList Where obj.Name = l.SelectedItem.ToString).First
         Dim sb As New System.Text.StringBuilder()
         With game

@@ -507,11 +507,12 @@ Partial Public Class GameRender
 
         End If
         ' With no target the message goes to RootFrame, and to this game only when RootFrame
-        ' declines it. Without a RootFrame nothing handles it and True is returned.
+        ' declines it: the game translates it (its WndProc would hand it straight back here).
+        ' Without a RootFrame nothing handles it and True is returned.
         If m.HWnd Is Nothing Then
             If RootFrame IsNot Nothing Then
                 If Not RootFrame.WndProc(m) Then
-                    Return WndProc(m)
+                    Return TranslateMessage(m)
                 End If
             End If
         ElseIf TypeOf m.HWnd Is IMessageFilter Then

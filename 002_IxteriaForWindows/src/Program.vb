@@ -14,11 +14,17 @@ Module Program
             For Each fi In dir.GetFiles("*.zip")
                 ' Each zip beside the program unpacks into a sibling folder named after it, e.g.
                 ' game.zip into game.
-                ExtractFromStream(fi.OpenRead, Path.Combine(dir.FullName, Path.GetFileNameWithoutExtension(fi.Name)))
+                ' One that fails is logged and skipped, so the other zips and the command line still
+                ' are taken.
+                Try
+                    ExtractFromStream(fi.OpenRead, Path.Combine(dir.FullName, Path.GetFileNameWithoutExtension(fi.Name)))
+                Catch ex As Exception
+                    Debuger.TraceListener.WriteLine(String.Format("{0}: {1}" & vbCrLf, Now.ToString, ex.Message))
+                End Try
             Next
             g_externalFiles = GetCommandLineArgs(args)
         Catch ex As Exception
-
+            If Debuger IsNot Nothing Then Debuger.TraceListener.WriteLine(String.Format("{0}: {1}" & vbCrLf, Now.ToString, ex.Message))
         End Try
     End Sub
 End Module

@@ -104,6 +104,9 @@ Public Class GamePackageTests
         Dim open = Task.Run(Function() New IxteriaGamePackage("Broken.zip", storage))
         Dim ex = Assert.ThrowsAny(Of Exception)(Function() open.Wait(TimeSpan.FromSeconds(20)))
         Assert.IsType(Of IOException)(ex.InnerException)
+        ' The zip's own error is kept, and no half-extracted folder is left for the next open.
+        Assert.NotNull(ex.InnerException.InnerException)
+        Assert.False(Directory.Exists(Path.Combine(root, "Broken")))
     End Sub
 
 End Class

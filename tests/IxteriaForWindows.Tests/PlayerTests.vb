@@ -28,6 +28,24 @@ Public Class PlayerTests
     End Sub
 
     <Fact>
+    Public Sub Main_SkipsAZipThatFailsToUnpack_AndStillTakesTheOthersAndTheCommandLine()
+        Dim dir = Path.GetDirectoryName(GetType(FormGameChooser).Assembly.Location)
+        AddZip(dir, "Broken.zip", New MemoryStream(New Byte() {1, 2, 3, 4}))
+        AddZip(dir, "Harbor.zip", ConfigurationOnlyPackage("Harbor Lights"))
+        ' Main opens the program's log itself.
+        If Debuger IsNot Nothing Then Debuger.TraceListener.Close()
+        Try
+            Program.Main("Story.rpk")
+            Assert.Equal({"Story.rpk"}, g_externalFiles)
+            Assert.True(File.Exists(Path.Combine(dir, "Harbor", "Configuration.xml")))
+        Finally
+            File.Delete(Path.Combine(dir, "Broken.zip"))
+            File.Delete(Path.Combine(dir, "Harbor.zip"))
+            Directory.Delete(Path.Combine(dir, "Harbor"), True)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ImportedPackage_IsFoundByNameAndByFolder()
         NewGamesFolder()
         ' What the Load button's import does with "Lake.rpk".
@@ -67,6 +85,18 @@ Public Class PlayerTests
             Dim game = g_gameList(1)
             Dim text = AnswerMessageBox(AddressOf chooser.PropertyToolStripMenuItem.PerformClick, System.Windows.Forms.DialogResult.OK)
             Assert.Equal("Name: " & game.Name & Environment.NewLine & "Author: " & game.Author, text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Menu_WithNoGameSelected_DoesNothing()
+        Using chooser = ChooserWithMenuOnSecondGame()
+            chooser.LB_GameList.SelectedIndex = -1
+            chooser.StartToolStripMenuItem.PerformClick()
+            chooser.DeleteToolStripMenuItem.PerformClick()
+            chooser.PropertyToolStripMenuItem.PerformClick()
+            Assert.True(chooser.Visible)
+            Assert.Equal(2, g_gameList.Count)
         End Using
     End Sub
 

@@ -52,6 +52,11 @@ Public Class FileTests
         Dim parallelSeen As New Concurrent.ConcurrentBag(Of String)
         src.ParallelForEach(Sub(f) parallelSeen.Add(f.Name), ".txt", ".png")
         Assert.Equal({"a.txt", "b.txt"}, parallelSeen.OrderBy(Function(n) n))
+        ' With no extensions every file is taken, as ForEach takes them.
+        Write("src/sub/c.dat", "c")
+        Dim allSeen As New Concurrent.ConcurrentBag(Of String)
+        src.ParallelForEach(Sub(f) allSeen.Add(f.Name))
+        Assert.Equal({"a.txt", "b.txt", "c.dat"}, allSeen.OrderBy(Function(n) n))
     End Sub
 
     <Fact>

@@ -6,6 +6,8 @@ Public Class TextAndCollectionTests
         Assert.Equal("", "keyvalue".GetLeft("="))
         Assert.Equal("", "keyvalue".GetRight("="))
         Assert.Equal("bc", "a[bc]d".Substring("[", "]"))
+        Assert.Equal("", "a[bcd".Substring("[", "]"))
+        Assert.Equal("", "abc]d".Substring("[", "]"))
         Assert.Equal("c", "a/b/c".RightOfLastChar("/"))
         Assert.Equal({0, 1}, "aaa".AllIndexOf("aa"))
         Assert.Equal({"a", "b"}, ("a" & Environment.NewLine & Environment.NewLine & "b").SplitLines())
@@ -62,6 +64,9 @@ Public Class TextAndCollectionTests
         Dim items As IList = list
         Assert.Equal("{1,2,3}", Global.System.Collections.Extension.ToString(items))
         Assert.Equal("[a;b]", Global.System.Collections.Extension.ToString(CType(New List(Of String) From {"A", "B"}, IList), Function(o) o.ToString().ToLower(), ";", "[", "]"))
+        Dim empty As IList = New List(Of Integer)
+        Assert.Equal("{}", Global.System.Collections.Extension.ToString(empty))
+        Assert.Equal("[]", Global.System.Collections.Extension.ToString(empty, Function(o) o.ToString(), ";", "[", "]"))
     End Sub
 
     <Fact>

@@ -37,6 +37,17 @@ Public Class TypeAndReflectionTests
         Assert.Equal("hidden", t.GetField(Of String)("secret"))
     End Sub
 
+    <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)>
+    Private Shared Function CallerOfThis() As String
+        Return ModuleHelper.GetCallerInformation(New Diagnostics.StackFrame(), 1).Item2
+    End Function
+
+    <Fact>
+    Public Sub GetCallerInformationCountsUpFromTheGivenFrame()
+        Assert.Equal("GetCallerInformationCountsUpFromTheGivenFrame", CallerOfThis())
+        Assert.Equal("GetCallerInformationCountsUpFromTheGivenFrame", ModuleHelper.GetCallerInformation(New Diagnostics.StackFrame(), 0).Item2)
+    End Sub
+
     <Fact>
     Public Sub CompareableObjectSortsByItsComparison()
         Dim descending As Comparison(Of Integer) = Function(a, b) b - a

@@ -73,7 +73,10 @@ Namespace GamePackage
                     Return ExtractFromStream(packageStream)
                 End Using
             Catch ex As Exception
-                Return False
+                ' What was extracted before the failure is removed, so a later open extracts again
+                ' instead of reading a half package, and the cause goes on with the error.
+                If PhysicalStorage.DirectoryExists(GameContentRoot) Then PhysicalStorage.DeleteDirectory(GameContentRoot, True)
+                Throw New IOException(String.Format("Game package {0} could not be extracted.", strPackageFileName), ex)
             End Try
         End Function
 

@@ -6,14 +6,13 @@ Public Module Extension
     <System.Runtime.CompilerServices.Extension()> _
     Public Function ToString(ByRef [Me] As IList, Optional spliter$ = ",") As String
         ' Joins each item followed by the separator, then drops the final character. For example,
-        ' 1, 2, 3 gives "1,2,3," and then "{1,2,3}". An empty list leaves nothing to drop, so
-        ' Substring gets a negative length and throws.
+        ' 1, 2, 3 gives "1,2,3," and then "{1,2,3}"; an empty list gives "{}".
         Dim tmp As String = "" : Dim obj As Object
         For Each obj In [Me]
             tmp &= obj.ToString & spliter
         Next
 
-        tmp = "{" & tmp.Trim.Substring(0, tmp.Trim.Length - 1) & "}"
+        tmp = "{" & tmp.Trim.Substring(0, Math.Max(tmp.Trim.Length - 1, 0)) & "}"
 
         Return tmp
     End Function
@@ -25,8 +24,8 @@ Public Module Extension
             tmp &= transformer(obj) & spliter
         Next
         ' The cut point is the last separator in the joined text. For example, "a,b," cuts at
-        ' index 3, giving "{a,b}".
-        tmp = prefix & tmp.Trim.Substring(0, tmp.LastIndexOf(spliter)) & postfix
+        ' index 3, giving "{a,b}"; an empty list gives prefix and postfix only.
+        tmp = prefix & tmp.Trim.Substring(0, Math.Max(tmp.LastIndexOf(spliter), 0)) & postfix
         Return tmp
     End Function
 

@@ -79,6 +79,8 @@ Public Module Extension
         ' 2 characters from index 2, "bc".
         LeftIndex = [Me].IndexOf(LeftChar, startIndex)
         RightIndex = [Me].IndexOf(RightChar, LeftIndex + 1)
+        ' Without both markers there is nothing between them, as GetLeft and GetRight give "".
+        If LeftIndex < 0 OrElse RightIndex < 0 Then Return ""
 
         Return [Me].Substring(LeftIndex + LeftChar.Length, RightIndex - LeftIndex - LeftChar.Length)
     End Function

@@ -140,9 +140,11 @@ Public Module ModuleHelper
     ''' <remarks></remarks>
     Public Function GetCallerInformation(ByVal stackFrame As System.Diagnostics.StackFrame, Optional ByVal index As Integer = 0) As Tuple(Of String, String, Integer, Integer)
         Dim stack As New System.Diagnostics.StackTrace(stackFrame)
-        ' index counts from the given frame. Without debug symbols the file name is Nothing and
-        ' the line and column are 0.
-        Dim frame As System.Diagnostics.StackFrame = stack.GetFrame(index)
+        ' index counts from the given frame, which is found by its method on the calling thread's
+        ' stack: a trace of one frame holds no callers. Without debug symbols the file name is
+        ' Nothing and the line and column are 0.
+        Dim frames = New System.Diagnostics.StackTrace(stackFrame.GetFileName IsNot Nothing).GetFrames
+        Dim frame As System.Diagnostics.StackFrame = If(index = 0, stack.GetFrame(0), frames(Array.FindIndex(frames, Function(f) f.GetMethod.Equals(stackFrame.GetMethod)) + index))
         Return New Tuple(Of String, String, Integer, Integer)(frame.GetFileName, frame.GetMethod.Name, frame.GetFileLineNumber, frame.GetFileColumnNumber)
     End Function
 

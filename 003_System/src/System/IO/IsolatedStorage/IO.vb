@@ -152,10 +152,11 @@ Public Module Extension
     Public Sub ParallelForEach([Me] As DirectoryInfo, act As Action(Of FileInfo), ParamArray exts$())
         ' act runs in parallel within one directory and must tolerate concurrent calls.
         ' Subdirectories are handled one after another, each after the parent's files finish. A
-        ' file matching two extensions is processed twice.
+        ' file matching two extensions is processed twice. With no extensions every file is
+        ' taken, as in ForEach.
         If Not [Me].Exists Then Return
         Dim list As New List(Of FileInfo)
-        For Each ext$ In exts
+        For Each ext$ In If(exts.Length > 0, exts, {""})
             list.AddRange([Me].EnumerateFiles("*" + ext))
         Next
 
