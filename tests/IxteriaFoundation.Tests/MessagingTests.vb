@@ -60,7 +60,9 @@ Public Class MessagingTests
     Public Sub SendMessage_HandsTheQueueToFiltersTheFlagLetsThrough()
         Dim tid = Ixteria.Foundation.Threading.Thread.CurrentThread.ThreadID
         Dim filter As New TimerFilter With {.MessageType = MessageType.WM_TIMER}
+        Dim second As New TimerFilter With {.MessageType = MessageType.WM_TIMER}
         ThreadPool.Filters.Add(filter)
+        ThreadPool.Filters.Add(second)
         Try
             ThreadPool.FilterFlag = MessageFilterFlag.KeyMessage
             Dim m = Message.Create(Nothing, MessageType.WM_TIMER)
@@ -71,9 +73,11 @@ Public Class MessagingTests
             Assert.True(ThreadPool.SendMessage(tid, Message.Create(Nothing, MessageType.WM_TIMER)))
             Assert.Equal(2, filter.Received.Count)
             Assert.Same(m, filter.Received(0))
+            Assert.Equal(filter.Received, second.Received)
             Assert.False(ThreadPool.PeekMessage(New Message(), tid, False))
         Finally
             ThreadPool.Filters.Remove(filter)
+            ThreadPool.Filters.Remove(second)
             ThreadPool.FilterFlag = MessageFilterFlag.KeyMessage Or MessageFilterFlag.MouseMessage Or MessageFilterFlag.TimerMessage
         End Try
     End Sub

@@ -13,14 +13,13 @@ Public Class SerializationTests
             New SerializableDictionary(Of String, Integer), New Dictionary(Of String, Integer))
         dic.Add("one", 1) : dic.Add("two", 2)
         Dim s As New Serializer(type)
-        Dim bytes As Byte()
+        Dim back As Dictionary(Of String, Integer)
+        ' The stream Serialize returns is read back as it comes.
         Using ms = s.Serialize(dic)
-            bytes = ms.ToArray()
+            back = If(type = SerializationType.XML,
+                s.Deserialize(Of SerializableDictionary(Of String, Integer))(ms),
+                s.Deserialize(Of Dictionary(Of String, Integer))(ms))
         End Using
-
-        Dim back As Dictionary(Of String, Integer) = If(type = SerializationType.XML,
-            s.Deserialize(Of SerializableDictionary(Of String, Integer))(bytes),
-            s.Deserialize(Of Dictionary(Of String, Integer))(bytes))
 
         Assert.Equal(2, back.Count)
         Assert.Equal(1, back("one"))

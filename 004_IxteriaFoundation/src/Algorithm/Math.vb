@@ -18,13 +18,19 @@ Public MustInherit Class Math
 
 #Region "Method"
 
+    ''' <summary>
+    ''' One generator for every call: generators made in quick succession share their time-based
+    ''' seed, and so their numbers.
+    ''' </summary>
+    Private Shared ReadOnly s_random As New Random()
+
     ''' -----------------------------------------------------------------------------
     ''' <summary>
     '''     ランダムな浮動小数点数を返します。値の範囲はmin以上max未満です。
     ''' </summary>
     ''' -----------------------------------------------------------------------------
     Public Shared Function RandomBetween(min As Single, max As Single) As Single
-        Dim objRand As New Random()
+        Dim objRand As Random = s_random
         ' NextDouble lies in [0, 1) and is mapped onto [min, max). For example, min 2, max 5 and
         ' 0.5 give 3.5.
         Dim num As Single = CSng(min + (objRand.NextDouble() * (max - min)))

@@ -23,7 +23,9 @@ Public Class Email
                 ' False.
                 From = New System.Net.Mail.MailAddress(SmtpUserName, SmtpUserName.GetLeft("@"))
             End If
-            With New System.Net.Mail.SmtpClient(SmtpAddress)
+            ' The client is disposed after the send, which closes its connection to the server.
+            Using client As New System.Net.Mail.SmtpClient(SmtpAddress)
+            With client
                 .UseDefaultCredentials = False
                 .Credentials = New System.Net.NetworkCredential(SmtpUserName, SmtpPassword)
                 .DeliveryMethod = System.Net.Mail.SmtpDeliveryMethod.Network
@@ -50,6 +52,7 @@ Public Class Email
                     Return False
                 End If
             End With
+            End Using
         Catch ex As Exception
             Return False
         End Try

@@ -128,7 +128,7 @@ Namespace Threading
                 Return False
             End Try
             DirectCast(th, IMessageQueue).MessageQueue.Enqueue(m)
-            For Each i As MessageFilter In GetFilters(Function(item)
+            Dim filters = GetFilters(Function(item)
                                                           Dim l As Boolean = False
                                                           If CheckFlag(FilterFlag, MessageFilterFlag.KeyMessage) Then
                                                               l = l Or (item.MessageType >= 256 And item.MessageType <= 264)
@@ -141,12 +141,14 @@ Namespace Threading
                                                           End If
                                                           Return l
                                                       End Function)
-                While Not DirectCast(th, IMessageQueue).MessageQueue.IsEmpty()
-                    Dim mm As Message
-                    DirectCast(th, IMessageQueue).MessageQueue.TryDequeue(mm)
+            ' Each queued message is handed to every filter in turn.
+            While filters.Any() AndAlso Not DirectCast(th, IMessageQueue).MessageQueue.IsEmpty()
+                Dim mm As Message
+                DirectCast(th, IMessageQueue).MessageQueue.TryDequeue(mm)
+                For Each i As MessageFilter In filters
                     rv = i.WndProc(mm)
-                End While
-            Next
+                Next
+            End While
 
             Return rv
         End Function

@@ -29,14 +29,17 @@ Namespace Runtime.Serialization
                 Case SerializationType.XML
                     Dim m As New MemoryStream(), s As New System.Xml.Serialization.XmlSerializer(obj.GetType)
                     s.Serialize(m, obj)
+                    m.Position = 0
                     Return m
                 Case SerializationType.Binary
                     Dim b As New BinaryFormatter, m As New MemoryStream
                     b.Serialize(m, obj)
+                    m.Position = 0
                     Return m
                 Case SerializationType.Json
                     Dim j As New DataContractJsonSerializer(GetType(T)), m As New MemoryStream
                     j.WriteObject(m, obj)
+                    m.Position = 0
                     Return m
                 Case Else
                     Throw New ArgumentException("Invalid serialization type.")
