@@ -78,11 +78,12 @@ Public Class AudioObject
     '# A Boolean that is true if the sound effect is looping.
     Public Property IsLoop As Boolean
         Get
-            ' Only XNA sounds have an Instance. For NAudio sounds Instance is Nothing.
-            Return Instance.IsLooped
+            ' Only XNA sounds have an Instance and loop. For NAudio sounds Instance is Nothing: they
+            ' read False and ignore a set, as Play(isLoop, vol) ignores its isLoop.
+            Return Instance IsNot Nothing AndAlso Instance.IsLooped
         End Get
         Set(value As Boolean)
-            Instance.IsLooped = value
+            If Instance IsNot Nothing Then Instance.IsLooped = value
         End Set
     End Property
 
@@ -90,11 +91,13 @@ Public Class AudioObject
     Public Property Volume As Single
         Get
             ' XNA volume is used as given. NAudio volume is exposed on a 0 to 100 scale: setting
-            ' 50 gives WaveChannel32.Volume 0.5, and 0.5 reads back as 50.
+            ' 50 gives WaveChannel32.Volume 0.5, and 0.5 reads back as 50. The first use puts the
+            ' stream behind that channel, which later plays then go through.
             If Me.IsXnaFormat Then
                 Return Instance.Volume
             Else
-                Dim wc As New WaveChannel32(Me.volumeStream)
+                If Not TypeOf Me.volumeStream Is WaveChannel32 Then Me.volumeStream = New WaveChannel32(Me.volumeStream) With {.PadWithZeroes = False}
+                Dim wc As WaveChannel32 = Me.volumeStream
                 Return wc.Volume * 100
             End If
         End Get
@@ -102,7 +105,8 @@ Public Class AudioObject
             If Me.IsXnaFormat Then
                 Instance.Volume = value
             Else
-                Dim wc As New WaveChannel32(Me.volumeStream)
+                If Not TypeOf Me.volumeStream Is WaveChannel32 Then Me.volumeStream = New WaveChannel32(Me.volumeStream) With {.PadWithZeroes = False}
+                Dim wc As WaveChannel32 = Me.volumeStream
                 wc.Volume = value / 100
             End If
         End Set
@@ -158,9 +162,9 @@ Public Class AudioObject
     End Function
 
     Public Shared Function LoadFromData(name As String, filename As String, data As Byte()) As AudioObject
-        Using ms As New IO.MemoryStream(data)
-            Return LoadFromStream(name, filename, ms)
-        End Using
+        ' The stream stays open: an NAudio sound reads from it whenever it plays.
+        Dim ms As New IO.MemoryStream(data)
+        Return LoadFromStream(name, filename, ms)
     End Function
 
     ''' <summary>
@@ -268,6 +272,8 @@ Public Class AudioObject
                 Me.waveOutDevice.Stop()
             End If
 
+            ' Every play starts from the beginning of the sound.
+            wchannel.Position = 0
             ' Lets the device read amounts that are not a whole number of blocks.
             Dim channel = New BlockAlignReductionStream(wchannel)
 

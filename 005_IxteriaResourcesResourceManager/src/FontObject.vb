@@ -64,12 +64,13 @@ Public Class FontObject
 
         If v2s.X > rect.Width Then
             Dim scale = v2s.X / rect.Width + 0.5 Mod 1
-            ' Counts characters until their summed width reaches the box width. For a width of 100
+            ' Counts characters until their summed width reaches the box width or the text ends
+            ' (kerning can make the whole narrower than its characters). For a width of 100
             ' and 30-pixel glyphs the totals are 30, 60, 90 and 120, so the result is 4.
             Dim maxChars = (Function() As Int32
                                    Dim index As Int32 = 0
                                    Dim total As Int32 = 0
-                                   While total < rect.Width
+                                   While total < rect.Width AndAlso index < text.Length
                                        total += Me.Font.MeasureString(text(index)).X
                                        index += 1
                                    End While

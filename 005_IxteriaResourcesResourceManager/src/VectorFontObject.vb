@@ -49,6 +49,7 @@ Public Class VectorFontObject : Inherits ResourceObjectBase
         If IsLoaded Then Return True
 
         Font = g.Content.Load(Of VectorFont.VectorFont)(Me.FileName)
+        IsLoaded = True
         Return True
     End Function
 

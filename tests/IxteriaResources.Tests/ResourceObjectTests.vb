@@ -155,6 +155,10 @@ Public Class ResourceObjectTests
         Dim tone = AudioObject.LoadFromData("Tone", "Tone.aiff", aiff.ToArray())
         Assert.True(tone.IsLoaded)
         Assert.False(tone.IsXnaFormat)
+        ' An NAudio sound does not loop, and keeps the volume it is given.
+        Assert.False(tone.IsLoop)
+        tone.Volume = 50
+        Assert.Equal(50.0F, tone.Volume)
     End Sub
 
 #End Region
