@@ -41,10 +41,11 @@ Public Class ScriptTask
         End Set
     End Property
     ''' <summary>
-    ''' Shared by all tasks. Only the first constructor call creates it, and every later task
-    ''' reuses it.
+    ''' The engine of the task's language. Each language's engine is shared by all its tasks: the
+    ''' first task of that language creates it, and every later one reuses it.
     ''' </summary>
-    Private Shared Property Engine As ScriptEngine
+    Private Property Engine As ScriptEngine
+    Private Shared RubyEngine, PythonEngine As ScriptEngine
     Public Property CompiledCode As CompiledCode
     Private Property ScriptScope As ScriptSource
     Private m_script As String = ""
@@ -68,11 +69,11 @@ Public Class ScriptTask
         ' is set.
         If n.ToLower.EndsWith(".rb") Then
             Me.ScriptType = "Ruby"
-            If IsNothing(Engine) Then
-                Engine = Ruby.CreateEngine(
+            If IsNothing(RubyEngine) Then
+                RubyEngine = Ruby.CreateEngine(
                     Sub(lopt As LanguageSetup)
                         lopt.Options("DefaultEncoding") = Builtins.RubyEncoding.UTF8
-                        lopt.Options("EnableTracing ") = True
+                        lopt.Options("EnableTracing") = True
                         lopt.Options("DebugVariable") = True
                         Dim args = New System.Runtime.CompilerServices.ReadOnlyCollectionBuilder(Of String)
                         args.Add("ExceptionDetail")
@@ -80,13 +81,15 @@ Public Class ScriptTask
                         lopt.Options("Arguments") = args.ToReadOnlyCollection
                     End Sub)
             End If
+            Engine = RubyEngine
             ' Loaded for every Ruby task, even when the engine already exists.
             Me.LoadAssembly(GetType(IronRuby.StandardLibrary.BigDecimal.BigDecimal).Assembly)
         ElseIf n.ToLower.EndsWith(".py") Then
             Me.ScriptType = "Python"
-            If IsNothing(Engine) Then
-                Engine = IronPython.Hosting.Python.CreateEngine
+            If IsNothing(PythonEngine) Then
+                PythonEngine = IronPython.Hosting.Python.CreateEngine
             End If
+            Engine = PythonEngine
         Else
             Throw New Exception("Unsupported script type.")
         End If

@@ -135,18 +135,14 @@ Public Class ScriptTaskTests
     End Sub
 
     <Fact>
-    Public Sub APythonTaskRunsAndReturnsItsValue()
-        ' The engine belongs to the language of the first task created, so this test starts from none.
-        Dim engine = GetType(ScriptTask).GetProperty("Engine", BindingFlags.NonPublic Or BindingFlags.Static)
-        Dim previous = engine.GetValue(Nothing)
-        engine.SetValue(Nothing, Nothing)
-        Try
-            Dim task As New ScriptTask("Answer.py", "6 * 7")
-            Assert.True(task.Execute(), If(task.LastError?.ToString, ""))
-            Assert.Equal(42, task.Result)
-        Finally
-            engine.SetValue(Nothing, previous)
-        End Try
+    Public Sub APythonTaskRunsAndReturnsItsValue_BesideARubyTask()
+        Dim ruby As New ScriptTask("Before.rb", "a = 5")
+        Dim task As New ScriptTask("Answer.py", "len([1, 2]) * 21")
+        Assert.True(task.Execute(), If(task.LastError?.ToString, ""))
+        Assert.Equal(42, task.Result)
+        ' Each runs in its own language's engine.
+        Assert.True(ruby.Execute(), If(ruby.LastError?.ToString, ""))
+        Assert.Equal(5, ruby.Result)
     End Sub
 
 End Class
