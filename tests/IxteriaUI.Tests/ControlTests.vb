@@ -23,6 +23,15 @@ Public Class ControlTests
         Assert.Equal(New Rectangle(40, 580, 225, 10), pan.Children.Single().DrawBounds)
         loading.Value = 150
         Assert.Equal(200, loading.Children.Single().DrawBounds.Width)
+
+        ' A Foreground given to a bar stays through later layouts.
+        Dim fill = Texture2DObject.GetPureColorTextureObject(Color.Gold, 4, 4, game.GraphicsDevice)
+        loading.Foreground = fill
+        pan.Foreground = fill
+        loading.ForegroundColor = Color.Red
+        pan.Size = New Vector2(320, 10)
+        Assert.Same(fill, loading.Foreground)
+        Assert.Same(fill, pan.Foreground)
     End Sub
 
     <Fact>
@@ -109,13 +118,21 @@ Public Class ControlTests
     Public Sub VideoClip_KeepsTheSettingsItsXamlGaveBeforeItsPlayerExisted()
         Dim game = SampleGame.Install()
         WriteGameFile(Path.Combine("Videos", "Intro.xnb"), "64 48 2")
-        WriteGameFile(Path.Combine("Pages", "Title.xaml"), "<Page><VideoClip Name='Intro' Video='Videos\Intro.xnb' IsLooped='True' IsMuted='True' Volume='0.5' /></Page>")
+        WriteGameFile(Path.Combine("Pages", "Title.xaml"), "<Page><VideoClip Name='Intro' Video='Videos\Intro.xnb' IsLooped='True' IsMuted='True' Volume='0.5' /><VideoClip Name='Later' /></Page>")
         Show(game).Frame()
         Dim intro = Control(Of VideoClip)(game, "Intro")
 
         Assert.True(intro.PlayerReady)
         Assert.Equal({True, True}, {intro.IsLooped, intro.IsMuted})
         Assert.Equal(0.5F, intro.Volume)
+
+        ' Settings made once the player exists, before it has a video, go with the video it plays.
+        Dim later = Control(Of VideoClip)(game, "Later")
+        later.IsLooped = True
+        later.Volume = 0.25F
+        later.Play(intro.Video)
+        Assert.True(later.IsLooped)
+        Assert.Equal(0.25F, later.Volume)
     End Sub
 
     <Fact>

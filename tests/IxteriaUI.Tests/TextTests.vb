@@ -26,6 +26,15 @@ Public Class TextTests
         Assert.Equal(14, story.VisibleLines.Count)
         Assert.All(story.VisibleLines, Sub(line) Assert.InRange(line.Length, 1, 10))
         Assert.Equal(story.Text, String.Concat(story.VisibleLines))
+
+        ' Widened, the text takes fewer lines, and the others leave the label.
+        story.Size = New Vector2(300, 60)
+        Assert.Equal(story.GetTextOfEachLine(), story.VisibleLines)
+        Assert.Equal(story.VisibleLines.Count, story.Children.OfType(Of TextLine)().Count())
+        ' A new style goes to every line.
+        Dim style As New Ixteria.UI.Styles.TextStyle(game)
+        story.TextStyle = style
+        Assert.All(story.Children.OfType(Of TextLine)(), Sub(line) Assert.Same(style, line.TextStyle))
     End Sub
 
     <Fact>
@@ -47,5 +56,18 @@ Public Class TextTests
         Assert.Equal(New Vector2(80, 20), caption.Size)
         Assert.Equal("Lakeside", caption.Content.Text)
         Assert.Equal(80, caption.Content.TextTexture.Texture.Width)
+        ' New text releases the render target of the text it replaces.
+        Dim old = caption.Content.TextTexture.Texture
+        caption.Text = "Shore"
+        Assert.True(old.IsDisposed)
+
+        ' A line made with only its parent takes the game's text style.
+        Dim bare As New TextLine(story)
+        bare.Text = "Lake"
+        Assert.Equal(New Vector2(40, 20), bare.Size)
+        ' A typed line's text can be taken away, as a plain line's can.
+        Dim typed As New TypeTextLine("Typed", story, "Lake", story.TextStyle)
+        typed.Text = Nothing
+        Assert.Null(typed.Content)
     End Sub
 End Class

@@ -103,9 +103,11 @@ Namespace Controls
 					lst_TextLine.Add(TextLine)
 				Next
 			Else
+				' Lines the text no longer fills leave the label.
 				For i = 0 To -newLinesCount - 1
-					lst_TextLine(lst_TextLine.Count - 1 - i).Text = Nothing
+					lst_TextLine(lst_TextLine.Count - 1 - i).Dispose()
 				Next
+				lst_TextLine.RemoveRange(lst_Text.Count, -newLinesCount)
 			End If
 
 			' Holds the cumulative start fraction of each line plus a closing 1, so it has one
@@ -403,8 +405,9 @@ Namespace Controls
 			Set(value As TextStyle)
 				If _TextStyle IsNot value Then
 					' Assigning a WithEvents field moves the PropertyChanged handler to the new
-					' style.
+					' style, which every line takes as on a style change.
 					_TextStyle = value
+					lst_TextLine.ForEach(Sub(line) line.TextStyle = value)
 					Generate()
 				End If
 			End Set

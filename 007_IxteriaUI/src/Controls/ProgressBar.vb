@@ -63,8 +63,14 @@ Namespace Controls
             End Get
             Set(value As Ixteria.Resources.ResourceManager.Texture2DObject)
                 ProgressBarRectangle.Foreground = value
+                m_foregroundGiven = value IsNot Nothing
             End Set
         End Property
+
+        ''' <summary>
+        ''' True while Foreground holds a texture given to the bar, which layout keeps.
+        ''' </summary>
+        Private m_foregroundGiven As Boolean
 
         <XamlAware(IsPlainType:=False, ElementName:="Size", Initializer:=GetType(Vector2Converter))>
         Public Overrides Property Size As Microsoft.Xna.Framework.Vector2
@@ -136,7 +142,7 @@ Namespace Controls
 
         Public Overrides Sub UpdateLayout()
             ' Textures are rebuilt only for a positive size; at zero size the previous ones stay.
-            ' Both branches below replace Foreground with a solid ForegroundColor texture.
+            ' Foreground becomes a solid ForegroundColor texture unless one was given to the bar.
             If Size.X > 0 And Size.Y > 0 Then
                 Me.Background = Ixteria.Resources.ResourceManager.Texture2DObject.GetPureColorTextureObject(BackgroundColor, CInt(Size.X), CInt(Size.Y), Game.GraphicsDevice)
             End If
@@ -145,7 +151,7 @@ Namespace Controls
                     ProgressBarRectangle.Foreground = Ixteria.Resources.ResourceManager.Texture2DObject.GetPureColorTextureObject(ForegroundColor, CInt(Size.X), CInt(Size.Y), Game.GraphicsDevice)
                 End If
             Else
-                If Size.X > 0 And Size.Y > 0 Then
+                If Size.X > 0 And Size.Y > 0 AndAlso Not m_foregroundGiven Then
                     ProgressBarRectangle.Foreground = Ixteria.Resources.ResourceManager.Texture2DObject.GetPureColorTextureObject(ForegroundColor, CInt(Size.X), CInt(Size.Y), Game.GraphicsDevice)
                 End If
             End If

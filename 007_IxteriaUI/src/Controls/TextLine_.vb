@@ -14,6 +14,8 @@ Namespace Controls
             MyBase.New("", Parent)
             ' The GUID bytes make the generated name unique per instance.
             Me.Name = Me.GetType.Name & "_" & BytesToString(Guid.NewGuid.ToByteArray)
+            ' The game's text style, as a Label without one has.
+            Me._TextStyle = New TextStyle(Game)
         End Sub
         Private Sub New(Name As String)
             MyBase.New(Name)
@@ -47,6 +49,8 @@ Namespace Controls
                 Return _Content
             End Get
             Set(ByVal value As TextContainerBase)
+                ' The text it replaces releases its render target.
+                If _Content IsNot Nothing AndAlso _Content IsNot value Then _Content.TextTexture.Texture.Dispose()
                 _Content = value
             End Set
         End Property
@@ -150,10 +154,10 @@ Namespace Controls
                 If _Text <> value Then
                     _Text = value
                     If _Text IsNot Nothing Then
-                        Content = New TextContainerBase(Game, value, Size, _TextStyle)
-                        ' With no size yet, the measured text sets it, and the Size setter may
-                        ' rebuild Content a second time.
+                        ' With no size yet, the measured text sets it first, as the text is
+                        ' rendered at the line's size (the Size setter may build Content too).
                         If _Size = Vector2.Zero Then Size = _TextStyle.Font.MeasureString(Text)
+                        Content = New TextContainerBase(Game, value, Size, _TextStyle)
                     Else
                         Content = Nothing
                     End If
@@ -250,6 +254,8 @@ Namespace Controls
                 Return MyBase.Text
             End Get
             Set(ByVal value As String)
+                ' No text is handled as the base handles it.
+                If value Is Nothing Then MyBase.Text = value : Return
                 If MyBase._Text <> value Then
                     _Text = value
                     Content = New TextContainerBase(Game, value, Size, _TextStyle)

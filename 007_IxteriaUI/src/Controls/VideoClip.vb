@@ -20,7 +20,7 @@ Namespace Controls
         Public Event Completed(sender As Object, e As EventArgs)
         ''' <summary>
         ''' Holds IsLooped, IsMuted and Volume for reads made while PlayerReady is False; every
-        ''' setter also writes here.
+        ''' setter also writes here, and to the player once it exists, with a video or not.
         ''' </summary>
         Private m_dicParameters As New Dictionary(Of String, Object)
         ''' <summary>
@@ -61,7 +61,7 @@ Namespace Controls
                 Return GetInternalPrameter(Of Boolean)("IsLooped")
             End Get
             Set(value As Boolean)
-                If PlayerReady Then
+                If m_videoPlayer IsNot Nothing Then
                     m_videoPlayer.IsLooped = value
                 End If
                 SetInternalPrameter("IsLooped", value)
@@ -76,7 +76,7 @@ Namespace Controls
                 Return GetInternalPrameter(Of Boolean)("IsMuted")
             End Get
             Set(value As Boolean)
-                If PlayerReady Then
+                If m_videoPlayer IsNot Nothing Then
                     m_videoPlayer.IsMuted = value
                 End If
                 SetInternalPrameter("IsMuted", value)
@@ -91,7 +91,7 @@ Namespace Controls
                 Return GetInternalPrameter(Of Single)("Volume")
             End Get
             Set(value As Single)
-                If PlayerReady Then
+                If m_videoPlayer IsNot Nothing Then
                     m_videoPlayer.Volume = value
                 End If
                 SetInternalPrameter("Volume", value)
