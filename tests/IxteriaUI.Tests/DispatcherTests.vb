@@ -64,16 +64,22 @@ Public Class DispatcherTests
     Public Sub Invoke_ReturnsTheResult_FromThisThreadAndAnother()
         Dim game = StartAlone()
         Dim d = game.RootFrame.Dispatcher
-        Dim add As New Func(Of Integer, Integer, Integer)(Function(a, b) a + b)
+        Dim ranOn As Integer
+        Dim add As New Func(Of Integer, Integer, Integer)(Function(a, b)
+                                                              ranOn = Threading.Thread.CurrentThread.ManagedThreadId
+                                                              Return a + b
+                                                          End Function)
         Assert.Equal(5, d.Invoke(DispatcherPriority.Background, TimeSpan.FromSeconds(1), add, 2, 3))
 
-        Dim other = Task.Run(Function() d.Invoke(DispatcherPriority.Background, TimeSpan.FromSeconds(10), add, 4, 5))
+        ' At Send priority from another thread it still runs on the dispatcher's thread.
+        Dim other = Task.Run(Function() d.Invoke(DispatcherPriority.Send, TimeSpan.FromSeconds(10), add, 4, 5))
         For i = 1 To 500
             If other.IsCompleted Then Exit For
             game.Frame()
             Threading.Thread.Sleep(10)
         Next
         Assert.Equal(9, other.Result)
+        Assert.Equal(Threading.Thread.CurrentThread.ManagedThreadId, ranOn)
     End Sub
 
     <Fact>

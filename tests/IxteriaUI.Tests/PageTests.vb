@@ -55,6 +55,23 @@ Public Class PageTests
     End Sub
 
     <Fact>
+    Public Sub Converters_ReadWhatTheyWrite_InACultureWithADecimalComma()
+        Dim game = ShowTitle("<Page />")
+        Dim previous = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Dim vectors As New Ixteria.UI.Metadata.Vector2Converter(game)
+            Assert.Equal(New Vector2(40.5F, 60), vectors.ConvertFromString("40.5, 60"))
+            Assert.Equal(New Vector2(0.5F, 1.5F), vectors.ConvertFromString(vectors.ConvertToString(New Vector2(0.5F, 1.5F))))
+            ' A colour with no name of its own is written in 0-255 channels too.
+            Dim colors As New Ixteria.UI.Metadata.ColorConverter(game)
+            Assert.Equal(New Color(12, 34, 56, 255), colors.ConvertFromString(colors.ConvertToString(New Color(12, 34, 56, 255))))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = previous
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub FrameControls_OnTheSamplesTitlePage_HoldsTheUnnamedLabelAndItsLine_EachByItsOwnName()
         Dim game = Show(SampleGame.Install())
         Dim heading = game.Pages("Title").Children.OfType(Of Label)().Single()

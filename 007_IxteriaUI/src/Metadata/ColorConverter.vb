@@ -47,7 +47,9 @@ Public Class ColorConverter
                 Return item.Name
             End If
         Next
-        Return ""
+        ' Any other colour is written as ConvertFromInvariantString reads it: R, G, B, A, 0-255.
+        Dim c As Color = value
+        Return String.Format("{0}, {1}, {2}, {3}", c.R, c.G, c.B, c.A)
     End Function
 
     Public Overrides Function ConvertToString(ByVal value As Object) As String

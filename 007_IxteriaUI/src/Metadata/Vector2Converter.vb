@@ -18,7 +18,7 @@ Public Class Vector2Converter
             Throw New ArgumentException("Not valid value for this property.")
         End If
         Dim v As Vector2 = CType(value, Vector2)
-        Return String.Format("{0}, {1}", v.X, v.Y)
+        Return String.Format(Globalization.CultureInfo.InvariantCulture, "{0}, {1}", v.X, v.Y)
     End Function
 
     Public Overrides Function ConvertToString(value As Object) As String

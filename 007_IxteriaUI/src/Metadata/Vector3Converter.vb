@@ -18,7 +18,7 @@ Public Class Vector3Converter
             Throw New ArgumentException("Not valid value for this property.")
         End If
         Dim v As Vector3 = CType(value, Vector3)
-        Return String.Format("{0}, {1}, {2}", v.X, v.Y, v.Z)
+        Return String.Format(Globalization.CultureInfo.InvariantCulture, "{0}, {1}, {2}", v.X, v.Y, v.Z)
     End Function
 
     Public Overrides Function ConvertToString(value As Object) As String

@@ -18,7 +18,7 @@ Public Class Vector4Converter
             Throw New ArgumentException("Not valid value for this property.")
         End If
         Dim v As Vector4 = CType(value, Vector4)
-        Return String.Format("{0}, {1}, {2}, {3}", v.X, v.Y, v.Z, v.W)
+        Return String.Format(Globalization.CultureInfo.InvariantCulture, "{0}, {1}, {2}, {3}", v.X, v.Y, v.Z, v.W)
     End Function
 
     Public Overrides Function ConvertToString(value As Object) As String

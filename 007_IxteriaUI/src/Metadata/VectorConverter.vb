@@ -10,6 +10,8 @@ Public MustInherit Class VectorConverter
     End Sub
 
     Public Overrides Function ConvertFromInvariantString(ByVal text As String) As Object
+        ' The numbers are read in the invariant culture, as the converters write them.
+        Dim inv = Globalization.CultureInfo.InvariantCulture
         If text.Contains((",")) Then
             Dim ts = text.Split(","c)
             For i As Integer = 0 To ts.Length - 1
@@ -18,11 +20,11 @@ Public MustInherit Class VectorConverter
             If ts.Length >= 2 Then
                 Select Case ts.Length
                     Case 2
-                        Return New Vector2(Single.Parse(ts(0)), Single.Parse(ts(1)))
+                        Return New Vector2(Single.Parse(ts(0), inv), Single.Parse(ts(1), inv))
                     Case 3
-                        Return New Vector3(Single.Parse(ts(0)), Single.Parse(ts(1)), Single.Parse(ts(2)))
+                        Return New Vector3(Single.Parse(ts(0), inv), Single.Parse(ts(1), inv), Single.Parse(ts(2), inv))
                     Case 4
-                        Return New Vector4(Single.Parse(ts(0)), Single.Parse(ts(1)), Single.Parse(ts(2)), Single.Parse(ts(3)))
+                        Return New Vector4(Single.Parse(ts(0), inv), Single.Parse(ts(1), inv), Single.Parse(ts(2), inv), Single.Parse(ts(3), inv))
                     Case Else
                         Throw New ArgumentException("Not valid value for this property.")
                 End Select

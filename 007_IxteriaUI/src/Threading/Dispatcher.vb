@@ -193,9 +193,10 @@ Namespace Threading
                 prams = New Object() {arg}
             End If
 
-            ' Foreground priorities run synchronously on the calling thread and bypass the queue.
-            ' Inactive items cannot be waited on.
-            If _foregroundPriorityRange.Contains(priority) Then
+            ' Foreground priorities on the dispatcher's own thread run at once and bypass the queue;
+            ' from another thread they are queued and waited for like the others. Inactive items
+            ' cannot be waited on.
+            If _foregroundPriorityRange.Contains(priority) AndAlso CheckAccess() Then
                 Return method.DynamicInvoke(prams)
             ElseIf (priority = DispatcherPriority.Inactive) Then
                 Throw New ArgumentException("InvalidPriority", "priority")

@@ -110,10 +110,9 @@ Namespace Xaml
                                     t_propc = type_candidates.FirstOrDefault(Function(t) t.Name = t_el.Name.LocalName)
                                     If t_propc IsNot Nothing Then
                                         Dim c As Controls.UIElementBase = Activator.CreateInstance(t_propc, [Me].Game)
-                                        ' The control becomes Content only when its load returns
-                                        ' True. CType throws InvalidCastException if Me is not a
-                                        ' ContentControl.
-                                        If Load(t_el, c, g) Then CType([Me], Controls.ContentControl).Content = c
+                                        ' The control becomes the named property's value only
+                                        ' when its load returns True.
+                                        If Load(t_el, c, g) Then p.SetValue([Me], c)
                                     End If
                                 End If
                             Else
