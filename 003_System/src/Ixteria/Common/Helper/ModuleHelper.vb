@@ -143,8 +143,11 @@ Public Module ModuleHelper
         ' index counts from the given frame, which is found by its method on the calling thread's
         ' stack: a trace of one frame holds no callers. Without debug symbols the file name is
         ' Nothing and the line and column are 0.
-        Dim frames = New System.Diagnostics.StackTrace(stackFrame.GetFileName IsNot Nothing).GetFrames
-        Dim frame As System.Diagnostics.StackFrame = If(index = 0, stack.GetFrame(0), frames(Array.FindIndex(frames, Function(f) f.GetMethod.Equals(stackFrame.GetMethod)) + index))
+        Dim frame As System.Diagnostics.StackFrame = stack.GetFrame(0)
+        If index > 0 Then
+            Dim frames = New System.Diagnostics.StackTrace(stackFrame.GetFileName IsNot Nothing).GetFrames
+            frame = frames(Array.FindIndex(frames, Function(f) f.GetMethod.Equals(stackFrame.GetMethod)) + index)
+        End If
         Return New Tuple(Of String, String, Integer, Integer)(frame.GetFileName, frame.GetMethod.Name, frame.GetFileLineNumber, frame.GetFileColumnNumber)
     End Function
 
