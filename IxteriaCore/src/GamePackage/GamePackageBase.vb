@@ -64,10 +64,10 @@ Namespace GamePackage
         Public MustOverride Sub AnalyzeConfigurationFile()
         Public MustOverride Function ExtractFromStream(packageStream As Stream) As Boolean
 
-        Public Function ExtractGamePackage(strPackageFileName As String) As Boolean
+        Public Function ExtractGamePackage(packageFileName As String) As Boolean
 
             Try
-                Using packageStream As Stream = PhysicalStorage.OpenFile(strPackageFileName,
+                Using packageStream As Stream = PhysicalStorage.OpenFile(packageFileName,
                                                                          Foundation.IO.FileMode.OpenOrCreate,
                                                                          FileAccess.ReadWrite)
                     Return ExtractFromStream(packageStream)
@@ -76,7 +76,7 @@ Namespace GamePackage
                 ' What was extracted before the failure is removed, so a later open extracts again
                 ' instead of reading a half package, and the cause goes on with the error.
                 If PhysicalStorage.DirectoryExists(GameContentRoot) Then PhysicalStorage.DeleteDirectory(GameContentRoot, True)
-                Throw New IOException(String.Format("Game package {0} could not be extracted.", strPackageFileName), ex)
+                Throw New IOException(String.Format("Game package {0} could not be extracted.", packageFileName), ex)
             End Try
         End Function
 

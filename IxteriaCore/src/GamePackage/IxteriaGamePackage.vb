@@ -119,17 +119,17 @@ Namespace GamePackage
                             ' A zip need not hold entries for its folders, so the file's folder is made first.
                             PhysicalStorage.CreateDirectory(entryFileName.Remove(entryFileName.LastIndexOf("\"c)))
                             Using outputStream As Stream = Me.PhysicalStorage.OpenFile(entryFileName, Foundation.IO.FileMode.CreateNew, FileAccess.ReadWrite)
-                                Using m_fsWriterStream As BinaryWriter = New BinaryWriter(outputStream)
-                                    Dim returnValue As Integer = 2048
-                                    Dim m_fsDataBuffer(returnValue) As Byte
+                                Using writer As BinaryWriter = New BinaryWriter(outputStream)
+                                    Dim bytesRead As Integer
+                                    Dim buffer(2048) As Byte
                                     While (True)
-                                        returnValue = entryReader.Read(m_fsDataBuffer, 0, m_fsDataBuffer.Length)
-                                        If (returnValue <= 0) Then
+                                        bytesRead = entryReader.Read(buffer, 0, buffer.Length)
+                                        If (bytesRead <= 0) Then
                                             Exit While
                                         End If
-                                        m_fsWriterStream.Write(m_fsDataBuffer, 0, returnValue)
+                                        writer.Write(buffer, 0, bytesRead)
                                     End While
-                                    m_fsWriterStream.Close()
+                                    writer.Close()
                                 End Using
                                 outputStream.Close()
                             End Using
