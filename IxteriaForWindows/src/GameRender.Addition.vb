@@ -148,11 +148,11 @@ Partial Public Class GameRender
     ''' EndTakeScreenShot, so each call captures exactly one frame.
     ''' </summary>
     Public Sub BeginTakeScreenShot() Implements IGameParameterService.BeginTakeScreenShot
-        m_screenShotGotton = True
+        m_screenShotRequested = True
     End Sub
 
     Public Sub EndTakeScreenShot() Implements IGameParameterService.EndTakeScreenShot
-        m_screenShotGotton = False
+        m_screenShotRequested = False
         ' Sends rendering back to the back buffer once a capture is drawn.
         GraphicsDevice.SetRenderTarget(Nothing)
     End Sub
@@ -179,7 +179,7 @@ Partial Public Class GameRender
     Private m_physicalStorage As Ixteria.Foundation.IO.GameDirectory
     Private m_gameName As String
     Private m_gameLoaded As Boolean = False
-    Private m_screenShotGotton As Boolean = False
+    Private m_screenShotRequested As Boolean = False
 
     Private m_contentManager As GameDirectoryContentManager
     Private m_resourceStreamContentManager As ResourceStreamContentManager

@@ -196,7 +196,7 @@ Partial Public Class GameRender
         Next
     End Sub
 
-    Private Sub BindingScriptTaskOnOnCompilationFailedEvent()
+    Private Sub BindingScriptTaskOnCompilationFailedEvent()
         For Each item In ScriptObjects
             AddHandler item.Value.OnCompilationError, AddressOf ScriptTask_OnCompilationFailed
         Next
@@ -297,7 +297,7 @@ Partial Public Class GameRender
         ' Handlers are hooked before the script loads so GameLoop.rb compilation errors reach the
         ' tracer.
         BindingScriptTaskOnErrorEvent()
-        BindingScriptTaskOnOnCompilationFailedEvent()
+        BindingScriptTaskOnCompilationFailedEvent()
         gameLoop.LoadScriptFromGameDirectory(Path.Combine(m_contentManager.RootDirectory, "GameLoop.rb"), m_physicalStorage)
         AddBasicReference(gameLoop)
         ' GameLoop.rb must define GameLoop taking the game as its argument; the trailing "gl" is
@@ -399,7 +399,7 @@ Partial Public Class GameRender
     Protected Overrides Sub Draw(gameTime As GameTime)
         ' During a capture the whole frame, splash or game, goes only to LastScreenShot, with the
         ' target locked while it is drawn.
-        If m_screenShotGotton Then
+        If m_screenShotRequested Then
             SyncLock LastScreenShot
                 GraphicsDevice.SetRenderTarget(LastScreenShot)
                 OnDraw(gameTime)
