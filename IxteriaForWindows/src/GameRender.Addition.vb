@@ -301,7 +301,7 @@ Partial Public Class GameRender
         arrays = scripts.Split(New String() {ControlChars.NewLine}, StringSplitOptions.RemoveEmptyEntries)
         For Each line As String In arrays
             line = line.Trim
-            If Not CType(line, String).StartsWith("#") _
+            If Not line.StartsWith("#") _
                 And line.Trim <> "" Then
                 result.Add(line)
             End If
@@ -598,7 +598,7 @@ Partial Public Class GameRender
         If MessageHandlers.ContainsValue(m.Message) Then
             Dim messageValue = m.Message
             m.Result = MessageHandlers.First(Function(item) item.Value = messageValue).Key
-            If (TypeOf (m.WParam) Is KeyboardInputHandler) AndAlso (CType(m.Message, Integer) = 256) Then
+            If (TypeOf (m.WParam) Is KeyboardInputHandler) AndAlso (m.Message = MessageType.WM_KEYDOWN) Then
 
             End If
             Return True
