@@ -248,9 +248,9 @@ Partial Public Class GameRender
             Dim runtimeError As EventHandler(Of RuntimeErrorEventArgs) = AddressOf ScriptTask_OnRuntimeError
             Dim compilationError As EventHandler(Of CompilationErrorEventArgs) = AddressOf ScriptTask_OnCompilationFailed
             For Each assetName As String In scriptsList
-                Dim pName = Path.GetFileNameWithoutExtension(assetName)
+                Dim pageName = Path.GetFileNameWithoutExtension(assetName)
                 assetName = Path.Combine(GameContentRoot, "Pages", assetName)
-                Pages.Add(pName, Page.LoadFromGameDirectory(RootFrame, _
+                Pages.Add(pageName, Page.LoadFromGameDirectory(RootFrame, _
                                                             assetName, _
                                                             m_physicalStorage, runtimeError, compilationError))
             Next
@@ -270,8 +270,8 @@ Partial Public Class GameRender
                            Select item).ToList
 
         effectTypes.ForEach(Sub(item)
-                                Dim i = DirectCast(Activator.CreateInstance(item, Me), EffectBase)
-                                Effects.Add(item.Name, i)
+                                Dim effect = DirectCast(Activator.CreateInstance(item, Me), EffectBase)
+                                Effects.Add(item.Name, effect)
                             End Sub)
 
         Dim effectsList As List(Of String) = g_fileStorage.GetFiles(GameContentRoot & "\Effects")
@@ -297,9 +297,9 @@ Partial Public Class GameRender
 
         Dim scripts As String = m_contentManager.LoadAllText(relativePath)
 
-        Dim arrays() As String
-        arrays = scripts.Split(New String() {ControlChars.NewLine}, StringSplitOptions.RemoveEmptyEntries)
-        For Each line As String In arrays
+        Dim lines() As String
+        lines = scripts.Split(New String() {ControlChars.NewLine}, StringSplitOptions.RemoveEmptyEntries)
+        For Each line As String In lines
             line = line.Trim
             If Not line.StartsWith("#") _
                 And line.Trim <> "" Then
@@ -321,13 +321,13 @@ Partial Public Class GameRender
 
         Dim scripts As String = m_contentManager.LoadAllText(relativePath)
 
-        Dim arrays() As String
-        arrays = scripts.Split(New String() {ControlChars.NewLine}, StringSplitOptions.RemoveEmptyEntries)
-        For Each line As String In arrays
-            Dim ar = line.Split(","c)
-            If ar.Length >= 2 Then
-                Dim value = ar.Last
-                For Each key In ar.Take(ar.Length - 1)
+        Dim lines() As String
+        lines = scripts.Split(New String() {ControlChars.NewLine}, StringSplitOptions.RemoveEmptyEntries)
+        For Each line As String In lines
+            Dim parts = line.Split(","c)
+            If parts.Length >= 2 Then
+                Dim value = parts.Last
+                For Each key In parts.Take(parts.Length - 1)
                     If Not result.ContainsKey(key) Then
                         result.Add(key, value)
                     Else
@@ -407,12 +407,12 @@ Partial Public Class GameRender
     ''' Object is converted to T implicitly; a failed conversion is swallowed and Nothing of T is
     ''' returned, e.g. 0 for Integer.
     ''' </summary>
-    Function GlobalGet(Of T)(vn As String) As T
+    Function GlobalGet(Of T)(globalName As String) As T
         Try
-            If GlobalStatus.ContainsKey(vn) Then
-                Return GlobalStatus(vn)
+            If GlobalStatus.ContainsKey(globalName) Then
+                Return GlobalStatus(globalName)
             Else
-                GlobalStatus.Add(vn, Nothing)
+                GlobalStatus.Add(globalName, Nothing)
                 Return Nothing
             End If
         Catch ex As Exception

@@ -250,12 +250,12 @@ Partial Public Class GameRender
         End With
     End Sub
 
-    Public Sub New(pkgExtractor As Ixteria.Core.GamePackage.GamePackageBase)
+    Public Sub New(package As Ixteria.Core.GamePackage.GamePackageBase)
         m_graphics = New GraphicsDeviceManager(Me)
         m_graphics.PreferMultiSampling = True
         ' Stored in the shared property, so later parameterless constructions reuse this package.
-        GamePackage = pkgExtractor
-        With pkgExtractor
+        GamePackage = package
+        With package
             m_physicalStorage = .PhysicalStorage
             Name = .Name
             Author = .Author
