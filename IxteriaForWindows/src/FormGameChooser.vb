@@ -69,8 +69,8 @@ Public Class FormGameChooser
             MessageBox.Show("Please choose a game to play!")
         Else
             Try
-                Using [of] As New OpenFileDialog
-                    With [of]
+                Using dialog As New OpenFileDialog
+                    With dialog
                         .Title = "Open a game"
                         .Filter = "Ixteria game package(*.rpk)|*.rpk|All files(*.*)|*.*"
                         If .ShowDialog() = DialogResult.OK Then
@@ -124,15 +124,15 @@ Public Class FormGameChooser
 
     Private Sub StartToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles StartToolStripMenuItem.Click
         ' Starts the item selected in the list the menu was opened on; with none, nothing happens.
-        Dim l As ListBox = CMS.SourceControl
-        If l.SelectedItem Is Nothing Then Return
-        StartGame(l.SelectedItem.ToString)
+        Dim list As ListBox = CMS.SourceControl
+        If list.SelectedItem Is Nothing Then Return
+        StartGame(list.SelectedItem.ToString)
     End Sub
 
     Private Sub DeleteToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles DeleteToolStripMenuItem.Click
-        Dim l As ListBox = CMS.SourceControl
-        If l.SelectedItem Is Nothing Then Return
-        GameName = l.SelectedItem.ToString
+        Dim list As ListBox = CMS.SourceControl
+        If list.SelectedItem Is Nothing Then Return
+        GameName = list.SelectedItem.ToString
         Dim root = g_gameList.First(Function(game) game.Name = GameName).GameContentRoot
         Dim folders = g_filestorage.GetDirectories()
         ' The confirmation appears only when a folder with this name exists.
@@ -140,15 +140,15 @@ Public Class FormGameChooser
             g_filestorage.DeleteDirectory(root, True)
             g_filestorage.DeleteFile(root + ".zip")
             g_gameList.RemoveAll(Function(game) game.Name = GameName)
-            l.Items.Remove(GameName)
+            list.Items.Remove(GameName)
         End If
     End Sub
 
     Private Sub PropertyToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PropertyToolStripMenuItem.Click
         ' Looks up the game selected in the list the menu was opened on, if any. First throws if none matches.
-        Dim l As ListBox = CMS.SourceControl
-        If l.SelectedItem Is Nothing Then Return
-        Dim game = (From obj As GamePackageBase In g_gameList Where obj.Name = l.SelectedItem.ToString).First
+        Dim list As ListBox = CMS.SourceControl
+        If list.SelectedItem Is Nothing Then Return
+        Dim game = (From obj As GamePackageBase In g_gameList Where obj.Name = list.SelectedItem.ToString).First
         Dim sb As New System.Text.StringBuilder()
         With game
             sb.AppendLine("Name: " & .Name)
