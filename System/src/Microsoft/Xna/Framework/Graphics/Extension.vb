@@ -8,14 +8,14 @@ Namespace Microsoft.Xna.Framework.Graphics
         ''' otherwise sprintbatch.draw will not work
         ''' </summary>
         <Extension>
-        Public Sub PreMultiplyAlphas(ret As Texture2D)
-            Dim pixels((ret.Width * ret.Height) - 1) As Graphics.PackedVector.Byte4
+        Public Sub PreMultiplyAlphas(texture As Texture2D)
+            Dim pixels((texture.Width * texture.Height) - 1) As Graphics.PackedVector.Byte4
             Dim newColor As Integer
 
             'Retrieve a color array from the image
             'this is done instead of going through
             'the entire image, for less performance hit
-            ret.GetData(Of PackedVector.Byte4)(pixels)
+            texture.GetData(Of PackedVector.Byte4)(pixels)
 
             For index As Integer = 0 To pixels.Length - 1
                 Dim data As Microsoft.Xna.Framework.Vector4, alpha As Single
@@ -41,7 +41,7 @@ Namespace Microsoft.Xna.Framework.Graphics
                 pixels(index).PackedValue = BitConverter.ToUInt32(bytes, 0)
 
             Next
-            ret.SetData(Of Graphics.PackedVector.Byte4)(pixels)
+            texture.SetData(Of Graphics.PackedVector.Byte4)(pixels)
         End Sub
 
         <Extension>
