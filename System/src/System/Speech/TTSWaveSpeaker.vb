@@ -183,9 +183,9 @@ Namespace System.Speech
         Private Shared Function SpeakWithArgs(p As Object()) As Byte()
             ' A new speaker for each background call keeps it from sharing synthesizer state with
             ' this instance.
-            Dim tts As New TTSWaveSpeaker(p(0).ToString)
-            tts.Speak(p(1), p(2), CType(p(3), PromptRate), CType(p(4), SpeechAudioFormatInfo))
-            Return tts.Result
+            Dim speaker As New TTSWaveSpeaker(p(0).ToString)
+            speaker.Speak(p(1), p(2), CType(p(3), PromptRate), CType(p(4), SpeechAudioFormatInfo))
+            Return speaker.Result
         End Function
 #End Region
 
@@ -245,9 +245,9 @@ Namespace System.Speech
         End Function
 
         Private Shared Function SpeakToFileWithArgs(p As Object()) As Byte()
-            Dim tts As New TTSWaveSpeaker(p(0).ToString)
-            tts.SpeakToFile(p(1), p(2), CType(p(3), PromptRate), CType(p(4), SpeechAudioFormatInfo))
-            Return tts.Result
+            Dim speaker As New TTSWaveSpeaker(p(0).ToString)
+            speaker.SpeakToFile(p(1), p(2), CType(p(3), PromptRate), CType(p(4), SpeechAudioFormatInfo))
+            Return speaker.Result
         End Function
 
 #End Region
