@@ -169,19 +169,19 @@ Public Module ModuleHelper
 
 
     Public Function GetObjectEventList(Of T)([Me] As T, eventName As String) As List(Of [Delegate])
-        Dim nature As New List(Of System.Delegate)
+        Dim delegates As New List(Of System.Delegate)
         Dim field As System.Reflection.FieldInfo = [Me].GetType.GetField(eventName, BindingFlags.NonPublic Or BindingFlags.Instance)
-        Dim nature_event As Object = field.GetValue([Me])
+        Dim fieldValue As Object = field.GetValue([Me])
 
         ' Any other value, including Nothing, leaves the list empty.
-        If TypeOf (nature_event) Is System.Array Then
-            Dim handlers As System.Array = CType(nature_event, System.Array)
-            nature.AddRange(CType(handlers, IEnumerable(Of System.Delegate)))
-        ElseIf TypeOf (nature_event) Is System.Delegate Then
-            nature.Add(CType(nature_event, [Delegate]))
+        If TypeOf (fieldValue) Is System.Array Then
+            Dim handlers As System.Array = CType(fieldValue, System.Array)
+            delegates.AddRange(CType(handlers, IEnumerable(Of System.Delegate)))
+        ElseIf TypeOf (fieldValue) Is System.Delegate Then
+            delegates.Add(CType(fieldValue, [Delegate]))
         End If
 
-        Return nature
+        Return delegates
 
     End Function
 
