@@ -163,9 +163,9 @@ Public Module Extension
     <System.Runtime.CompilerServices.Extension()> _
     Public Function IndexOfValue(Of TKey, TValue)(ByVal [Me] As Dictionary(Of TKey, TValue), ByVal value As TValue) As Integer
         Dim i As Integer = 0
-        Dim IterationVar As Dictionary(Of TKey, TValue).Enumerator = [Me].GetEnumerator
-        Do While IterationVar.MoveNext
-            If IterationVar.Current.Value.Equals(value) Then
+        Dim enumerator As Dictionary(Of TKey, TValue).Enumerator = [Me].GetEnumerator
+        Do While enumerator.MoveNext
+            If enumerator.Current.Value.Equals(value) Then
                 Return i
             Else
                 i += 1
@@ -177,12 +177,12 @@ Public Module Extension
     <System.Runtime.CompilerServices.Extension()> _
     Public Function [At](Of TKey, TValue)(ByVal [Me] As Dictionary(Of TKey, TValue), ByVal index As Integer) As KeyValuePair(Of TKey, TValue)
         Dim i As Integer = 0
-        Dim IterationVar As Dictionary(Of TKey, TValue).Enumerator
+        Dim enumerator As Dictionary(Of TKey, TValue).Enumerator
         If (index >= 0 And index < [Me].Count) Then
-            IterationVar = [Me].GetEnumerator
-            Do While IterationVar.MoveNext
+            enumerator = [Me].GetEnumerator
+            Do While enumerator.MoveNext
                 If i = index Then
-                    Return IterationVar.Current
+                    Return enumerator.Current
                 Else
                     i += 1
                 End If
