@@ -4,12 +4,12 @@ Public Module Extension
 #Region "IEnumerable Extension"
 
     <System.Runtime.CompilerServices.Extension()> _
-    Public Function ToString(ByRef [Me] As IList, Optional spliter$ = ",") As String
+    Public Function ToString(ByRef [Me] As IList, Optional splitter$ = ",") As String
         ' Joins each item followed by the separator, then drops the final character. For example,
         ' 1, 2, 3 gives "1,2,3," and then "{1,2,3}"; an empty list gives "{}".
         Dim tmp As String = "" : Dim obj As Object
         For Each obj In [Me]
-            tmp &= obj.ToString & spliter
+            tmp &= obj.ToString & splitter
         Next
 
         tmp = "{" & tmp.Trim.Substring(0, Math.Max(tmp.Trim.Length - 1, 0)) & "}"
@@ -18,14 +18,14 @@ Public Module Extension
     End Function
 
     <Runtime.CompilerServices.Extension()>
-    Public Function ToString(ByRef [Me] As IList, transformer As Func(Of Object, String), Optional spliter$ = ",", Optional prefix$ = "{", Optional postfix$ = "}") As String
+    Public Function ToString(ByRef [Me] As IList, transformer As Func(Of Object, String), Optional splitter$ = ",", Optional prefix$ = "{", Optional postfix$ = "}") As String
         Dim tmp As String = "" : Dim obj As Object
         For Each obj In [Me]
-            tmp &= transformer(obj) & spliter
+            tmp &= transformer(obj) & splitter
         Next
         ' The cut point is the last separator in the joined text. For example, "a,b," cuts at
         ' index 3, giving "{a,b}"; an empty list gives prefix and postfix only.
-        tmp = prefix & tmp.Trim.Substring(0, Math.Max(tmp.LastIndexOf(spliter), 0)) & postfix
+        tmp = prefix & tmp.Trim.Substring(0, Math.Max(tmp.LastIndexOf(splitter), 0)) & postfix
         Return tmp
     End Function
 

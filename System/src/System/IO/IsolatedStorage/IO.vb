@@ -55,9 +55,9 @@ End Namespace
 Namespace System.IO
 Public Module Extension
     <System.Runtime.CompilerServices.Extension()>
-    Public Sub CopyTo(di As DirectoryInfo, dst$, Optional isOverrite As Boolean = False)
-        ' With isOverrite False, an existing file at the destination makes the copy throw.
-        My.Computer.FileSystem.CopyDirectory(di.FullName, dst, isOverrite)
+    Public Sub CopyTo(di As DirectoryInfo, dst$, Optional isOverwrite As Boolean = False)
+        ' With isOverwrite False, an existing file at the destination makes the copy throw.
+        My.Computer.FileSystem.CopyDirectory(di.FullName, dst, isOverwrite)
     End Sub
 
 #Region "Md5"

@@ -133,10 +133,10 @@ Public Module Extension
 #Region "ListBox Collection"
 
     <System.Runtime.CompilerServices.Extension>
-    Public Sub RemoveAll(ByRef colletion As ListBox.ObjectCollection)
+    Public Sub RemoveAll(ByRef collection As ListBox.ObjectCollection)
         ' Enumerates a copy, so removing items cannot invalidate the enumeration.
-        For Each item In colletion.Cast(Of Object).ToArray()
-            colletion.Remove(item)
+        For Each item In collection.Cast(Of Object).ToArray()
+            collection.Remove(item)
         Next
     End Sub
 
