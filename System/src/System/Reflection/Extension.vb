@@ -27,8 +27,7 @@ Public Module Extension
         ' An assembly without a GuidAttribute gives Nothing here, so reading Value below throws.
         Dim attr = Attribute.GetCustomAttribute(asm, GetType(System.Runtime.InteropServices.GuidAttribute))
         Dim GuidAttr = DirectCast(attr, System.Runtime.InteropServices.GuidAttribute)
-        Dim guid As Guid = New Guid(GuidAttr.Value)
-        Return guid
+        Return New Guid(GuidAttr.Value)
     End Function
 
     ''' <summary>

@@ -274,10 +274,7 @@ Namespace System.Speech
                 Next
             Next
 
-            Dim ro As New ReadOnlyCollection(Of SpeechAudioFormatInfo)(fmts)
-
-
-            Return ro
+            Return New ReadOnlyCollection(Of SpeechAudioFormatInfo)(fmts)
 
         End Function
 

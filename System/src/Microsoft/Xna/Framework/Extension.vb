@@ -8,14 +8,12 @@ Namespace Microsoft.Xna.Framework
         <Extension>
         Public Function ToPoint(source As Vector2) As Point
             ' Half a pixel up, then down to the whole pixel: 1.5 gives 2 and 1.4 gives 1.
-            Dim ret As New Point(CInt(Math.Floor(source.X + 0.5)), CInt(Math.Floor(source.Y + 0.5)))
-            Return ret
+            Return New Point(CInt(Math.Floor(source.X + 0.5)), CInt(Math.Floor(source.Y + 0.5)))
         End Function
 
         <Extension>
         Public Function ToVector2(source As Point) As Vector2
-            Dim ret As New Vector2(source.X, source.Y)
-            Return ret
+            Return New Vector2(source.X, source.Y)
         End Function
 
         ''' <summary>

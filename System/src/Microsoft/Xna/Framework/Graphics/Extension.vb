@@ -50,8 +50,7 @@ Namespace Microsoft.Xna.Framework.Graphics
             If [Me] Is Nothing Then
                 Return Vector2.Zero
             Else
-                Dim ret As New Vector2([Me].Width, [Me].Height)
-                Return ret
+                Return New Vector2([Me].Width, [Me].Height)
             End If
         End Function
 
