@@ -10,8 +10,8 @@ Public Module Extension
     Public Function [GetField](Of T)([Me] As Object, eventName$) As T
         ' Only non-public instance fields are searched. A public, static or missing field gives
         ' Nothing, and GetValue then throws.
-        Dim [event] As FieldInfo = [Me].GetType.GetField(eventName, BindingFlags.Instance Or BindingFlags.NonPublic)
-        Return [event].GetValue([Me])
+        Dim field As FieldInfo = [Me].GetType.GetField(eventName, BindingFlags.Instance Or BindingFlags.NonPublic)
+        Return field.GetValue([Me])
     End Function
 
     ''' <summary>
