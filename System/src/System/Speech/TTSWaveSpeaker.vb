@@ -83,7 +83,7 @@ Namespace System.Speech
             If predicate Is Nothing Then
                 ' By default the keyword must appear in the voice name, and the match is
                 ' case-sensitive.
-                predicate = Function(item1 As String, item2 As String) item1.Contains(item2)
+                predicate = Function(name As String, key As String) name.Contains(key)
             End If
             Dim enm = Linq.Enumerable.Where(m_InstalledVoices, Function(iv) predicate(iv.VoiceInfo.Name, keyword))
             ' With no match, the first installed voice is used instead.
