@@ -103,8 +103,8 @@ Namespace Threading
 
         Public Shared Function PostMessage(tid As Integer, ByVal m As Message) As Boolean
             Try
-                Dim v As Func(Of Integer, Message, Boolean) = AddressOf SendMessage
-                v.BeginInvoke(tid, m, Sub(ar) Call DirectCast(ar.AsyncState, Func(Of Integer, Message, Boolean)).EndInvoke(ar), v)
+                Dim send As Func(Of Integer, Message, Boolean) = AddressOf SendMessage
+                send.BeginInvoke(tid, m, Sub(ar) Call DirectCast(ar.AsyncState, Func(Of Integer, Message, Boolean)).EndInvoke(ar), send)
                 Return True
             Catch ex As Exception
                 Return False
@@ -113,8 +113,8 @@ Namespace Threading
 
         Public Shared Function SendMessage(m As Message) As Boolean
             Dim rv As Boolean = True
-            For Each i As KeyValuePair(Of Integer, Thread) In ThreadPool
-                rv = rv And SendMessage(i.Value.ThreadID, m)
+            For Each entry As KeyValuePair(Of Integer, Thread) In ThreadPool
+                rv = rv And SendMessage(entry.Value.ThreadID, m)
             Next
             Return rv
         End Function
@@ -129,24 +129,24 @@ Namespace Threading
             End Try
             DirectCast(th, IMessageQueue).MessageQueue.Enqueue(m)
             Dim filters = GetFilters(Function(item)
-                                                          Dim l As Boolean = False
+                                                          Dim passes As Boolean = False
                                                           If CheckFlag(FilterFlag, MessageFilterFlag.KeyMessage) Then
-                                                              l = l Or (item.MessageType >= 256 And item.MessageType <= 264)
+                                                              passes = passes Or (item.MessageType >= MessageType.WM_KEYFIRST And item.MessageType <= MessageType.WM_KEYLAST)
                                                           End If
                                                           If CheckFlag(FilterFlag, MessageFilterFlag.MouseMessage) Then
-                                                              l = l Or (item.MessageType >= 512 And item.MessageType <= 521)
+                                                              passes = passes Or (item.MessageType >= MessageType.WM_MOUSEFIRST And item.MessageType <= MessageType.WM_MOUSELAST)
                                                           End If
                                                           If CheckFlag(FilterFlag, MessageFilterFlag.TimerMessage) Then
-                                                              l = l Or (MessageType.WM_TIMER = item.MessageType)
+                                                              passes = passes Or (MessageType.WM_TIMER = item.MessageType)
                                                           End If
-                                                          Return l
+                                                          Return passes
                                                       End Function)
             ' Each queued message is handed to every filter in turn.
             While filters.Any() AndAlso Not DirectCast(th, IMessageQueue).MessageQueue.IsEmpty()
-                Dim mm As Message
-                DirectCast(th, IMessageQueue).MessageQueue.TryDequeue(mm)
-                For Each i As MessageFilter In filters
-                    rv = i.WndProc(mm)
+                Dim queued As Message
+                DirectCast(th, IMessageQueue).MessageQueue.TryDequeue(queued)
+                For Each filter As MessageFilter In filters
+                    rv = filter.WndProc(queued)
                 Next
             End While
 
