@@ -106,7 +106,7 @@ Public NotInheritable Class Tracer
     End Function
 
     Public Shared Sub RemoveAsync(name As String, callback As Action(Of Tracer))
-        Dim _RemoveAsync As Func(Of Tracer) =
+        Dim removeWhenPresent As Func(Of Tracer) =
                     Function()
                         Dim result As Tracer = Nothing
                         ' Retries until a non-null tracer is removed under name, so it finishes
@@ -118,15 +118,15 @@ Public NotInheritable Class Tracer
                         Loop
                         Return result
                     End Function
-        _RemoveAsync.BeginInvoke(Sub(ia)
-                                     Dim result = _RemoveAsync.EndInvoke(ia)
+        removeWhenPresent.BeginInvoke(Sub(removeResult)
+                                     Dim result = removeWhenPresent.EndInvoke(removeResult)
                                      ' The callback runs on another thread; EndInvoke is called in
                                      ' both completions to finish each asynchronous call.
-                                     callback.BeginInvoke(result, Sub(_ia)
-                                                                      Dim _callback = CType(_ia.AsyncState, Action(Of Tracer))
-                                                                      _callback.EndInvoke(_ia)
+                                     callback.BeginInvoke(result, Sub(callbackResult)
+                                                                      Dim invokedCallback = CType(callbackResult.AsyncState, Action(Of Tracer))
+                                                                      invokedCallback.EndInvoke(callbackResult)
                                                                   End Sub, callback)
-                                 End Sub, _RemoveAsync)
+                                 End Sub, removeWhenPresent)
     End Sub
 
     Public Sub TraceMessage(message As String, Optional ByVal memberName As String = Nothing, Optional ByVal sourcefilePath As String = Nothing, Optional ByVal sourceLineNumber As Integer? = Nothing)
@@ -180,11 +180,11 @@ Public NotInheritable Class Tracer
 
             ' This copy goes beside the executable, named from the current time, and is written
             ' even when disposing is False.
-            Dim d() As Byte = Me.GetData()
-            Dim args As String = Environment.GetCommandLineArgs()(0)
-            Dim dirPath As String = System.IO.Path.GetDirectoryName(args)
+            Dim data() As Byte = Me.GetData()
+            Dim exePath As String = Environment.GetCommandLineArgs()(0)
+            Dim dirPath As String = System.IO.Path.GetDirectoryName(exePath)
             Dim path As String = System.IO.Path.Combine(dirPath, Date.Now.ToBinary.ToString + ".xml")
-            System.IO.File.WriteAllBytes(path, d)
+            System.IO.File.WriteAllBytes(path, data)
             ' After disposal Log is Nothing, so TraceMessage, Flush and GetData can no longer be
             ' used on this instance.
             Me.Log = Nothing
