@@ -35,18 +35,18 @@ Public NotInheritable Class Image
 
     End Function
 
-    Public Shared Function Scale(sourceStream As System.IO.Stream, originalImg As [String], newFileName As String, width As Integer, height As Integer, Optional aspectRatio As Boolean = False) As Boolean
+    Public Shared Function Scale(sourceStream As System.IO.Stream, originalImg As String, newFileName As String, width As Integer, height As Integer, Optional aspectRatio As Boolean = False) As Boolean
         ' Any failure while decoding or saving is reported only as False.
         Try
 
-            Dim master As Texture2D
+            Dim scaled As Texture2D
 
-            master = Texture2D.FromStream(Nothing, sourceStream, width, height, aspectRatio)
+            scaled = Texture2D.FromStream(Nothing, sourceStream, width, height, aspectRatio)
 
             ' The file goes to per-assembly isolated storage. FileMode.Create overwrites an
             ' existing file.
             Using stream = IsolatedStorageFile.GetUserStoreForAssembly().OpenFile(newFileName, FileMode.Create)
-                master.SaveAsPng(stream, width, height)
+                scaled.SaveAsPng(stream, width, height)
                 ' Close 必須
                 stream.Close()
             End Using
@@ -59,20 +59,20 @@ Public NotInheritable Class Image
 
     Public Shared Function GetAlphaTexture(g As Microsoft.Xna.Framework.Graphics.GraphicsDevice, r As Vector2) As Texture2D
 
-        Dim CheckerBoard() As Color = New Color(0) {}
+        Dim pixels() As Color = New Color(0) {}
 
         ' The size is X*Y after CInt rounding. For example, (4, 2) gives 8 pixels.
-        Array.Resize(CheckerBoard, CInt(r.X) * CInt(r.Y))
+        Array.Resize(pixels, CInt(r.X) * CInt(r.Y))
 
-        For i As Integer = 0 To CheckerBoard.Length - 1
+        For i As Integer = 0 To pixels.Length - 1
             ' Every pixel is opaque white.
-            CheckerBoard(i) = New Color(255, 255, 255, 255)
+            pixels(i) = New Color(255, 255, 255, 255)
         Next
 
-        Dim Texture2D As New Texture2D(g, CInt(r.X), CInt(r.Y))
-        Texture2D.SetData(Of Color)(CheckerBoard)
+        Dim texture As New Texture2D(g, CInt(r.X), CInt(r.Y))
+        texture.SetData(Of Color)(pixels)
 
-        Return Texture2D
+        Return texture
 
     End Function
 
@@ -83,8 +83,8 @@ Public NotInheritable Class Image
     ''' -----------------------------------------------------------------------------
     Public Shared Function GetGradientColorTexture(g As Microsoft.Xna.Framework.Graphics.GraphicsDevice, r As Vector2, startColor As Color, endColor As Color, Optional divisor As Integer = 1) As Texture2D
 
-        Dim CheckerBoard() As Color = New Color(0) {}
-        Array.Resize(CheckerBoard, CInt(r.X) * CInt(r.Y))
+        Dim pixels() As Color = New Color(0) {}
+        Array.Resize(pixels, CInt(r.X) * CInt(r.Y))
 
         Dim diffComp As Vector4 = endColor.ToVector4() - startColor.ToVector4()
         Dim pixel As Color
@@ -103,14 +103,14 @@ Public NotInheritable Class Image
             For j As Integer = 0 To CInt(r.X) - 1
                 ' Pixels are stored row by row. For width 4, row 2, column 1 is element 9.
                 Dim element As Integer = (i * CInt(r.X)) + j
-                CheckerBoard(element) = pixel
+                pixels(element) = pixel
             Next
         Next
 
-        Dim Texture2D As New Texture2D(g, CInt(r.X), CInt(r.Y))
-        Texture2D.SetData(Of Color)(CheckerBoard)
+        Dim texture As New Texture2D(g, CInt(r.X), CInt(r.Y))
+        texture.SetData(Of Color)(pixels)
 
-        Return Texture2D
+        Return texture
 
     End Function
 End Class
