@@ -30,11 +30,9 @@ Public MustInherit Class Math
     ''' </summary>
     ''' -----------------------------------------------------------------------------
     Public Shared Function RandomBetween(min As Single, max As Single) As Single
-        Dim objRand As Random = s_random
         ' NextDouble lies in [0, 1) and is mapped onto [min, max). For example, min 2, max 5 and
         ' 0.5 give 3.5.
-        Dim num As Single = CSng(min + (objRand.NextDouble() * (max - min)))
-        Return num
+        Return CSng(min + (s_random.NextDouble() * (max - min)))
     End Function
 
 #End Region
