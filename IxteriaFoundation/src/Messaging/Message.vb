@@ -23,13 +23,13 @@ Public Class Message
         Get
             ' A Static local in an instance property is kept per instance. Membership is by exact
             ' value, so messages lying between listed entries do not count unless they equal one.
-            Static MSGs As MessageType() = {MessageType.WM_MOUSEACTIVATE, _
+            Static inputMessages As MessageType() = {MessageType.WM_MOUSEACTIVATE, _
                                          MessageType.WM_KEYFIRST, MessageType.WM_KEYUP, _
                                          MessageType.WM_MOUSEFIRST, MessageType.WM_MOUSEWHEEL, _
                                          MessageType.WM_LBUTTONDOWN, MessageType.WM_LBUTTONUP, MessageType.WM_LBUTTONDBLCLK, _
                                          MessageType.WM_RBUTTONDOWN, MessageType.WM_RBUTTONUP, MessageType.WM_RBUTTONDBLCLK}
 
-            Return MSGs.Contains(Message)
+            Return inputMessages.Contains(Message)
         End Get
     End Property
 
@@ -42,9 +42,9 @@ Public Class Message
         ' was raised.
         Dim m As MouseState = Mouse.GetState
         Dim pt As New Point(m.X, m.Y)
-        Dim msgg As New Message(hwnd, msg, lparm)
-        msgg.WParam = wparm : msgg.Time = Date.Now : msgg.Pt = pt
-        Return msgg
+        Dim created As New Message(hwnd, msg, lparm)
+        created.WParam = wparm : created.Time = Date.Now : created.Pt = pt
+        Return created
     End Function
 
 

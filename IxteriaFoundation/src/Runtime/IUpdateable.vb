@@ -4,7 +4,7 @@ Public Interface IUpdateable
 
     Property UpdateOrder As Integer
 
-    Event EnabledChanged(ender As Object, e As EventArgs)
+    Event EnabledChanged(sender As Object, e As EventArgs)
 
     Event UpdateOrderChanged(sender As Object, e As EventArgs)
 
