@@ -19,12 +19,12 @@ Public Class FixedQueue(Of T)
     End Property
 
     '定数
-    Public Sub New(c As Integer)
-        MyBase.New(c)
-        If c <= 0 Then
+    Public Sub New(capacity As Integer)
+        MyBase.New(capacity)
+        If capacity <= 0 Then
             Throw New ArgumentException("The argument Capacity must be positive.")
         End If
-        m_capacity = c
+        m_capacity = capacity
 
     End Sub
 

@@ -21,8 +21,8 @@ Public Class SortedList(Of T As IComparable(Of T))
     Public Sub New()
     End Sub
 
-    Public Sub New(cmper As Comparer(Of T))
-        Comparer = cmper
+    Public Sub New(comparer As Comparer(Of T))
+        Me.Comparer = comparer
     End Sub
 
     ''' <summary>
@@ -60,9 +60,9 @@ Public Class SortedList(Of T As IComparable(Of T))
     End Function
 
     Public Shadows Function RemoveAll(match As Predicate(Of T)) As Integer
-        Dim removd = MyBase.RemoveAll(match)
+        Dim removed = MyBase.RemoveAll(match)
         Sort(Comparer)
-        Return removd
+        Return removed
     End Function
 
     Public Shadows Sub RemoveAt(index As Integer)
@@ -113,7 +113,6 @@ Public Class SortedList(Of TKey As IComparable(Of TKey), TValue)
     Public Sub CopyTo(array() As KeyValuePair(Of TKey, TValue), arrayIndex As Integer) Implements ICollection(Of KeyValuePair(Of TKey, TValue)).CopyTo
         ' Throws IndexOutOfRangeException once the array runs out, leaving the slots already
         ' written in place.
-        Dim _items() As KeyValuePair(Of TKey, TValue) = (From item In m_collection Select item.Value).ToArray()
         Dim currentIndex As Integer = arrayIndex
         For Each collectionItem In m_collection
             If currentIndex <= array.Length - 1 Then
