@@ -22,8 +22,8 @@ Public Class ChangedPropertyInf(Of T)
     ''' The new value comes before the old value; callers passing both positionally must keep this
     ''' order.
     ''' </summary>
-    Public Sub New(pName As String, Optional newValue As T = Nothing, Optional oldValue As T = Nothing)
-        MyClass.PropertyName = pName
+    Public Sub New(propertyName As String, Optional newValue As T = Nothing, Optional oldValue As T = Nothing)
+        MyClass.PropertyName = propertyName
         MyClass.m_OldValue = oldValue
         Me.m_NewValue = newValue
     End Sub

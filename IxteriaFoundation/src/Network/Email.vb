@@ -16,7 +16,7 @@ Public Class Email
     ''' Every failure, including a rejected address or an SMTP error, returns False and the
     ''' exception is dropped.
     ''' </summary>
-    Public Function Send(Optional pri As MailPriority = MailPriority.High) As Boolean
+    Public Function Send(Optional priority As MailPriority = MailPriority.High) As Boolean
         Try
             If From Is Nothing Then
                 ' With no sender set, SmtpUserName must parse as an e-mail address or Send returns
@@ -31,22 +31,22 @@ Public Class Email
                 .DeliveryMethod = System.Net.Mail.SmtpDeliveryMethod.Network
                 ' A missing recipient returns False without contacting the server.
                 If Not (From Is Nothing Or [To] Is Nothing) Then
-                    Dim m As New System.Net.Mail.MailMessage(From, [To])
-                    With m
+                    Dim message As New System.Net.Mail.MailMessage(From, [To])
+                    With message
                         .BodyEncoding = System.Text.Encoding.UTF8
                         .IsBodyHtml = False
                         .Body = Body
                         .Subject = Subject
-                        .Priority = pri
-                        For Each a As Attachment In Attachments
+                        .Priority = priority
+                        For Each attachment As Attachment In Attachments
                             ' The same Attachment objects are added to the message, not copies.
-                            .Attachments.Add(a)
+                            .Attachments.Add(attachment)
                         Next
-                        For Each a As MailAddress In CC
-                            .CC.Add(a)
+                        For Each address As MailAddress In CC
+                            .CC.Add(address)
                         Next
                     End With
-                    .Send(m)
+                    .Send(message)
                     Return True
                 Else
                     Return False
