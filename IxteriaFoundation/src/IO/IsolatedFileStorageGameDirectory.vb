@@ -101,7 +101,7 @@ Public Class IsolatedFileStorageGameDirectory
     ''' <param name="fileAccess"></param>
     ''' <returns></returns>
     Public Overrides Function OpenFile(relativePath As String, mode As FileMode, Optional fileAccess As FileAccess = System.IO.FileAccess.ReadWrite) As System.IO.Stream
-        Dim existingException As Exception = Nothing
+        Dim lastException As Exception = Nothing
 
         ' Runs 11 attempts, the first plus 10 retries, with no delay between them. After the last
         ' failure, that failure's exception is thrown.
@@ -109,11 +109,11 @@ Public Class IsolatedFileStorageGameDirectory
             Try
                 Return IsolatedStorageFile.OpenFile(relativePath, mode, fileAccess, FileShare.Read)
             Catch ex As Exception
-                existingException = ex
+                lastException = ex
                 Continue For
             End Try
         Next i
-        Throw existingException
+        Throw lastException
     End Function
 
     'UAC permission issue workaround.
