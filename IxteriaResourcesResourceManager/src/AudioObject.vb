@@ -22,10 +22,10 @@ Public Class AudioObject
     Public Overloads Function Play() As Int32
         Dim nt As New Thread(AddressOf PlayOnThread)
         Dim parm As New MutableTuple(Of Int32, Object, Boolean)(Nothing, If(Me.Instance Is Nothing, Me.volumeStream, Me.Instance), False)
-        Dim m_thread As New MutableTuple(Of Thread, MutableTuple(Of Int32, Object, Boolean))(nt, parm)
+        Dim entry As New MutableTuple(Of Thread, MutableTuple(Of Int32, Object, Boolean))(nt, parm)
 
-        m_threads.Add(m_thread)
-        Dim ret = m_threads.IndexOf(m_thread)
+        m_threads.Add(entry)
+        Dim ret = m_threads.IndexOf(entry)
         ' Item1 is set before Start so the thread reads the final index when it raises Completed.
         parm.Item1 = ret
         nt.Start(parm)
@@ -60,10 +60,10 @@ Public Class AudioObject
                                      End Try
                                  End Sub)
             Dim parm As New MutableTuple(Of Int32, Object, Boolean)(Nothing, If(Me.Instance Is Nothing, Me.volumeStream, Me.Instance), False)
-            Dim m_thread As New MutableTuple(Of Thread, MutableTuple(Of Int32, Object, Boolean))(nt, parm)
+            Dim entry As New MutableTuple(Of Thread, MutableTuple(Of Int32, Object, Boolean))(nt, parm)
 
-            m_threads.Add(m_thread)
-            Dim ret = m_threads.IndexOf(m_thread)
+            m_threads.Add(entry)
+            Dim ret = m_threads.IndexOf(entry)
             parm.Item1 = ret
             nt.Start(parm)
 
@@ -123,11 +123,11 @@ Public Class AudioObject
         ' so the next Play returns index 0 again. Any exception also clears the list.
         Try
             If index = -1 Then
-                For Each nt As MutableTuple(Of Thread, MutableTuple(Of Int32, Object, Boolean)) In m_threads
+                For Each entry As MutableTuple(Of Thread, MutableTuple(Of Int32, Object, Boolean)) In m_threads
                     Try
                         ' Entries set to Nothing by Stop(index) are skipped.
-                        If nt IsNot Nothing Then
-                            nt.Item2.Item3 = True
+                        If entry IsNot Nothing Then
+                            entry.Item2.Item3 = True
                         End If
                     Catch ex As Exception
                         Tracer.Default.TraceMessage(ex.Message & vbCrLf & ex.StackTrace.ToString)
