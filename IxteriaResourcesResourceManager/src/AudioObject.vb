@@ -115,10 +115,10 @@ Public Class AudioObject
 
     '     Stops playing a sound with the stopping behavior.
     ' Parameters:
-    '   imediately:
+    '   immediately:
     '     Stopping behavior: immediately (true) or after playing the release phase
     '     of the sound (false).
-    Public Sub [Stop](Optional ByVal index As Int32 = -1, Optional ByVal imediately As Boolean = True)
+    Public Sub [Stop](Optional ByVal index As Int32 = -1, Optional ByVal immediately As Boolean = True)
         ' An index of -1 flags every playback thread, stops the shared output and clears the list,
         ' so the next Play returns index 0 again. Any exception also clears the list.
         Try
@@ -135,7 +135,7 @@ Public Class AudioObject
                 Next
 
                 If Me.IsXnaFormat Then
-                    Me.Instance.Stop(imediately)
+                    Me.Instance.Stop(immediately)
                 Else
                     Me.waveOutDevice.Stop()
                 End If
