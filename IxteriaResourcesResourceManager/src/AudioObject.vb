@@ -206,9 +206,7 @@ Public Class AudioObject
                     Case 2
                         wchannel = New AiffFileReader(stream)
                     Case Else
-                        Dim ex = "Invalid audio file format."
-
-                        Throw New ArgumentException(ex)
+                        Throw New ArgumentException("Invalid audio file format.")
                 End Select
             Catch ex As Exception When count <= 2
                 count += 1
