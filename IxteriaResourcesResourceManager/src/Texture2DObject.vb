@@ -81,8 +81,8 @@ Public Class Texture2DObject
 
 
     ' # get the anchor point.
-    Public Function GetAnchorPoint(ByVal a As AnchorPoint) As Vector2
-        Select Case a
+    Public Function GetAnchorPoint(ByVal anchor As AnchorPoint) As Vector2
+        Select Case anchor
             Case AnchorPoint.Center
                 ' Integer division: 101 by 51 gives (50, 25). Values not listed return
                 ' Vector2.Zero.
