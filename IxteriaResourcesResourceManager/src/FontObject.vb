@@ -84,10 +84,10 @@ Public Class FontObject
                 Dim current As Int32 = index + 1
                 ' Every maxChars-th character, counted from 1, starts a new line and is recorded
                 ' at X 0. With maxChars 4 these are the 4th, 8th and so on.
-                Dim ct As Int32 = current Mod maxChars
+                Dim column As Int32 = current Mod maxChars
                 Dim v As Vector2 = Me.Font.MeasureString(c)
 
-                If ct = 0 Then
+                If column = 0 Then
                     line += 1
                     width = 0
                 Else
