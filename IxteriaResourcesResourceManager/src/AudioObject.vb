@@ -42,8 +42,8 @@ Public Class AudioObject
             Dim nt As New Thread(Sub(obj As Object)
                                      Try
 
-                                         Dim ss As MutableTuple(Of Int32, Object, Boolean) = obj
-                                         Dim s As SoundEffectInstance = ss.Item2
+                                         Dim state As MutableTuple(Of Int32, Object, Boolean) = obj
+                                         Dim s As SoundEffectInstance = state.Item2
                                          s.IsLooped = isLoop
                                          s.Volume = vol
                                          s.Play()
@@ -54,7 +54,7 @@ Public Class AudioObject
                                              Thread.Sleep(100)
                                          End While
 
-                                         RaiseEvent Completed(Me, New EventArgs(Of Int32)(ss.Item1))
+                                         RaiseEvent Completed(Me, New EventArgs(Of Int32)(state.Item1))
                                      Catch ex As Exception
                                          Tracer.Default.TraceMessage(ex.Message & vbCrLf & ex.StackTrace.ToString)
                                      End Try
