@@ -59,7 +59,7 @@ Public Class FontObject
     End Function
 
     Public Function MeasureString(ByVal text As String, ByVal rect As Rectangle) As List(Of Tuple(Of Char, Vector2))
-        Dim vs As New List(Of Tuple(Of Char, Vector2))
+        Dim positions As New List(Of Tuple(Of Char, Vector2))
         Dim v2s As Vector2 = Me.Font.MeasureString(text)
 
         If v2s.X > rect.Width Then
@@ -94,7 +94,7 @@ Public Class FontObject
                     width += v.X
                 End If
                 height = v.Y * line
-                vs.Add(New Tuple(Of Char, Vector2)(c, New Vector2(width, height)))
+                positions.Add(New Tuple(Of Char, Vector2)(c, New Vector2(width, height)))
             Next
         Else
             Dim width As Int32 = 0
@@ -104,11 +104,11 @@ Public Class FontObject
                 Dim v2 As Vector2 = Me.Font.MeasureString(c)
 
                 width += v2.X
-                vs.Add(New Tuple(Of Char, Vector2)(c, New Vector2(width, height)))
+                positions.Add(New Tuple(Of Char, Vector2)(c, New Vector2(width, height)))
             Next
         End If
 
-        Return vs
+        Return positions
     End Function
 
     Public Shared Narrowing Operator CType(ByVal fo As FontObject) As SpriteFont
