@@ -47,7 +47,7 @@ Public Class ScriptTask
     Private Property Engine As ScriptEngine
     Private Shared RubyEngine, PythonEngine As ScriptEngine
     Public Property CompiledCode As CompiledCode
-    Private Property ScriptScope As ScriptSource
+    Private Property ScriptSource As ScriptSource
     Private m_script As String = ""
     Public Property Script As String
         Get
@@ -58,9 +58,9 @@ Public Class ScriptTask
             ' The setter compiles only the first non-empty script. Execute recompiles later
             ' changes, because it compares the compiled source text with Script.
             If m_script = "" Then Return
-            If IsNothing(ScriptScope) Then
-                ScriptScope = Engine.CreateScriptSourceFromString(Script)
-                CompiledCode = ScriptScope.Compile(New CompilationErrorListener(Me, AddressOf OnCompilationFailed))
+            If IsNothing(ScriptSource) Then
+                ScriptSource = Engine.CreateScriptSourceFromString(Script)
+                CompiledCode = ScriptSource.Compile(New CompilationErrorListener(Me, AddressOf OnCompilationFailed))
             End If
         End Set
     End Property
@@ -125,10 +125,10 @@ Public Class ScriptTask
             args = Me.MergeArgs(args)
             ' An empty script returns False without raising OnRuntimeError.
             If Me.Script = "" Then Return False
-            If Not IsNothing(ScriptScope) AndAlso ScriptScope.GetCode = Script Then
+            If Not IsNothing(ScriptSource) AndAlso ScriptSource.GetCode = Script Then
             Else
-                ScriptScope = Engine.CreateScriptSourceFromString(Me.Script)
-                CompiledCode = ScriptScope.Compile(New CompilationErrorListener(Me, AddressOf OnCompilationFailed))
+                ScriptSource = Engine.CreateScriptSourceFromString(Me.Script)
+                CompiledCode = ScriptSource.Compile(New CompilationErrorListener(Me, AddressOf OnCompilationFailed))
             End If
             For Each arg As Global.System.MutableTuple(Of String, Object) In args
                 ' Globals belong to the shared engine's runtime, so these values stay visible
@@ -160,9 +160,9 @@ Public Class ScriptTask
                 If Me.m_compiledCodes.ContainsKey(code) AndAlso Me.m_compiledCodes(code).Item1.GetCode = code Then
                     Me.CompiledCode = Me.m_compiledCodes(code).Item2
                 Else
-                    Me.ScriptScope = Engine.CreateScriptSourceFromString(code)
-                    Me.CompiledCode = Me.ScriptScope.Compile(New CompilationErrorListener(Me, AddressOf OnCompilationFailed))
-                    Me.m_compiledCodes.Add(code, New Tuple(Of ScriptSource, CompiledCode)(Me.ScriptScope, Me.CompiledCode))
+                    Me.ScriptSource = Engine.CreateScriptSourceFromString(code)
+                    Me.CompiledCode = Me.ScriptSource.Compile(New CompilationErrorListener(Me, AddressOf OnCompilationFailed))
+                    Me.m_compiledCodes.Add(code, New Tuple(Of ScriptSource, CompiledCode)(Me.ScriptSource, Me.CompiledCode))
                 End If
             Else
                 Throw New ArgumentException("Null or empty expression to execute.")
