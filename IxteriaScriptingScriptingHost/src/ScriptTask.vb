@@ -64,10 +64,10 @@ Public Class ScriptTask
             End If
         End Set
     End Property
-    Public Sub New(n As String, Optional s As String = "")
+    Public Sub New(fileName As String, Optional script As String = "")
         ' The extension check ignores case. Any other extension throws before Name or Script
         ' is set.
-        If n.ToLower.EndsWith(".rb") Then
+        If fileName.ToLower.EndsWith(".rb") Then
             Me.ScriptType = "Ruby"
             If IsNothing(RubyEngine) Then
                 RubyEngine = Ruby.CreateEngine(
@@ -84,7 +84,7 @@ Public Class ScriptTask
             Engine = RubyEngine
             ' Loaded for every Ruby task, even when the engine already exists.
             Me.LoadAssembly(GetType(IronRuby.StandardLibrary.BigDecimal.BigDecimal).Assembly)
-        ElseIf n.ToLower.EndsWith(".py") Then
+        ElseIf fileName.ToLower.EndsWith(".py") Then
             Me.ScriptType = "Python"
             If IsNothing(PythonEngine) Then
                 PythonEngine = IronPython.Hosting.Python.CreateEngine
@@ -93,8 +93,8 @@ Public Class ScriptTask
         Else
             Throw New Exception("Unsupported script type.")
         End If
-        Me.Name = n
-        Me.Script = s
+        Me.Name = fileName
+        Me.Script = script
     End Sub
 
     Public Sub LoadAssembly(assembly As System.Reflection.Assembly)
