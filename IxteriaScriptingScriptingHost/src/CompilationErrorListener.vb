@@ -25,8 +25,8 @@ Public Class CompilationErrorListener
     Inherits ErrorListener
     Public Property Source As ScriptTask
     Public Property Handler As EventHandler(Of CompilationErrorEventArgs)
-    Public Sub New(spt As ScriptTask, handler As EventHandler(Of CompilationErrorEventArgs))
-        Me.Source = spt
+    Public Sub New(task As ScriptTask, handler As EventHandler(Of CompilationErrorEventArgs))
+        Me.Source = task
         Me.Handler = handler
     End Sub
     ''' <summary>

@@ -208,8 +208,8 @@ Public Class ScriptTask
     ''' <summary>
     ''' Makes the types in these assemblies available to scripts on the shared runtime.
     ''' </summary>
-    Private Sub AddBasicReference(spt As ScriptTask)
-        With spt
+    Private Sub AddBasicReference(task As ScriptTask)
+        With task
             .LoadAssembly(Me.GetType.Assembly)
             .LoadAssembly(GetType(Microsoft.Xna.Framework.Graphics.SpriteFont).Assembly)
             .LoadAssembly(GetType(Microsoft.Xna.Framework.Graphics.SpriteBatch).Assembly)
