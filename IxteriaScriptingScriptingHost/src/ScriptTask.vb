@@ -105,12 +105,12 @@ Public Class ScriptTask
 
     Public Sub LoadScriptFromGameDirectory(path As String, fileStorage As Foundation.IO.GameDirectory)
         Try
-            Using str = fileStorage.OpenFile(path, Foundation.IO.FileMode.Open, IO.FileAccess.ReadWrite)
-                Using sr = New IO.StreamReader(str)
+            Using stream = fileStorage.OpenFile(path, Foundation.IO.FileMode.Open, IO.FileAccess.ReadWrite)
+                Using sr = New IO.StreamReader(stream)
                     Me.Script = sr.ReadToEnd
                     sr.Close()
                 End Using
-                str.Close()
+                stream.Close()
             End Using
             Me.AddBasicReference(Me)
         Catch ex As Exception
