@@ -13,7 +13,7 @@ Namespace Controls
         ''' <summary>
         ''' Backing field for Content.
         ''' </summary>
-        Protected ab As UIElementBase
+        Protected _ContentElement As UIElementBase
         Protected _ContentBounds As Rectangle
         ''' <summary>
         ''' X and Y are offsets and Z and W are width and height, each as a fraction of
@@ -64,13 +64,13 @@ Namespace Controls
         ''' </value>
         Public Property Content As UIElementBase
             Get
-                Return ab
+                Return _ContentElement
             End Get
             Set(value As UIElementBase)
                 ' Assigning the same element again does nothing, so its Parent and DrawBounds are
                 ' not re-applied. Assigning Nothing does not clear the old element's Parent.
-                If Not value Is ab Then
-                    ab = value
+                If Not value Is _ContentElement Then
+                    _ContentElement = value
                     If Not value Is Nothing Then
                         ' New content is adopted as a child and immediately takes the current
                         ' ContentBounds.
