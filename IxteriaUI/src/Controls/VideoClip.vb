@@ -22,12 +22,12 @@ Namespace Controls
         ''' Holds IsLooped, IsMuted and Volume for reads made while PlayerReady is False; every
         ''' setter also writes here, and to the player once it exists, with a video or not.
         ''' </summary>
-        Private m_dicParameters As New Dictionary(Of String, Object)
+        Private m_parameters As New Dictionary(Of String, Object)
         ''' <summary>
         ''' Set by every Play overload and cleared in Update once Completed is raised, so a finished
         ''' playback raises Completed once rather than on every frame it stays stopped.
         ''' </summary>
-        Private m_bBeginPlay As Boolean = False
+        Private m_beginPlay As Boolean = False
         Private m_videoPlayer As VideoPlayer
 
 #End Region
@@ -58,13 +58,13 @@ Namespace Controls
                     Return m_videoPlayer.IsLooped
                 End If
                 ' The first read before any set stores and returns False.
-                Return GetInternalPrameter(Of Boolean)("IsLooped")
+                Return GetInternalParameter(Of Boolean)("IsLooped")
             End Get
             Set(value As Boolean)
                 If m_videoPlayer IsNot Nothing Then
                     m_videoPlayer.IsLooped = value
                 End If
-                SetInternalPrameter("IsLooped", value)
+                SetInternalParameter("IsLooped", value)
             End Set
         End Property
 
@@ -73,13 +73,13 @@ Namespace Controls
                 If PlayerReady Then
                     Return m_videoPlayer.IsMuted
                 End If
-                Return GetInternalPrameter(Of Boolean)("IsMuted")
+                Return GetInternalParameter(Of Boolean)("IsMuted")
             End Get
             Set(value As Boolean)
                 If m_videoPlayer IsNot Nothing Then
                     m_videoPlayer.IsMuted = value
                 End If
-                SetInternalPrameter("IsMuted", value)
+                SetInternalParameter("IsMuted", value)
             End Set
         End Property
 
@@ -88,13 +88,13 @@ Namespace Controls
                 If PlayerReady Then
                     Return m_videoPlayer.Volume
                 End If
-                Return GetInternalPrameter(Of Single)("Volume")
+                Return GetInternalParameter(Of Single)("Volume")
             End Get
             Set(value As Single)
                 If m_videoPlayer IsNot Nothing Then
                     m_videoPlayer.Volume = value
                 End If
-                SetInternalPrameter("Volume", value)
+                SetInternalParameter("Volume", value)
             End Set
         End Property
 
@@ -133,7 +133,7 @@ Namespace Controls
         ''' <remarks></remarks>
         Public Overloads Sub Play()
             If PlayerReady Then
-                m_bBeginPlay = True
+                m_beginPlay = True
                 ' Stopping first makes Play restart the video from the beginning.
                 m_videoPlayer.Stop()
                 m_videoPlayer.Play(Me.Video.Video)
@@ -148,7 +148,7 @@ Namespace Controls
         Public Overloads Sub Play(v As Video)
             ' Unlike Play(), this does not check PlayerReady, so Initialize must already have
             ' created the player.
-            m_bBeginPlay = True
+            m_beginPlay = True
             m_videoPlayer.Stop()
             Me.Video = New VideoObject With {.Video = v}
             m_videoPlayer.Play(Me.Video.Video)
@@ -160,7 +160,7 @@ Namespace Controls
         ''' <param name="v">Video object to play</param>
         ''' <remarks></remarks>
         Public Overloads Sub Play(v As VideoObject)
-            m_bBeginPlay = True
+            m_beginPlay = True
             m_videoPlayer.Stop()
             Me.Video = v
             m_videoPlayer.Play(Me.Video.Video)
@@ -206,7 +206,7 @@ Namespace Controls
             ' The player exists before the base initialization runs, and takes the settings made
             ' before it existed.
             m_videoPlayer = New VideoPlayer
-            For Each setting In m_dicParameters
+            For Each setting In m_parameters
                 CallByName(m_videoPlayer, setting.Key, CallType.Let, setting.Value)
             Next
             MyBase.Initialize()
@@ -224,9 +224,9 @@ Namespace Controls
         Public Overrides Sub Update(gameTime As GameTime)
             ' Completed is raised only after a Play call, and only once the player reports
             ' Stopped.
-            If PlayerReady AndAlso m_bBeginPlay AndAlso m_videoPlayer.State = MediaState.Stopped Then
+            If PlayerReady AndAlso m_beginPlay AndAlso m_videoPlayer.State = MediaState.Stopped Then
                 RaiseEvent Completed(Me, New EventArgs)
-                m_bBeginPlay = False
+                m_beginPlay = False
             End If
             MyBase.Update(gameTime)
         End Sub
@@ -246,22 +246,22 @@ Namespace Controls
 
 #Region "Private"
 
-        Private Sub SetInternalPrameter(Of T)(key As String, value As T)
+        Private Sub SetInternalParameter(Of T)(key As String, value As T)
             ' Overwrites an existing key and adds a missing one.
-            If m_dicParameters.ContainsKey(key) Then
-                m_dicParameters(key) = value
+            If m_parameters.ContainsKey(key) Then
+                m_parameters(key) = value
             Else
-                m_dicParameters.Add(key, value)
+                m_parameters.Add(key, value)
             End If
         End Sub
 
-        Private Function GetInternalPrameter(Of T)(key As String) As T
-            If m_dicParameters.ContainsKey(key) Then
-                Return Common.Helper.ModuleTypeSystem.GenericCast(Of Object, T)(m_dicParameters.Item(key))
+        Private Function GetInternalParameter(Of T)(key As String) As T
+            If m_parameters.ContainsKey(key) Then
+                Return Common.Helper.ModuleTypeSystem.GenericCast(Of Object, T)(m_parameters.Item(key))
             End If
             ' A missing key stores the default of T, so later reads find it in the dictionary.
-            Dim value = CType(Common.Helper.ModuleTypeSystem.Default(Of T)(), T)
-            SetInternalPrameter(Of T)(key, value)
+            Dim value = Common.Helper.ModuleTypeSystem.Default(Of T)()
+            SetInternalParameter(Of T)(key, value)
             Return value
         End Function
 
