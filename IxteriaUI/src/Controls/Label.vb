@@ -71,8 +71,8 @@ Namespace Controls
 				End If
 				' The marker is a square whose side is the font's line height, measured on "P".
 				Dim tagSize As Vector2 = _TextStyle.Font.MeasureString("P")
-				Dim ss As Single = tagSize.Y
-				Dim EndingSize As New Vector2(ss, ss)
+				Dim lineHeight As Single = tagSize.Y
+				Dim EndingSize As New Vector2(lineHeight, lineHeight)
 				Dim DrawClip As New Rectangle(EndingPoint.Value.X, EndingPoint.Value.Y, EndingSize.X, EndingSize.Y)
 				SpriteBatch.Draw(EndingTexture.Texture, DrawClip, Nothing, Color.White * Me.Opacity, AbsoluteRotation, Orgin, SpriteEffect, 0.5)
 				SpriteBatch.End()
@@ -175,8 +175,8 @@ Namespace Controls
 			If text.Contains(vbLf) Then
 				s = text.Split({vbLf}, StringSplitOptions.None)
 				maxSize = s.Max(Function(item) item.Length)
-				Dim j As String = s.Where(Function(item) item.Length = maxSize).FirstOrDefault
-				initWidth = CType(font.MeasureString(j).X, Integer)
+				Dim longestLine As String = s.Where(Function(item) item.Length = maxSize).FirstOrDefault
+				initWidth = CType(font.MeasureString(longestLine).X, Integer)
 			Else
 				maxSize = text.Length
 				initWidth = CType(font.MeasureString(text).X, Integer)
@@ -354,7 +354,7 @@ Namespace Controls
 				' line data is cleared. Exceptions from Generate are swallowed.
 				If _Text = v Then Exit Property
 				'指示是否追加文本
-				Dim app As Boolean = False
+				Dim isAppend As Boolean = False
 				'假如不为追加
 				If v.StartsWith(_Text) = False Or String.IsNullOrWhiteSpace(_Text) = True Then
 					lst_Text.Clear()
@@ -362,12 +362,12 @@ Namespace Controls
 					lst_TextLine.Clear()
 					lst_TextLinesProgress.Clear()
 				ElseIf v.StartsWith(_Text) Then
-					app = True
+					isAppend = True
 				End If
 				_Text = v
 
 				Try
-					Generate(app)
+					Generate(isAppend)
 				Catch ex As Exception
 				End Try
 			End Set
