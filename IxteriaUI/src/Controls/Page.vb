@@ -140,7 +140,7 @@ Namespace Controls
         ''' frame and P is the path. TypeName is the file name without extension, so the script must
         ''' define a type of that name. Returns the script result.
         ''' </summary>
-        Public Shared Function LoadFromGameDirectory(fr As Frame, filePath As String, ifs As GameDirectory, runtimeErrorHandler As EventHandler(Of RuntimeErrorEventArgs), compilerErrorEventHandler As EventHandler(Of CompilationErrorEventArgs)) As Page
+        Public Shared Function LoadFromGameDirectory(ownerFrame As Frame, filePath As String, storage As GameDirectory, runtimeErrorHandler As EventHandler(Of RuntimeErrorEventArgs), compilerErrorEventHandler As EventHandler(Of CompilationErrorEventArgs)) As Page
             Dim typeName As String = System.IO.Path.GetFileNameWithoutExtension(filePath)
             Dim st As New ScriptTask(System.IO.Path.GetFileName(filePath), "")
             st.LoadAssembly(GetType(Page).Assembly)
@@ -160,10 +160,10 @@ Namespace Controls
             If compilerErrorEventHandler IsNot Nothing Then
                 AddHandler st.OnCompilationError, Sub(sender As Object, e As CompilationErrorEventArgs) compilerErrorEventHandler(sender, e)
             End If
-            st.LoadScriptFromGameDirectory(filePath, ifs)
+            st.LoadScriptFromGameDirectory(filePath, storage)
 
             ' For "pages/title.rb" this evaluates title.new("", F, P).
-            st.Execute(String.Format("{0}.new({1}, F, P)", typeName, """"""), {New MutableTuple(Of String, Object)("F", fr), New MutableTuple(Of String, Object)("P", filePath)})
+            st.Execute(String.Format("{0}.new({1}, F, P)", typeName, """"""), {New MutableTuple(Of String, Object)("F", ownerFrame), New MutableTuple(Of String, Object)("P", filePath)})
             Return st.Result
         End Function
 
@@ -172,13 +172,13 @@ Namespace Controls
 
         Protected Sub InitializeCompoentsInternal()
             ' Replace swaps every ".rb" in the path, not only the extension.
-            Dim pathof As String = Me.Path.Replace(".rb", ".xaml")
-            pathof = System.Extension.GetRight(pathof.ToLower, Game.Content.RootDirectory.ToLower).Substring(1)
+            Dim xamlPath As String = Me.Path.Replace(".rb", ".xaml")
+            xamlPath = System.Extension.GetRight(xamlPath.ToLower, Game.Content.RootDirectory.ToLower).Substring(1)
             ' Layout is read only when the xaml file exists and no layout was set. Existing
             ' children are cleared before the XAML adds new ones. InitializeCompoents runs either
             ' way.
-            If Content.Exists(pathof) AndAlso Me.LayoutXaml = "" Then
-                Me.LayoutXaml = Content.LoadAllText(pathof)
+            If Content.Exists(xamlPath) AndAlso Me.LayoutXaml = "" Then
+                Me.LayoutXaml = Content.LoadAllText(xamlPath)
                 Me.Children.Clear()
                 Dim element As XElement = XElement.Parse(Me.LayoutXaml)
                 XamlExtensions.LoadFromXaml(Me, element)
