@@ -11,10 +11,10 @@ Public Class ColorConverter
     End Sub
 
     Public Overrides Function ConvertFromInvariantString(ByVal text As String) As Object
-        Dim bType = GetType(Color)
-        Dim pros = bType.GetProperties
+        Dim colorType = GetType(Color)
+        Dim properties = colorType.GetProperties
         'Color.DarkBlue
-        For Each item As PropertyInfo In pros
+        For Each item As PropertyInfo In properties
             If item.Name.ToLower = text.ToLower Then
                 Return item.GetValue(New Color, Nothing)
             End If
@@ -24,8 +24,8 @@ Public Class ColorConverter
         'RGBA
         Dim color4 As Vector4
         Try
-            Dim v4Convertor As New Vector4Converter(Me.Game)
-            color4 = v4Convertor.ConvertFromString(text)
+            Dim v4Converter As New Vector4Converter(Me.Game)
+            color4 = v4Converter.ConvertFromString(text)
             ' The channels are written 0-255.
             Return Color.FromNonPremultiplied(color4 / 255.0F)
         Catch ex As Exception
@@ -38,10 +38,10 @@ Public Class ColorConverter
     End Function
 
     Public Overrides Function ConvertToInvariantString(ByVal value As Object) As String
-        Dim bType = GetType(Color)
-        Dim pros = bType.GetProperties
+        Dim colorType = GetType(Color)
+        Dim properties = colorType.GetProperties
         'Color.DarkBlue
-        For Each item As PropertyInfo In pros
+        For Each item As PropertyInfo In properties
             Dim v = item.GetValue(New Color, Nothing)
             If Object.Equals(v, value) Then
                 Return item.Name
