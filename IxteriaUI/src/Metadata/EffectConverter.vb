@@ -21,7 +21,7 @@ Public Class EffectConverter
 
     Public Overrides Function ConvertToInvariantString(ByVal value As Object) As String
         If TypeOf value Is EffectBase Then
-            Return GetEffects().First(Function(item) item.Value Is DirectCast(value, EffectBase)).Key
+            Return GetEffects().First(Function(item) item.Value Is value).Key
         Else
             Return ""
         End If
