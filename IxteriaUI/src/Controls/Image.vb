@@ -116,9 +116,9 @@ Namespace Controls
         ''' from 0 to 1 over time.
         ''' </summary>
         Public Sub Trans(e As TransMaskEffect, mask As Texture2DObject, time As TimeSpan)
-            Dim s As Texture2DObject = Background
+            Dim newPicture As Texture2DObject = Background
             Background = Foreground
-            Foreground = s
+            Foreground = newPicture
             Dim fa As New Animation.FloatAnimation() With {
                 .From = 0.0F,
                 .[To] = 1.0,

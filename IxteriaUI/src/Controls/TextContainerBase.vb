@@ -177,11 +177,11 @@ Namespace Controls
         ''' <remarks></remarks>
         Protected Overridable Function GetColorData() As Color()
             ' Stays Nothing when no texture exists yet.
-            Dim Array() As Color = Nothing
+            Dim colors() As Color = Nothing
             If _TextTexture IsNot Nothing Then
-                Array = _TextTexture.GetData(Of Color)()
+                colors = _TextTexture.GetData(Of Color)()
             End If
-            Return Array
+            Return colors
         End Function
 
 #End Region

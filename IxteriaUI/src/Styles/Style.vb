@@ -53,9 +53,9 @@ Public Class Style
 
     Protected Overridable Sub Load(xml As XmlReader)
         Dim ser As New XmlSerializer(GetType(SerializableDictionary(Of String, Object)))
-        Dim g = TryCast(ser.Deserialize(xml), SerializableDictionary(Of String, Object)) '因为Serializable要求特定键和值类型，必须使用显式类型定义
+        Dim loaded = TryCast(ser.Deserialize(xml), SerializableDictionary(Of String, Object)) '因为Serializable要求特定键和值类型，必须使用显式类型定义
         ' Propertys is replaced only when the cast succeeds; otherwise the existing entries stay.
-        If g IsNot Nothing Then Propertys = g
+        If loaded IsNot Nothing Then Propertys = loaded
     End Sub
 
     Overridable Function Save() As StringBuilder
