@@ -266,13 +266,13 @@ Namespace Controls
                     _Texts = value.ToCharArray
                     ' An empty string gives ReDim(-1), which is a zero-length array.
                     ReDim _TextsLeft(_Texts.Length - 1)
-                    Dim c As String = ""
+                    Dim prefix As String = ""
                     For i As Integer = 0 To value.Length - 1
                         ' Measured before the character is appended, so entry i is the width of
                         ' the text before character i, and entry 0 is always 0. For a width of 200
                         ' and "AB" with an "A" 20 wide, the entries are {0, 0.1}.
-                        _TextsLeft(i) = (Content.Font.MeasureString(c).X / w)
-                        c &= _Texts(i)
+                        _TextsLeft(i) = (Content.Font.MeasureString(prefix).X / w)
+                        prefix &= _Texts(i)
                     Next
                     If Progress = 0 Then _Progress = 1
                 End If
