@@ -105,7 +105,6 @@ Namespace Controls
 			' The scroll bar is re-anchored on every layout pass, so it follows width changes.
 			Me.m_scrollBar.Location = New Vector2(Me.Size.X, 0)
 
-			Dim ss As Single = Me.m_scrollBar.Value
 			' One item per entry, built anew on every pass and stacked top to bottom, as wide as
 			' the list and as high as its content.
 			Items.ForEach(Sub(item) item.Dispose())
