@@ -186,37 +186,37 @@ Namespace Threading
         Public Function Invoke(ByVal priority As DispatcherPriority,
                                ByVal timeout As TimeSpan, ByVal method As [Delegate],
                                ByVal arg As Object, ByVal ParamArray args() As Object) As Object
-            Dim prams As Object() = Nothing
+            Dim parameters As Object() = Nothing
             If (args.Length > 0) Then
-                prams = (New Object() {arg}).Concat(args).ToArray()
+                parameters = (New Object() {arg}).Concat(args).ToArray()
             Else
-                prams = New Object() {arg}
+                parameters = New Object() {arg}
             End If
 
             ' Foreground priorities on the dispatcher's own thread run at once and bypass the queue;
             ' from another thread they are queued and waited for like the others. Inactive items
             ' cannot be waited on.
             If _foregroundPriorityRange.Contains(priority) AndAlso CheckAccess() Then
-                Return method.DynamicInvoke(prams)
+                Return method.DynamicInvoke(parameters)
             ElseIf (priority = DispatcherPriority.Inactive) Then
                 Throw New ArgumentException("InvalidPriority", "priority")
             End If
 
-            Dim op As DispatcherOperation = BeginInvoke(priority, method, prams)
-            Dim status As DispatcherOperationStatus = op.Wait(timeout)
+            Dim op As DispatcherOperation = BeginInvoke(priority, method, parameters)
+            op.Wait(timeout)
             Return op.Result
         End Function
         Public Function BeginInvoke(ByVal operation As [Delegate],
-                                    ByVal ParamArray prams() As Object) As DispatcherOperation
-            Return BeginInvoke(DispatcherPriority.Normal, operation, prams)
+                                    ByVal ParamArray parameters() As Object) As DispatcherOperation
+            Return BeginInvoke(DispatcherPriority.Normal, operation, parameters)
         End Function
         Public Function BeginInvoke(ByVal priority As DispatcherPriority,
                                     ByVal method As [Delegate],
-                                    ByVal ParamArray prams() As Object) As DispatcherOperation
+                                    ByVal ParamArray parameters() As Object) As DispatcherOperation
             ' The operation is ordered by priority in _queue. The message only notifies the owning
-            ' thread. A bare Nothing for prams is one Nothing argument.
-            If prams Is Nothing Then prams = New Object() {Nothing}
-            Dim op As DispatcherOperation = New DispatcherOperation(Me, method, priority, prams, prams.Length)
+            ' thread. A bare Nothing for parameters is one Nothing argument.
+            If parameters Is Nothing Then parameters = New Object() {Nothing}
+            Dim op As DispatcherOperation = New DispatcherOperation(Me, method, priority, parameters, parameters.Length)
 
             _queue.Enqueue(priority, op)
             SafeNativeMethods.SendMessage(ThreadID, Message.Create(Me, _msgProcessQueue, Nothing, op))
@@ -307,8 +307,8 @@ Namespace Threading
                 If Not Me._hasShutdownFinished Then
                     ' Keep the previous result so the native timer is reset only when the earliest
                     ' due time actually changes.
-                    Dim flag As Boolean = Me._dueTimeFound
-                    Dim num As Integer = Me._dueTimeInTicks
+                    Dim oldDueTimeFound As Boolean = Me._dueTimeFound
+                    Dim oldDueTimeInTicks As Integer = Me._dueTimeInTicks
                     Me._dueTimeFound = False
                     Me._dueTimeInTicks = 0
                     If (Me._timers.Count > 0) Then
@@ -326,10 +326,10 @@ Namespace Threading
                     If Me._dueTimeFound Then
                         ' Re-arm if no native timer is set, none was due before, or the earliest
                         ' due time moved.
-                        If ((Not Me._isWin32TimerSet OrElse Not flag) OrElse (num <> Me._dueTimeInTicks)) Then
+                        If ((Not Me._isWin32TimerSet OrElse Not oldDueTimeFound) OrElse (oldDueTimeInTicks <> Me._dueTimeInTicks)) Then
                             Me.SetWin32Timer(Me._dueTimeInTicks)
                         End If
-                    ElseIf flag Then
+                    ElseIf oldDueTimeFound Then
                         Me.KillWin32Timer()
                     End If
                 End If
@@ -339,13 +339,13 @@ Namespace Threading
         Private Sub SetWin32Timer(ByVal dueTimeInTicks As Integer)
             ' Delay in milliseconds until the earliest due time, clamped to at least 1 so an
             ' overdue time still fires. Example: due 1000, now 1005 gives -5, which becomes 1.
-            Dim num As Integer = (dueTimeInTicks - Environment.TickCount)
-            If (num < 1) Then
-                num = 1
+            Dim delay As Integer = (dueTimeInTicks - Environment.TickCount)
+            If (delay < 1) Then
+                delay = 1
             End If
             ' Timer id 2 is kept for dispatcher timers. Id 1 is used for deferred background
             ' processing, and WndProc tells them apart by WParam.
-            SafeNativeMethods.SetTimer(Me.ThreadID, 2, num, Nothing)
+            SafeNativeMethods.SetTimer(Me.ThreadID, 2, delay, Nothing)
             Me._isWin32TimerSet = True
         End Sub
         Private Sub KillWin32Timer()
@@ -357,47 +357,47 @@ Namespace Threading
         ''' and the exception propagates out of the finally block.
         ''' </summary>
         Private Function CatchException(ByVal e As Exception) As Boolean
-            Dim flag As Boolean = False
-            Dim flag2 As Boolean = False
+            Dim handled As Boolean = False
+            Dim handlerReturned As Boolean = False
             Try
                 RaiseEvent UnhandledException(Me, Me._unhandledExceptionEventArgs)
-                flag = Me._unhandledExceptionEventArgs.Handled
-                flag2 = True
+                handled = Me._unhandledExceptionEventArgs.Handled
+                handlerReturned = True
             Finally
-                If Not flag2 Then
-                    flag = False
+                If Not handlerReturned Then
+                    handled = False
                 End If
             End Try
-            Return flag
+            Return handled
         End Function
         ''' <summary>
         ''' The exception is tagged with ExceptionDataKey, so it is filtered only once. A second
         ''' pass returns False.
         ''' </summary>
         Private Function ExceptionFilter(ByVal e As Exception) As Boolean
-            Dim flag As Boolean = True
+            Dim requestCatch As Boolean = True
             If e.Data.Contains(Me.ExceptionDataKey) Then
                 Return False
             End If
             e.Data.Add(Me.ExceptionDataKey, Nothing)
             ' By default the exception is caught exactly when an unhandled-exception handler
             ' exists. Filter handlers may override this through RequestCatch.
-            flag = Me.HasUnhandledExceptionHandler
-            If flag Then
-                Me._exceptionFilterEventArgs.Initialize(e, flag)
-                Dim flag2 As Boolean = False
+            requestCatch = Me.HasUnhandledExceptionHandler
+            If requestCatch Then
+                Me._exceptionFilterEventArgs.Initialize(e, requestCatch)
+                Dim handlerReturned As Boolean = False
                 Try
                     RaiseEvent UnhandledExceptionFilter(Me, Me._exceptionFilterEventArgs)
-                    flag2 = True
+                    handlerReturned = True
                 Finally
                     ' If a filter handler throws, the default decision stands and the exception
                     ' from the handler propagates.
-                    If flag2 Then
-                        flag = Me._exceptionFilterEventArgs.RequestCatch
+                    If handlerReturned Then
+                        requestCatch = Me._exceptionFilterEventArgs.RequestCatch
                     End If
                 End Try
             End If
-            Return flag
+            Return requestCatch
         End Function
 
         Public Sub PushFrame(ByVal frame As DispatcherFrame)
@@ -405,13 +405,12 @@ Namespace Threading
             Me.SetWin32Timer(Environment.TickCount)
         End Sub
         Private Function RequestProcessing(Optional ByVal force As Boolean = False) As Boolean
-            Dim flag As Boolean = True
             Dim priority As DispatcherPriority = Me._queue.MaxPriority
             Select Case priority
                 ' An empty queue, or one holding only inactive items, needs no processing and
                 ' still reports success.
                 Case DispatcherPriority.Invalid, DispatcherPriority.Inactive
-                    Return flag
+                    Return True
             End Select
             ' If we were forced to and there is already something posted, then 
             ' clear it out first.
@@ -458,9 +457,8 @@ Namespace Threading
             Return SafeNativeMethods.PostMessage(Message.Create(Nothing, _msgProcessQueue, 0, 0))
         End Function
         Private Function RequestBackgroundProcessing() As Boolean
-            Dim flag As Boolean = True
             If (Me._postedProcessingType >= 1) Then
-                Return flag
+                Return True
             End If
             ' Input is pending, so background work is deferred on a 1 ms timer instead of a posted
             ' message.
@@ -536,20 +534,20 @@ Namespace Threading
                 Throw New InvalidOperationException("DispatcherProcessingDisabledButStillPumping")
             ElseIf (msg = _msgProcessQueue) Then
                 Me.ProcessQueue()
-            ElseIf ((msg = &H113) AndAlso CInt(m.WParam) = 1) Then
+            ElseIf ((msg = MessageType.WM_TIMER) AndAlso CInt(m.WParam) = 1) Then
                 SafeNativeMethods.KillTimer(Me.ThreadID, 1)
                 Me.ProcessQueue()
-            ElseIf ((msg = &H113) AndAlso CInt(m.WParam) = 2) Then
+            ElseIf ((msg = MessageType.WM_TIMER) AndAlso CInt(m.WParam) = 2) Then
                 Me.KillWin32Timer()
                 Me.PromoteTimers(Environment.TickCount)
             Else
                 ' Any other message is queued at Input priority to be translated and dispatched.
                 BeginInvoke(DispatcherPriority.Input,
-                            Sub(msg1 As Message)
-                                msg1.HWnd = New Object
+                            Sub(queuedMessage As Message)
+                                queuedMessage.HWnd = New Object
 
-                                SafeNativeMethods.TranslateMessage(msg1)
-                                SafeNativeMethods.DispachMessage(msg1)
+                                SafeNativeMethods.TranslateMessage(queuedMessage)
+                                SafeNativeMethods.DispachMessage(queuedMessage)
                             End Sub, m)
             End If
 
