@@ -58,16 +58,16 @@ Public Class ColorAnimation
     ''' <summary>
     ''' 计算增量
     ''' </summary>
-    ''' <param name="Orgion">起始颜色</param>
+    ''' <param name="Origin">起始颜色</param>
     ''' <param name="End">最终颜色</param>
     ''' <param name="Time">持续时间</param>
     ''' <returns>每帧增量</returns>
     ''' <remarks></remarks>
-    Private Function CalculateIncremental(ByVal Orgion As Color, ByVal [End] As Color, ByVal Time As TimeSpan) As Vector4
+    Private Function CalculateIncremental(ByVal Origin As Color, ByVal [End] As Color, ByVal Time As TimeSpan) As Vector4
         Dim TotalFrames As Integer = Time.TotalSeconds * FPS
-        Dim VOrgion As Vector4 = Orgion.ToVector4()
+        Dim VOrigin As Vector4 = Origin.ToVector4()
         Dim VEnd As Vector4 = [End].ToVector4()
-        Return (VEnd - VOrgion) / TotalFrames
+        Return (VEnd - VOrigin) / TotalFrames
     End Function
 
 #End Region

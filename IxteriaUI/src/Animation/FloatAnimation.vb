@@ -49,10 +49,9 @@ Public Class FloatAnimation
 
 #Region "计算"
 
-    Private Function CalculateIncremental(ByVal Orgion As Single, ByVal [End] As Single, ByVal Time As TimeSpan) As Single
+    Private Function CalculateIncremental(ByVal Origin As Single, ByVal [End] As Single, ByVal Time As TimeSpan) As Single
         Dim TotalFrames As Integer = Time.TotalSeconds * FPS
-        Dim Increment As Single = ([End] - Orgion) / TotalFrames
-        Return Increment
+        Return ([End] - Origin) / TotalFrames
     End Function
 
 #End Region

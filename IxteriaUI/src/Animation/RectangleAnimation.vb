@@ -24,11 +24,11 @@ Public Class RectangleAnimation
     ''' <summary>
     ''' 位置增量
     ''' </summary>
-    Private LoctionIncremental As Vector2
+    Private LocationIncremental As Vector2
     ''' <summary>
     ''' 位置值
     ''' </summary>
-    Private LoctionValue As Vector2
+    Private LocationValue As Vector2
     ''' <summary>
     ''' 大小增量
     ''' </summary>
@@ -61,10 +61,10 @@ Public Class RectangleAnimation
 
 #Region "计算"
 
-    Private Sub CalculateIncremental(ByVal Orgion As Rectangle, ByVal [End] As Rectangle, ByVal Time As TimeSpan)
+    Private Sub CalculateIncremental(ByVal Origin As Rectangle, ByVal [End] As Rectangle, ByVal Time As TimeSpan)
         Dim TotalFrames As Integer = Time.TotalSeconds * FPS
-        LoctionIncremental = (New Vector2([End].X, [End].Y) - New Vector2(Orgion.X, Orgion.Y)) / TotalFrames
-        SizeIncremental = (New Vector2([End].Width, [End].Height) - New Vector2(Orgion.Width, Orgion.Height)) / TotalFrames
+        LocationIncremental = (New Vector2([End].X, [End].Y) - New Vector2(Origin.X, Origin.Y)) / TotalFrames
+        SizeIncremental = (New Vector2([End].Width, [End].Height) - New Vector2(Origin.Width, Origin.Height)) / TotalFrames
     End Sub
 
 #End Region
@@ -75,7 +75,7 @@ Public Class RectangleAnimation
     Public Overrides Sub BeginAnimation(ByVal TargetObject As IAnimatable, ByVal TargetPropertyName As String)
         MyBase.BeginAnimation(TargetObject, TargetPropertyName)
         Dim start As Rectangle = If(From, CType(TargetProperty.GetValue(TargetObject, Nothing), Rectangle))
-        LoctionValue = New Vector2(start.X, start.Y)
+        LocationValue = New Vector2(start.X, start.Y)
         SizeValue = New Vector2(start.Width, start.Height)
         CalculateIncremental(start, [To], Duration)
     End Sub
@@ -90,14 +90,14 @@ Public Class RectangleAnimation
         If IsEnabled Then
             If EasingFunction IsNot Nothing Then
                 ' Location and size are eased separately with the same Progress.
-                LoctionIncremental = EasingFunction.GetIncremental(LoctionIncremental, Progress, Duration)
+                LocationIncremental = EasingFunction.GetIncremental(LocationIncremental, Progress, Duration)
                 SizeIncremental = EasingFunction.GetIncremental(SizeIncremental, Progress, Duration)
             End If
             ' Values are kept as Vector2 so fractional steps accumulate. They are rounded to whole
             ' pixels only when the Rectangle is built.
-            LoctionValue += LoctionIncremental * Coefficient
+            LocationValue += LocationIncremental * Coefficient
             SizeValue += SizeIncremental * Coefficient
-            TargetProperty.SetValue(TargetObject, AnimationHelper.CreatRect(LoctionValue, SizeValue), Nothing)
+            TargetProperty.SetValue(TargetObject, AnimationHelper.CreatRect(LocationValue, SizeValue), Nothing)
             ' Base Updata advances Progress after the value is written, so easing sees the
             ' Progress from before this step.
             MyBase.Updata(gameTime)

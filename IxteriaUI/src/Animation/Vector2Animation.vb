@@ -52,9 +52,9 @@ Public Class Vector2Animation
 
 #Region "计算"
 
-    Private Function CalculateIncremental(ByVal Orgion As Vector2, ByVal [End] As Vector2, ByVal Time As TimeSpan) As Vector2
+    Private Function CalculateIncremental(ByVal Origin As Vector2, ByVal [End] As Vector2, ByVal Time As TimeSpan) As Vector2
         Dim TotalFrames As Integer = Time.TotalSeconds * FPS
-        Return ([End] - Orgion) / TotalFrames
+        Return ([End] - Origin) / TotalFrames
     End Function
 
 #End Region

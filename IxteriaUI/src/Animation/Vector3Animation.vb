@@ -57,13 +57,13 @@ Public Class Vector3Animation
     ''' <summary>
     ''' 计算增量
     ''' </summary>
-    ''' <param name="Orgion">起始向量</param>
+    ''' <param name="Origin">起始向量</param>
     ''' <param name="End">最终向量</param>
     ''' <param name="Time">持续时间</param>
     ''' <returns>增量</returns>
-    Private Function CalculateIncremental(ByVal Orgion As Vector3, ByVal [End] As Vector3, ByVal Time As TimeSpan) As Vector3
+    Private Function CalculateIncremental(ByVal Origin As Vector3, ByVal [End] As Vector3, ByVal Time As TimeSpan) As Vector3
         Dim TotalFrames As Integer = Time.TotalSeconds * FPS
-        Return ([End] - Orgion) / TotalFrames
+        Return ([End] - Origin) / TotalFrames
     End Function
 
 #End Region

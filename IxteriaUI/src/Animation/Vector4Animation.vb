@@ -52,9 +52,9 @@ Public Class Vector4Animation
 
 #Region "计算"
 
-    Private Function CalculateIncremental(ByVal Orgion As Vector4, ByVal [End] As Vector4, ByVal Time As TimeSpan) As Vector4
+    Private Function CalculateIncremental(ByVal Origin As Vector4, ByVal [End] As Vector4, ByVal Time As TimeSpan) As Vector4
         Dim TotalFrames As Integer = Time.TotalSeconds * FPS
-        Return ([End] - Orgion) / TotalFrames
+        Return ([End] - Origin) / TotalFrames
     End Function
 
 #End Region
