@@ -40,37 +40,37 @@ Namespace Xaml
             Dim properties() As PropertyInfo = [Me].GetType.GetProperties
             ' Mandatory properties are those whose XamlAware attribute, inherited ones included,
             ' has CanBeNull set to False.
-            Dim [mand] As List(Of PropertyInfo) = (From item In properties Where item.GetCustomAttributes(GetType(XamlAwareAttribute), True).Contains(Function(a As Object) (TypeOf (a) Is XamlAwareAttribute AndAlso DirectCast(a, XamlAwareAttribute).CanBeNull = False)) Select item).ToList
-            Dim it As PropertyInfo = Nothing
-            If [mand].Contains(Function(p) Not attrs.Contains(Function(a) p.Name.ToLower = a.Name.LocalName.ToLower), it) Then
-                Throw New ArgumentException(String.Format("Must specify value for property {0}.", it.Name))
+            Dim mandatory As List(Of PropertyInfo) = (From item In properties Where item.GetCustomAttributes(GetType(XamlAwareAttribute), True).Contains(Function(a As Object) (TypeOf (a) Is XamlAwareAttribute AndAlso DirectCast(a, XamlAwareAttribute).CanBeNull = False)) Select item).ToList
+            Dim missing As PropertyInfo = Nothing
+            If mandatory.Contains(Function(p) Not attrs.Contains(Function(a) p.Name.ToLower = a.Name.LocalName.ToLower), missing) Then
+                Throw New ArgumentException(String.Format("Must specify value for property {0}.", missing.Name))
             End If
 
             ' Every attribute is tested against every property, so one attribute can set several
             ' properties whose names or ElementName values coincide.
-            For Each aa As XAttribute In attrs
+            For Each attribute As XAttribute In attrs
                 For Each p As PropertyInfo In properties
                     Dim atts() As Object = p.GetCustomAttributes(True)
-                    For Each n As Object In atts
-                        If TypeOf n Is XamlAwareAttribute Then
-                            Dim attr As XamlAwareAttribute = n
+                    For Each att As Object In atts
+                        If TypeOf att Is XamlAwareAttribute Then
+                            Dim attr As XamlAwareAttribute = att
                             ' Matching ignores case and accepts either the property name or the
                             ' ElementName. A null ElementName compares as an empty string.
-                            If p.Name.ToLower = aa.Name.LocalName.ToLower Or If(attr.ElementName, "").ToLower = aa.Name.LocalName.ToLower Then
+                            If p.Name.ToLower = attribute.Name.LocalName.ToLower Or If(attr.ElementName, "").ToLower = attribute.Name.LocalName.ToLower Then
                                 If attr.IsPlainType Then
                                     Try
                                         ' The raw string is tried first. For non-string properties
                                         ' SetValue fails and the value goes through
                                         ' Convert.ChangeType, whose own failure propagates.
-                                        p.SetValue([Me], aa.Value)
+                                        p.SetValue([Me], attribute.Value)
                                     Catch ex As Exception
-                                        p.SetValue([Me], Convert.ChangeType(aa.Value, p.PropertyType))
+                                        p.SetValue([Me], Convert.ChangeType(attribute.Value, p.PropertyType))
                                     End Try
                                 Else
                                     ' Initializer names a converter type built with the Game,
                                     ' which turns the attribute text into the property value.
                                     Dim c As TypeConverter = Activator.CreateInstance(attr.Initializer, g)
-                                    p.SetValue([Me], c.ConvertFromString(aa.Value))
+                                    p.SetValue([Me], c.ConvertFromString(attribute.Value))
                                 End If
                             End If
                             attr = Nothing
@@ -84,11 +84,11 @@ Namespace Xaml
             For Each elem As XElement In xaml.Elements
 
                 ' The candidate whose simple name is the element name, case included.
-                Dim t_propc As Type = type_candidates.FirstOrDefault(Function(t) t.Name = elem.Name.LocalName)
-                If t_propc IsNot Nothing Then
+                Dim childType As Type = type_candidates.FirstOrDefault(Function(t) t.Name = elem.Name.LocalName)
+                If childType IsNot Nothing Then
                     ' Child controls are constructed with the parent element as argument, not with
                     ' the Game.
-                    Dim c As Controls.UIElementBase = Activator.CreateInstance(t_propc, [Me])
+                    Dim c As Controls.UIElementBase = Activator.CreateInstance(childType, [Me])
                     Load(elem, c, g)
                 Else
                     ' In property-element syntax the element name must start with the exact
@@ -106,13 +106,13 @@ Namespace Xaml
                             ' Otherwise nothing is set.
                             If p.PropertyType Is GetType(Controls.UIElementBase) Then
                                 If elem.Elements.Count = 1 Then
-                                    Dim t_el As XElement = elem.Elements.First()
-                                    t_propc = type_candidates.FirstOrDefault(Function(t) t.Name = t_el.Name.LocalName)
-                                    If t_propc IsNot Nothing Then
-                                        Dim c As Controls.UIElementBase = Activator.CreateInstance(t_propc, [Me].Game)
+                                    Dim childElement As XElement = elem.Elements.First()
+                                    childType = type_candidates.FirstOrDefault(Function(t) t.Name = childElement.Name.LocalName)
+                                    If childType IsNot Nothing Then
+                                        Dim c As Controls.UIElementBase = Activator.CreateInstance(childType, [Me].Game)
                                         ' The control becomes the named property's value only
                                         ' when its load returns True.
-                                        If Load(t_el, c, g) Then p.SetValue([Me], c)
+                                        If Load(childElement, c, g) Then p.SetValue([Me], c)
                                     End If
                                 End If
                             Else
@@ -122,7 +122,7 @@ Namespace Xaml
                                 Try
                                     Dim obj As Object = Activator.CreateInstance(p.PropertyType, g)
                                     If LoadComplexProperty(elem, obj, g) Then p.SetValue([Me], obj)
-                                Catch bbb As System.Exception
+                                Catch ex As System.Exception
                                 End Try
                             End If
                         End If
@@ -136,13 +136,13 @@ Namespace Xaml
         End Function
 
         Public Shared Function LoadComplexProperty(ByVal n As XElement, ByVal [Me] As Object, ByVal g As Game) As Boolean
-            Dim i As PropertyInfo = Nothing
+            Dim missing As PropertyInfo = Nothing
             Dim attrs As List(Of XAttribute) = (From a In n.Attributes Select a).ToList
             Dim properties() As PropertyInfo = [Me].GetType.GetProperties
             ' This uses the same mandatory-property rule as Load.
-            Dim [mand] As List(Of PropertyInfo) = (From item In properties Where item.GetCustomAttributes(GetType(XamlAwareAttribute), True).Contains(Function(a As Object) (TypeOf (a) Is XamlAwareAttribute AndAlso DirectCast(a, XamlAwareAttribute).CanBeNull = False)) Select item).ToList
-            If [mand].Contains(Function(p) Not attrs.Contains(Function(a) p.Name.ToLower = a.Name.LocalName.ToLower), i) Then
-                Throw New ArgumentException(String.Format("Must specify value for property {0}.", i.Name))
+            Dim mandatory As List(Of PropertyInfo) = (From item In properties Where item.GetCustomAttributes(GetType(XamlAwareAttribute), True).Contains(Function(a As Object) (TypeOf (a) Is XamlAwareAttribute AndAlso DirectCast(a, XamlAwareAttribute).CanBeNull = False)) Select item).ToList
+            If mandatory.Contains(Function(p) Not attrs.Contains(Function(a) p.Name.ToLower = a.Name.LocalName.ToLower), missing) Then
+                Throw New ArgumentException(String.Format("Must specify value for property {0}.", missing.Name))
             End If
             For Each attribute As XAttribute In attrs
                 For Each p As PropertyInfo In properties
