@@ -197,16 +197,16 @@ Public Class Frame
         If Not SafeNativeMethods.Hwnds.Contains(page) Then SafeNativeMethods.RegisterWindowClass(page)
 
 
-        Dim p As Page = Content
+        Dim previous As Page = Content
         Content = page
         page.Frame = Me
         page.Size = New Vector2(m_graphics.PreferredBackBufferWidth, m_graphics.PreferredBackBufferHeight)
         page.Visible = True
         page.IsActive = True
-        If p IsNot Nothing Then
-            p.IsActive = False
+        If previous IsNot Nothing Then
+            previous.IsActive = False
         End If
-        page.OnNavigatedTo(p, e)
+        page.OnNavigatedTo(previous, e)
     End Sub
 
 

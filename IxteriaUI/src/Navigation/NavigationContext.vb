@@ -14,14 +14,14 @@ Public Class NavigationContext
     ''' </summary>
     Sub New(u As Uri)
         ' Pairs are split on commas, not '&'. The leading '?' of Uri.Query is dropped.
-        Dim s() As String = u.Query.TrimStart("?"c).Split(","c)
+        Dim pairs() As String = u.Query.TrimStart("?"c).Split(","c)
         Dim prop As String
         Dim value As String
 
 
-        For Each i In s
-            prop = i.GetLeft("=").Trim
-            value = Uri.UnescapeDataString(i.GetRight("=").Trim) ' Do Unescape to get the original string
+        For Each pair In pairs
+            prop = pair.GetLeft("=").Trim
+            value = Uri.UnescapeDataString(pair.GetRight("=").Trim) ' Do Unescape to get the original string
             ' Keys are trimmed, and Add throws when a key repeats.
             QueryString.Add(prop, value)
         Next
